@@ -1,0 +1,8 @@
+using System.Windows;
+
+namespace Tap6AccelTools
+{
+    public partial class App : Application
+    {
+    }
+}

@@ -1,0 +1,6 @@
+namespace MitaTia.Tap7.Infrastructure.MobileFacility
+{
+    internal class NamespaceDoc
+    {
+    }
+}

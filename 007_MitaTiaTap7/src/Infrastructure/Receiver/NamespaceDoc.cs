@@ -1,0 +1,6 @@
+namespace MitaTia.Tap7.Infrastructure.Receiver
+{
+    internal class NamespaceDoc
+    {
+    }
+}

@@ -1,0 +1,9 @@
+namespace MitaTia.Tap7.Infrastructure.Transmitter
+{
+    /// <summary>
+    /// This empty class exists only to carry documentation for the namespace.
+    /// </summary>
+    internal class NamespaceDoc
+    {
+    }
+}

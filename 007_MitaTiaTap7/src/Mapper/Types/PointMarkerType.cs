@@ -1,0 +1,12 @@
+namespace MitaTia.Tap7.Mapper.Types
+{
+    /// <summary>
+    /// Shape drawn for point features.
+    /// </summary>
+    public enum PointMarkerType
+    {
+        CircleMarker,
+        SquareMarker,
+        CrossMarker
+    }
+}

@@ -1,0 +1,10 @@
+using System.Runtime.CompilerServices;
+
+namespace MitaTia.Tap7.RF
+{
+    // ReSharper disable once InconsistentNaming
+    [CompilerGenerated]
+    class NamespaceDoc
+    {
+    }
+}

@@ -1,0 +1,9 @@
+namespace MitaTia.Tap7.Study
+{
+    /// <summary>
+    /// Empty class that only carries documentation for the Study namespace.
+    /// </summary>
+    class NamespaceDoc
+    {
+    }
+}

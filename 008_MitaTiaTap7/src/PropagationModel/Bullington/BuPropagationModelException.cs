@@ -1,0 +1,27 @@
+using System;
+
+namespace MitaTia.Tap7.PropagationModel.Bullington {
+	/// <summary>
+	/// Bullington伝搬損計算モジュール専用の例外クラスです。
+	/// </summary>
+	public class BuPropagationModelException : PropagationModelException {
+
+		/// <summary>
+		/// BuPropagationModelException クラスの新しいインスタンスを初期化します。
+		/// </summary>
+		public BuPropagationModelException() { }
+
+		/// <summary>
+		/// 指定したエラー メッセージを使用して、BuPropagationModelException クラスの新しいインスタンスを初期化します。
+		/// </summary>
+		/// <param name="message">例外に設定するメッセージ</param>
+		public BuPropagationModelException(string message) : base(message) { }
+
+		/// <summary>
+		/// 指定したエラー メッセージとこの例外の原因である内部例外への参照を使用して、BuPropagationModelException クラスの新しいインスタンスを初期化します。
+		/// </summary>
+		/// <param name="message">例外に設定するメッセージ</param>
+		/// <param name="inner">内部例外</param>
+		public BuPropagationModelException(string message, Exception inner) : base(message, inner) { }
+	}
+}

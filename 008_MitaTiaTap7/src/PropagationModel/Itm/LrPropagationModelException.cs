@@ -1,0 +1,15 @@
+using System;
+using MitaTia.Tap7.Core;
+using MitaTia.Tap7.Core.Misc;
+
+namespace MitaTia.Tap7.PropagationModel.Itm {
+    /// <summary>
+    /// Handlers catching PropagationModelException also receive this error, since it derives from
+    /// it.
+    /// </summary>
+    public class LrPropagationModelException : PropagationModelException {
+        public LrPropagationModelException() { }
+        public LrPropagationModelException(string message) : base(message) { }
+        public LrPropagationModelException(string message, Exception inner) : base(message, inner) { }
+    }
+}

@@ -1,0 +1,11 @@
+namespace MitaTia.Tap7.PropagationModel.Shadow {
+
+    using System.Runtime.CompilerServices;
+
+    /// <summary>
+    /// This empty class only carries the namespace documentation.
+    /// </summary>
+    [CompilerGenerated]
+    class NamespaceDoc
+    {}
+}

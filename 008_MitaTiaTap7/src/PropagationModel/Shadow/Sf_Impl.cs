@@ -1,0 +1,55 @@
+using System;
+using NLog;
+using MitaTia.Tap7.RF;
+using MitaTia.Tap7.Geo;
+using MitaTia.Tap7.Infrastructure.Antenna;
+using MitaTia.Tap7.Infrastructure.Transmitter;
+
+namespace MitaTia.Tap7.PropagationModel.Shadow
+{
+    /// <summary>
+    /// Tilted ray over an effective-radius earth; returns the minimum clearance over Fresnel
+    /// radius.
+    /// </summary>
+    internal sealed class Sf_Impl
+    {
+        private const double EarthRadiusMean_meters = 6.371009e+06;
+
+        private FresnelZone _fresnelZone;
+
+        public void InitializeForPath(IWgs84ConstantAzimuthPathBasic path, double txFrequency_MHz)
+        {
+            _fresnelZone = new FresnelZone(1.0, txFrequency_MHz);
+        }
+
+        public double ShadowFixedAngle(ISfPropagationModelParameters modelParameters, ITransmitter tx,
+                                       IAntennaInstallation txAi, double rxAntennaHeightAgl_m, IWgs84ConstantAzimuthPathBasic path, int numPathPointsToUse, 
+                                       double studyPointDistance_m)
+        {
+
+            // Sentinel returned when no point has a nonzero Fresnel radius; any real ratio below
+            // it replaces it.
+            double shadowRatio = 888888.0;
+            double aboveatx = txAi.HeightMsl_m;
+
+            for (var i = 1; i < numPathPointsToUse; i++)
+            {
+                // Tx distance from the earth centre projected by the tilt; the same every point.
+                double at = (txAi.HeightMsl_m + modelParameters.EffectiveCurvature * EarthRadiusMean_meters) * Math.Cos(-txAi.ElectricalTilt_rad);
+                double ar = Math.Cos(path.Path[i].Distance_m / (modelParameters.EffectiveCurvature * EarthRadiusMean_meters) + txAi.ElectricalTilt_rad);
+                // Height of the tilted ray above terrain plus obstruction at this point.
+                double rtmp = at / ar - modelParameters.EffectiveCurvature * EarthRadiusMean_meters - path.Path[i].Point.ElevationPlusObstruction_m;
+
+                double f1 = _fresnelZone.RadiusByPath(path.Path[i].Distance_m, studyPointDistance_m);
+                // A zero Fresnel radius would divide by zero, so that point is skipped.
+                if (Math.Abs(f1) > double.Epsilon)
+                {
+                    double shr = rtmp / f1;
+                    shadowRatio = Math.Min(shadowRatio, shr);
+                }
+            }
+
+            return shadowRatio;
+        }
+    }
+}
