@@ -18,7 +18,7 @@ namespace MitaTia.Tap7.Common.Units
         /// Both ends are exclusive, so exactly -360 and 360 fall outside the range.
         /// </summary>
         public static readonly NumericRange<double> DegRange = new NumericRange<double>(-360.0, false, 360.0, false);
-        public static readonly NumericRange<double> RadRange = new NumericRange<double>(-2.0 * Math.PI, false, 2.0 * Math.PI, false);
+        public static readonly NumericRange<double> RadRange = new NumericRange<double>(-2.0 * System.Math.PI, false, 2.0 * System.Math.PI, false);
 
         /// <summary>Wrap decimal degrees into range [0,360).</summary>
         /// <param name="angDeg">Angle in decimal degrees.</param>
@@ -80,7 +80,7 @@ namespace MitaTia.Tap7.Common.Units
             // expressed because -0 equals 0.
             int sign = deg < 0 ? -1 : 1;
             // Example: 36 45 30 gives 36 + (30/60 + 45)/60 = 36.758333.
-            double result = Math.Abs(deg) + ((((sec / 60.0) + min) / 60.0));
+            double result = System.Math.Abs(deg) + ((((sec / 60.0) + min) / 60.0));
             return sign * result;
         }
 
@@ -91,7 +91,7 @@ namespace MitaTia.Tap7.Common.Units
         public static double DmToDouble(int deg, double min)
         {
             int sign = deg < 0 ? -1 : 1;
-            double result = Math.Abs(deg) + (min / 60.0);
+            double result = System.Math.Abs(deg) + (min / 60.0);
             return sign * result;
         }
 
@@ -145,8 +145,8 @@ namespace MitaTia.Tap7.Common.Units
             // Sign is recorded separately so minutes and seconds are always non-negative; for
             // inputs between 0 and -1 the degree part becomes 0 and the sign is lost in the
             // result.
-            int sign = Math.Sign(angDeg);
-            angDeg = Math.Abs(angDeg);
+            int sign = System.Math.Sign(angDeg);
+            angDeg = System.Math.Abs(angDeg);
 
             //Decimal degrees = whole number of degrees,  
             //plus a decimal part of a degree  
@@ -170,8 +170,8 @@ namespace MitaTia.Tap7.Common.Units
         /// <returns>Angle converted to a degree-minute.</returns>
         public static Tuple<int, double> DdToDm(double angDeg)
         {
-            int sign = Math.Sign(angDeg);
-            angDeg = Math.Abs(angDeg);
+            int sign = System.Math.Sign(angDeg);
+            angDeg = System.Math.Abs(angDeg);
 
             //Decimal degrees = whole number of degrees,  
             //plus a decimal part of a degree  
@@ -245,19 +245,19 @@ namespace MitaTia.Tap7.Common.Units
             {
                 // The bound is exclusive, so a degree equal to degreeMax (e.g. 90 for latitude)
                 // fails here.
-                isOk = Int32.TryParse(strs[0], out deg) && Math.Abs(deg) < degreeMax;
+                isOk = Int32.TryParse(strs[0], out deg) && System.Math.Abs(deg) < degreeMax;
             }
 
             if (isOk && strs.Length >= 2)
             {
                 // Minutes must be whole numbers in DMS; a fractional minute fails here and falls
                 // through to the DM parser in ParseAny.
-                isOk = Int32.TryParse(strs[1], out min) && Math.Abs(min) < 60;
+                isOk = Int32.TryParse(strs[1], out min) && System.Math.Abs(min) < 60;
             }
 
             if (isOk && strs.Length >= 3)
             {
-                isOk = Double.TryParse(strs[2], out sec) && Math.Abs(sec) < 60;
+                isOk = Double.TryParse(strs[2], out sec) && System.Math.Abs(sec) < 60;
             }
 
             return new Tuple<bool, int, int, double, char>(isOk, deg, min, sec, c);
@@ -310,12 +310,12 @@ namespace MitaTia.Tap7.Common.Units
 
             if (strs.Length >= 1)
             {
-                isOk = Int32.TryParse(strs[0], out deg) && Math.Abs(deg) < degreeMax;
+                isOk = Int32.TryParse(strs[0], out deg) && System.Math.Abs(deg) < degreeMax;
             }
 
             if (isOk && strs.Length >= 2)
             {
-                isOk = Double.TryParse(strs[1], out min) && Math.Abs(min) < 60;
+                isOk = Double.TryParse(strs[1], out min) && System.Math.Abs(min) < 60;
             }
 
             return new Tuple<bool, int, double, char>(isOk, deg, min, c);
@@ -349,7 +349,7 @@ namespace MitaTia.Tap7.Common.Units
 
             // Parsing uses the current culture, so the decimal separator depends on the thread
             // locale.
-            bool isOk = Double.TryParse(str, out deg) && Math.Abs(deg) < degreeMax;
+            bool isOk = Double.TryParse(str, out deg) && System.Math.Abs(deg) < degreeMax;
             return new Tuple<bool, double, char>(isOk, deg, c);
         }
 
@@ -409,7 +409,7 @@ namespace MitaTia.Tap7.Common.Units
                     sign = -1.0;
                 }
 
-                deg = sign * Math.Abs(deg.Value);
+                deg = sign * System.Math.Abs(deg.Value);
             }
 
             return deg;

@@ -44,7 +44,7 @@ namespace MitaTia.Tap7.Common.Units
             {
                 // REL is a linear ratio; 1.0 maps exactly to 0 dB, and zero or negative ratios
                 // give negative infinity or NaN from Log10.
-                intermediateResult = g.EqualsWithTolerance(1.0) ? 0.0 : 10.0 * Math.Log10(g);
+                intermediateResult = g.EqualsWithTolerance(1.0) ? 0.0 : 10.0 * System.Math.Log10(g);
             }
             else
             {
@@ -68,7 +68,7 @@ namespace MitaTia.Tap7.Common.Units
                 else if (REL.Equals(outUnits, StringComparison.OrdinalIgnoreCase))
                 {
                     // Inverse of the REL input step, e.g. 3 dBd gives 10^0.3, about 1.995.
-                    result = intermediateResult.EqualsWithTolerance(0.0) ? 1.0 : Math.Pow(10.0, 0.1 * intermediateResult);
+                    result = intermediateResult.EqualsWithTolerance(0.0) ? 1.0 : System.Math.Pow(10.0, 0.1 * intermediateResult);
                 }
                 else
                 {
@@ -122,7 +122,7 @@ namespace MitaTia.Tap7.Common.Units
 
             var result = ConvertGain(inValue, oldUnits, newUnits);
             var val = result.Item1;
-            val = Math.Round(val, iRoundDigits);
+            val = System.Math.Round(val, iRoundDigits);
             var valueStr = val.ToString(format, formatter);
             return valueStr;
         }

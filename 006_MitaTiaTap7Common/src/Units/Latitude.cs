@@ -97,7 +97,7 @@ namespace MitaTia.Tap7.Common.Units
             // The flag comes from the original sign while the degrees are made positive, so the
             // sign survives even where the degree part is zero.
             if (angDeg < 0.0) { latdir = DirectionsUpper[1]; }
-            return new Tuple<int, int, double, char>(Math.Abs(dms.Item1), dms.Item2, dms.Item3, latdir);
+            return new Tuple<int, int, double, char>(System.Math.Abs(dms.Item1), dms.Item2, dms.Item3, latdir);
         }
 
         /// <summary>Convert decimal degree latitude angle to latitude-specific degree-minute.</summary>
@@ -108,7 +108,7 @@ namespace MitaTia.Tap7.Common.Units
             var dm = Angle.DdToDm(angDeg);
             char latdir = DirectionsUpper[0];
             if (angDeg < 0.0) { latdir = DirectionsUpper[1]; }
-            return new Tuple<int, double, char>(Math.Abs(dm.Item1), dm.Item2, latdir);
+            return new Tuple<int, double, char>(System.Math.Abs(dm.Item1), dm.Item2, latdir);
         }
         
         #endregion Formatting methods
@@ -129,7 +129,7 @@ namespace MitaTia.Tap7.Common.Units
                 if (resultDms.Item5 != default(char))
                 {
                     // An explicit flag replaces any numeric sign; N keeps the value positive.
-                    val = GetSignForDirection(resultDms.Item5) * Math.Abs(val);
+                    val = GetSignForDirection(resultDms.Item5) * System.Math.Abs(val);
                 }
 
                 return new Tuple<bool, double>(true, val);
@@ -141,7 +141,7 @@ namespace MitaTia.Tap7.Common.Units
                 double val = Angle.DmToDouble(resultDm.Item2, resultDm.Item3);
                 if (resultDm.Item4 != default(char))
                 {
-                    val = GetSignForDirection(resultDm.Item4) * Math.Abs(val);
+                    val = GetSignForDirection(resultDm.Item4) * System.Math.Abs(val);
                 }
 
                 return new Tuple<bool, double>(true, val);
@@ -153,7 +153,7 @@ namespace MitaTia.Tap7.Common.Units
                 double val = resultDd.Item2;
                 if (resultDd.Item3 != default(char))
                 {
-                    val = GetSignForDirection(resultDd.Item3) * Math.Abs(val);
+                    val = GetSignForDirection(resultDd.Item3) * System.Math.Abs(val);
                 }
 
                 return new Tuple<bool, double>(true, val);

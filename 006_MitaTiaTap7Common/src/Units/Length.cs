@@ -120,7 +120,7 @@ namespace MitaTia.Tap7.Common.Units
             double d = TextConverter.ConvertWithUnits(s, out sunits, errorValue, errorTag);
 
             // Did text converter return an error value?
-            if (Math.Abs(d - errorValue) > 1e-8)
+            if (System.Math.Abs(d - errorValue) > 1e-8)
             {
                 // No error so convert
                 double mult = GetToMetersConversion(sunits);
@@ -227,7 +227,7 @@ namespace MitaTia.Tap7.Common.Units
             if (!Double.TryParse(inValueStr, out inValue)) { return inValueStr; }
 
             var val = ConvertUnits(inValue, oldUnits, newUnits);
-            val = Math.Round(val, iRoundDigits);
+            val = System.Math.Round(val, iRoundDigits);
             var valueStr = val.ToString(format, formatter);
             return valueStr;
         }

@@ -93,7 +93,7 @@ namespace MitaTia.Tap7.Common.Units
             char lonDir = DirectionsUpper[0];
             // West is chosen from the original sign, so -0.5 reports 0 degrees 30 minutes W.
             if (angDeg < 0.0) { lonDir = DirectionsUpper[1]; }
-            return new Tuple<int, int, double, char>(Math.Abs(dms.Item1), dms.Item2, dms.Item3, lonDir);
+            return new Tuple<int, int, double, char>(System.Math.Abs(dms.Item1), dms.Item2, dms.Item3, lonDir);
         }
 
         /// <summary>Convert decimal degree longitude angle to longitude-specific degree-minute.</summary>
@@ -104,7 +104,7 @@ namespace MitaTia.Tap7.Common.Units
             var dm = Angle.DdToDm(angDeg);
             char lonDir = DirectionsUpper[0];
             if (angDeg < 0.0) { lonDir = DirectionsUpper[1]; }
-            return new Tuple<int, double, char>(Math.Abs(dm.Item1), dm.Item2, lonDir);
+            return new Tuple<int, double, char>(System.Math.Abs(dm.Item1), dm.Item2, lonDir);
         }
         
         #endregion Formatting methods
@@ -124,7 +124,7 @@ namespace MitaTia.Tap7.Common.Units
                 double val = Angle.DmsToDouble(resultDms.Item2, resultDms.Item3, resultDms.Item4);
                 if (resultDms.Item5 != default(char))
                 {
-                    val = GetSignForDirection(resultDms.Item5) * Math.Abs(val);
+                    val = GetSignForDirection(resultDms.Item5) * System.Math.Abs(val);
                 }
 
                 return new Tuple<bool, double>(true, val);
@@ -136,7 +136,7 @@ namespace MitaTia.Tap7.Common.Units
                 double val = Angle.DmToDouble(resultDm.Item2, resultDm.Item3);
                 if (resultDm.Item4 != default(char))
                 {
-                    val = GetSignForDirection(resultDm.Item4) * Math.Abs(val);
+                    val = GetSignForDirection(resultDm.Item4) * System.Math.Abs(val);
                 }
 
                 return new Tuple<bool, double>(true, val);
@@ -148,7 +148,7 @@ namespace MitaTia.Tap7.Common.Units
                 double val = resultDd.Item2;
                 if (resultDd.Item3 != default(char))
                 {
-                    val = GetSignForDirection(resultDd.Item3) * Math.Abs(val);
+                    val = GetSignForDirection(resultDd.Item3) * System.Math.Abs(val);
                 }
 
                 return new Tuple<bool, double>(true, val);

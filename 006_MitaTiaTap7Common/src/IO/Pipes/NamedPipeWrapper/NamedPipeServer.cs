@@ -1,0 +1,101 @@
+using System;
+using System.Collections.Generic;
+using System.IO.Pipes;
+
+namespace MitaTia.Tap7.Common.IO.Pipes.NamedPipeWrapper
+{
+	/// <summary>
+	/// Listens on a named pipe of this machine and keeps one connection per client. Messages of
+	/// type T go both ways; PushMessage sends to every connected client.
+	/// </summary>
+	public class NamedPipeServer<T> where T : class
+	{
+		private readonly string _pipeName;
+		private readonly List<NamedPipeConnection<T, T>> _connections = new List<NamedPipeConnection<T, T>>();
+		private volatile bool _shouldKeepRunning;
+
+		public event ConnectionEventHandler<T, T> ClientConnected;
+		public event ConnectionEventHandler<T, T> ClientDisconnected;
+		public event ConnectionMessageEventHandler<T, T> ClientMessage;
+		public event PipeExceptionEventHandler Error;
+
+		public NamedPipeServer(string pipeName)
+		{
+			_pipeName = pipeName;
+		}
+
+		/// <summary>
+		/// Starts accepting clients on a background thread.
+		/// </summary>
+		public void Start()
+		{
+			_shouldKeepRunning = true;
+			var worker = new Worker();
+			worker.Error += OnError;
+			worker.DoWork(() => { while (_shouldKeepRunning) WaitForConnection(); });
+		}
+
+		public void PushMessage(T message)
+		{
+			lock (_connections)
+			{
+				foreach (var connection in _connections)
+					connection.PushMessage(message);
+			}
+		}
+
+		/// <summary>
+		/// Closes every connection and stops listening.
+		/// </summary>
+		public void Stop()
+		{
+			_shouldKeepRunning = false;
+			lock (_connections)
+			{
+				foreach (var connection in _connections.ToArray())
+					connection.Close();
+			}
+			// Wake the listener that waits for a client, so that its thread ends.
+			using (var dummy = new NamedPipeClientStream(".", _pipeName))
+			{
+				try { dummy.Connect(50); }
+				catch (Exception) { }
+			}
+		}
+
+		private void WaitForConnection()
+		{
+			var stream = new NamedPipeServerStream(_pipeName, PipeDirection.InOut, NamedPipeServerStream.MaxAllowedServerInstances,
+				PipeTransmissionMode.Byte, PipeOptions.Asynchronous);
+			stream.WaitForConnection();
+			if (!_shouldKeepRunning)
+			{
+				stream.Dispose();
+				return;
+			}
+
+			var connection = new NamedPipeConnection<T, T>(_pipeName, stream);
+			connection.ReceiveMessage += (c, message) => { var evt = ClientMessage; if (evt != null) evt(c, message); };
+			connection.Disconnected += OnClientDisconnected;
+			connection.Error += (c, exception) => OnError(exception);
+			lock (_connections) _connections.Add(connection);
+
+			var connected = ClientConnected;
+			if (connected != null) connected(connection);
+			connection.Open();
+		}
+
+		private void OnClientDisconnected(NamedPipeConnection<T, T> connection)
+		{
+			lock (_connections) _connections.Remove(connection);
+			var evt = ClientDisconnected;
+			if (evt != null) evt(connection);
+		}
+
+		private void OnError(Exception exception)
+		{
+			var evt = Error;
+			if (evt != null) evt(exception);
+		}
+	}
+}
