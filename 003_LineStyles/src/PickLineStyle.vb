@@ -198,7 +198,7 @@ Public Class PickLineStyle
         End With
     End Sub
 
-    Private Sub repaint(ByVal sender As Object, ByVal args As PaintEventArgs) Handles m_pbPreview.Paint
+    Private Sub repaint(ByVal sender As Object, ByVal args As PaintEventArgs)
         preview()
     End Sub
 
