@@ -296,7 +296,7 @@ namespace MitaTia.Tap7.Domain
 
 			ElevationInterpolator = DefaultElevationInterpolator;
             ElevationNodataValue_m = 0;
-		    AngleFormatting = AngleFormat.DegreeDecimal;
+		    AngleFormatting = AngleFormat.DecDeg;
         }
 
         /// <summary>

@@ -28,7 +28,7 @@ namespace MitaTia.Tap7.Geo
             // A no-data cell, or a failed read, leaves Status and InterpolatedValue unchanged from
             // the last call or reset, so callers should call ResetState between points.
             var value = pointSource.NoDataValue;
-            if(pointSource.PointValue(ix, iy, 0, 0, out value ) &&
+            if(pointSource.PointValue(ix, iy, 0, 0, ref value ) &&
                 Math.Abs(pointSource.NoDataValue - value ) > 1E-8 )
             {
                 Status = RasterInterpolationStatus.FullySatisfied;

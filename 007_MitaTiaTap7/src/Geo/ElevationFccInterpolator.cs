@@ -28,10 +28,10 @@ namespace MitaTia.Tap7.Geo
             double interpValue = pointSource.NoDataValue;
             // Offsets -1 select the cell before the rounded index, so the four cells are ix-1..ix
             // by iy-1..iy.
-            _bx0y0 = pointSource.PointValue(ix, iy, -1, -1, out _x0y0);
-            _bx0y1 = pointSource.PointValue(ix, iy, -1, 0, out _x0y1);
-            _bx1y0 = pointSource.PointValue(ix, iy, 0, -1, out _x1y0);
-            _bx1y1 = pointSource.PointValue(ix, iy, 0, 0, out _x1y1);
+            _bx0y0 = pointSource.PointValue(ix, iy, -1, -1, ref _x0y0);
+            _bx0y1 = pointSource.PointValue(ix, iy, -1, 0, ref _x0y1);
+            _bx1y0 = pointSource.PointValue(ix, iy, 0, -1, ref _x1y0);
+            _bx1y1 = pointSource.PointValue(ix, iy, 0, 0, ref _x1y1);
 
             _bx0y0 = _bx0y0 && Math.Abs(pointSource.NoDataValue - _x0y0) > 1E-8;
             _bx0y1 = _bx0y1 && Math.Abs(pointSource.NoDataValue - _x0y1) > 1E-8;

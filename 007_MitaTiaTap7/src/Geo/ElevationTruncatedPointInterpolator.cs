@@ -28,7 +28,7 @@ namespace MitaTia.Tap7.Geo
             // As with closest point, a failed or no-data read keeps the previous Status and value;
             // reset first to detect missing data.
             var value = pointSource.NoDataValue;
-            if (pointSource.PointValue(ix, iy, 0, 0, out value)  && Math.Abs(pointSource.NoDataValue - value) > 1E-8 )
+            if (pointSource.PointValue(ix, iy, 0, 0, ref value)  && Math.Abs(pointSource.NoDataValue - value) > 1E-8 )
             {
                 Status = RasterInterpolationStatus.FullySatisfied;
                 InterpolatedValue = value;

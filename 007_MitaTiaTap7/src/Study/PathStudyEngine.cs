@@ -7,9 +7,7 @@ using MitaTia.Tap7.Common.Diagnostics;
 using MitaTia.Tap7.Common.Utility;
 using MitaTia.Tap7.Common.Utility.Extensions;
 using MitaTia.Tap7.Geo;
-using MitaTia.Tap7.Geo.Diagnostics;
 using MitaTia.Tap7.PropagationModel;
-using MitaTia.Tap7.PropagationModel.Itm.Diagnostics;
 
 #endregion
 

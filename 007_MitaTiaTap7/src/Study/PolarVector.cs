@@ -1,5 +1,5 @@
 using System;
-using MitaTia.Tap7.Common.Units.Angle;
+using static MitaTia.Tap7.Common.Units.Angle;
 
 namespace MitaTia.Tap7.Study
 {

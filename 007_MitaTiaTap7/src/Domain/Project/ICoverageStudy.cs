@@ -10,7 +10,7 @@ namespace MitaTia.Tap7.Domain.Project
     {
         IFixedFacility TxFixedFacility { get; }
 
-        IMobileFacility RxMobileFacility { get; }
+        MitaTia.Tap7.Infrastructure.MobileFacility.IMobileFacility RxMobileFacility { get; }
 
         IPropagationModelParameters PropagationModelParameters { get; }
 
