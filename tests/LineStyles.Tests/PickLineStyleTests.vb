@@ -18,25 +18,26 @@ Public Class PickLineStyleTests
             Assert.Equal("Dash", combo.SelectedItem.ToString)
             Dim paints As Integer
             AddHandler box.Paint, Sub() paints += 1
-            Dim centre As Color
+            Dim onLine As Color
             Dim timer As New Timer With {.Interval = 300}
             AddHandler timer.Tick,
                 Sub()
                     timer.Stop()
-                    ' The user picks Outlined, then a thickness and an inner colour (as the colour picker hands back).
+                    ' The user picks Outlined, a thickness, a border and an inner colour (as the colour picker hands it back).
                     combo.SelectedIndex = 5
                     find(Of NumericUpDown)(dlg, "m_txtThickness").Value = 4
+                    find(Of NumericUpDown)(dlg, "m_txtBorder").Value = 2
                     find(Of Button)(dlg, "m_cmdInnerColor").BackColor = Color.Blue
-                    centre = CType(box.Image, Bitmap).GetPixel(box.Width \ 4, box.Height \ 4)
+                    onLine = CType(box.Image, Bitmap).GetPixel(box.Width \ 4, box.Height \ 4)
                     find(Of Button)(dlg, "m_cmdOK").PerformClick()
                 End Sub
             timer.Start()
             Assert.Equal(DialogResult.OK, dlg.ShowDialog())
             timer.Dispose()
             Assert.IsType(Of OutlinedLineStyle)(dlg.currentStyle)
-            Assert.Equal("LineStyles.OutlinedLineStyle;4,0,0.0.255,0.0.0", dlg.currentStyle.getTemplateString.ToString)
-            Assert.Equal(Color.Blue.ToArgb, centre.ToArgb)
-            Assert.InRange(paints, 1, 20)
+            Assert.Equal("LineStyles.OutlinedLineStyle;4,2,0.0.255,0.0.0", dlg.currentStyle.getTemplateString.ToString)
+            Assert.Equal(Color.Blue.ToArgb, onLine.ToArgb)
+            Assert.InRange(paints, 1, 20) ' a few paints, no repaint loop
         End Using
     End Sub
 
