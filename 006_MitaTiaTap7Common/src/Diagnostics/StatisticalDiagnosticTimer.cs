@@ -1,3 +1,4 @@
+using System;
 using System.Diagnostics;
 
 namespace MitaTia.Tap7.Common.Diagnostics {
@@ -8,13 +9,14 @@ namespace MitaTia.Tap7.Common.Diagnostics {
     /// </summary>
     public class StatisticalDiagnosticTimer : IStatisticalDiagnosticTimer {
         private readonly Stopwatch _stopwatch = new Stopwatch();
-        private readonly Stopwatch _split = new Stopwatch();
+        private TimeSpan _splitStart;
+        private TimeSpan _split;
 
         public string Name { get; set; }
         public string Description { get; set; }
 
         public void Start() {
-            _split.Restart();
+            _splitStart = _stopwatch.Elapsed;
             _stopwatch.Start();
         }
 
@@ -22,21 +24,23 @@ namespace MitaTia.Tap7.Common.Diagnostics {
         public double Stop() {
             if (_stopwatch.IsRunning) {
                 _stopwatch.Stop();
-                _split.Stop();
-                AddSample(Split);
+                _split = _stopwatch.Elapsed - _splitStart;
+                AddSample(_split.TotalSeconds);
             }
             return Elapsed;
         }
 
         public void Reset() {
             _stopwatch.Reset();
-            _split.Reset();
+            _splitStart = _split = TimeSpan.Zero;
         }
 
         public double Elapsed { get { return _stopwatch.Elapsed.TotalSeconds; } }
         public double Elapsedms { get { return _stopwatch.Elapsed.TotalMilliseconds; } }
-        public double Split { get { return _split.Elapsed.TotalSeconds; } }
-        public double Splitms { get { return _split.Elapsed.TotalMilliseconds; } }
+        public double Split { get { return CurrentSplit.TotalSeconds; } }
+        public double Splitms { get { return CurrentSplit.TotalMilliseconds; } }
+
+        private TimeSpan CurrentSplit { get { return _stopwatch.IsRunning ? _stopwatch.Elapsed - _splitStart : _split; } }
 
         private void AddSample(double s) {
             Min = (NumSamples == 0 || s < Min) ? s : Min;
