@@ -65,7 +65,7 @@ namespace MitaTia.Tap7.PropagationModel
             }
         }
 
-        [PropagationModelParameter(FP.EffectiveCurvature, String.Empty)]
+        [PropagationModelParameter(FP.EffectiveCurvature, "")]
         [SuppressMessage("ReSharper", "CompareOfFloatsByEqualityOperator")]
         public double EffectiveCurvature
         {

@@ -8,6 +8,7 @@ using MitaTia.Tap7.PropagationModel;
 using MitaTia.Tap7.RF;
 using MitaTia.Tap7.Infrastructure.Antenna;
 using MitaTia.Tap7.Infrastructure.Transmitter;
+using static MitaTia.Tap7.PropagationModel.PropagationModel;
 
 namespace MitaTia.Tap7.PropagationModel.Bullington
 {

@@ -1,19 +1,13 @@
 using System;
 
 using MitaTia.Tap7.Domain;
-using MitaTia.Tap7.Domain.AntennaModel;
 using MitaTia.Tap7.Infrastructure.Antenna;
 using MitaTia.Tap7.Geo;
 using NLog;
-using MitaTia.Tap7.Common.Serialization;
 using MitaTia.Tap7.Common.Utility;
 using MitaTia.Tap7.RF;
 using MitaTia.Tap7.Common.Utility.Extensions;
-using MitaTia.Tap7.Infrastructure.Ccdf;
-using MitaTia.Tap7.Infrastructure.Coverage;
 using MitaTia.Tap7.Infrastructure.Transmitter;
-using MitaTia.Tap7.Infrastructure.Rx;
-using MitaTia.Tap7.Infrastructure.Noise;
 using MitaTia.Tap7.Study;
 
 namespace MitaTia.Tap7.PropagationModel.Egli {

@@ -2,7 +2,6 @@ using System;
 using System.Threading;
 
 using MitaTia.Tap7.Domain;
-using MitaTia.Tap7.Domain.AntennaModel;
 using MitaTia.Tap7.Infrastructure.Antenna;
 using MitaTia.Tap7.Geo;
 using MitaTia.Tap7.Common.Utility;

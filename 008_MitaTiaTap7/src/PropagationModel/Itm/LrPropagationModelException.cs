@@ -1,6 +1,4 @@
 using System;
-using MitaTia.Tap7.Core;
-using MitaTia.Tap7.Core.Misc;
 
 namespace MitaTia.Tap7.PropagationModel.Itm {
     /// <summary>

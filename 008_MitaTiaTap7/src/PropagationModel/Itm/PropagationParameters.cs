@@ -38,7 +38,10 @@ namespace MitaTia.Tap7.PropagationModel.Itm
     {
         None = 0,
         PointToPoint = 0x0001,
-        Interference = 0x0002
+        Interference = 0x0002,
+        TmmProcedure = PointToPoint,
+        PaceOnly = Interference,
+        LehpOnly = PointToPoint | Interference
     }
 
     /// <summary>

@@ -10,7 +10,8 @@ namespace MitaTia.Tap7.PropagationModel.Okumura
         UrbanMedium = 2,
         Suburban = 3,
         QuasiOpen = 4,
-        Open = 5
+        Open = 5,
+        Undefined = NoCorrection
     }
 
     /// <summary>
@@ -20,7 +21,9 @@ namespace MitaTia.Tap7.PropagationModel.Okumura
     {
         NoCorrection = 0,
         AcrossPath = 1,
-        AlongPath = 2
+        AlongPath = 2,
+        Undefined = NoCorrection,
+        Free = NoCorrection
     }
 
     public interface IOkPropagationModelParameters : IPropagationModelParameters

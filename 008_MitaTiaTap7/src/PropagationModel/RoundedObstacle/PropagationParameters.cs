@@ -9,7 +9,8 @@ namespace MitaTia.Tap7.PropagationModel.RoundedObstacle
         Diffraction,
         Scatter,
         Minimum,
-        Maximum
+        Maximum,
+        TapDefault = Figure9_9
     }
 
     public interface IRoPropagationModelParameters : IPropagationModelParameters
