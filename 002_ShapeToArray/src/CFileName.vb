@@ -5,7 +5,8 @@ Friend Class CFileName
         invalidFileSpec = &H80040203
     End Enum
     ''' <summary>
-    ''' Accepts only a full path of drive letter, colon, folders and a file name with an extension.
+    ''' Accepts only a full path of drive letter, colon, folders and a file name with an extension,
+    ''' or, where the separator is "/", the same path rooted at "/".
     ''' Any failure raises invalidFileSpec and leaves the stored spec unchanged, because FN is
     ''' assigned only after every check.
     ''' </summary>
@@ -15,6 +16,9 @@ Friend Class CFileName
             Dim StrLength As Integer, ii As Integer, jj As Integer
             Dim DirSepAt As Integer, ExtSepAt As Integer
             Dim x As String
+            ' Where the separator is "/", a rooted path is checked as the same path on a drive.
+            Dim Spec As String = Value
+            If IO.Path.DirectorySeparatorChar = "/" And Left(Value, 1) = "/" Then Value = "C:" & Replace(Value, "/", "\")
             StrLength = Len(Value)
             If StrLength = 0 Then Err.Raise(C_FileName_ERRORS.invalidFileSpec, "C_FileName::SetFileSpec", "The FileSpec is invalid")
             x = Mid(Value, 1, 1)
@@ -70,7 +74,7 @@ Friend Class CFileName
                     Err.Raise(C_FileName_ERRORS.invalidFileSpec, "C_FileName::SetFileSpec", "The FileSpec is invalid")
                 End If
             Next jj
-            FN = Value
+            FN = Spec
             Exit Property
 ' Re-raises with the original number, source and description, so callers see the error from the
 ' failed check.
@@ -92,7 +96,7 @@ SetFileSpec_VBErr:
                 Exit Property
             End If
             For ii = 1 To FNLen
-                If CStr(Mid(FN, ii, 1)) = "\" Then DirSepAt = ii
+                If CStr(Mid(FN, ii, 1)) = "\" Or CStr(Mid(FN, ii, 1)) = IO.Path.DirectorySeparatorChar Then DirSepAt = ii
                 If CStr(Mid(FN, ii, 1)) = "." Then ExtSepAt = ii
             Next ii
             ' Text between the last backslash and the last dot: "C:\data\roads.shp" gives DirSepAt

@@ -140,4 +140,8 @@ Remove_VBErr:
         Extent = Nothing
         MULTIP = Nothing
     End Sub
+    Protected Overrides Sub Finalize()
+        Class_Terminate_Renamed()
+        MyBase.Finalize()
+    End Sub
 End Class

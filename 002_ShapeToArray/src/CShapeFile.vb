@@ -1091,7 +1091,7 @@ PropError:
 		Class_Initialize_Renamed()
 	End Sub
 	
-	Private Sub Class_Terminate_Renamed()
+	Friend Sub Class_Terminate_Renamed()
 		
 		On Error GoTo PropError
 		

@@ -110,7 +110,7 @@ Public Class SHPtoArrayNET
 
         ' loopCount is raised before the shape is read, and shapes are 1-based. With loopTotal =
         ' 3, values 0 to 2 here read shapes 1 to 3.
-        If loopCount >= loopTotal Then
+        If loopCount >= loopTotal And (OpenOnce = False Or partCounter >= partTotal) Then
             GetNextObject = Nothing
             GoTo GetNextObjectNoneLeft
         End If
@@ -271,6 +271,7 @@ GetNextObjectNoneLeft:
         pc1.microDescription = "Cleaning up..."
 
         File1 = Nothing
+        SFile1.Class_Terminate_Renamed()
         SFile1 = Nothing
         pc1.hideDialog()
         pc1 = Nothing
@@ -280,7 +281,9 @@ GetNextObjectNoneLeft:
 ' Any error ends reading with Nothing and releases the file.
 handleErrors:
 
+        If Not SFile1 Is Nothing Then SFile1.Class_Terminate_Renamed()
         SFile1 = Nothing
+        If Not pc1 Is Nothing Then pc1.hideDialog()
         GetNextObject = Nothing
 
     End Function
@@ -297,7 +300,7 @@ handleErrors:
     End Function
 
     ''' <summary>
-    ''' Loads one part (idxPart, 1-based) of shape idxShape into m_curPairX and m_curPairY at
+    ''' Loads one part (idxPart, 1-based) of shape idxShape (0-based) into m_curPairX and m_curPairY at
     ''' indexes 0 to numPairs - 1. It needs a file opened by OpenSHPFile, and it releases that file
     ''' on every exit, so each call needs a new open. Returns False for a shape past Count, an
     ''' unsupported type or an error.
@@ -330,7 +333,7 @@ handleErrors:
 
             Case CShapeFile.SHAPEFILETYPE.typePoint
 
-                pt = SFile1.Item(idxShape)
+                pt = SFile1.Item(idxShape + 1)
 
                 If Not pt Is Nothing Then
                     NewShape(" ", 1, shapeType.shpPoint, 1)
@@ -341,7 +344,7 @@ handleErrors:
 
                 Debug.Assert(False)
 
-                pts = SFile1.Item(idxShape)
+                pts = SFile1.Item(idxShape + 1)
                 NewShape(" ", pts.Count, shapeType.shpPoint, pts.Count)
                 pt = pts.Item(idxPart)
 
@@ -352,7 +355,7 @@ handleErrors:
 
             Case CShapeFile.SHAPEFILETYPE.typePolyLine
 
-                line = SFile1.Item(idxShape)
+                line = SFile1.Item(idxShape + 1)
 
                 If Not line Is Nothing Then
 
@@ -372,7 +375,7 @@ handleErrors:
 
             Case CShapeFile.SHAPEFILETYPE.typePolygon
 
-                poly = SFile1.Item(idxShape)
+                poly = SFile1.Item(idxShape + 1)
 
                 If Not poly Is Nothing Then
                     part = poly.Item(idxPart)
@@ -395,12 +398,14 @@ handleErrors:
 MoveToObjectNoneLeft:
 
         File1 = Nothing
+        SFile1.Class_Terminate_Renamed()
         SFile1 = Nothing
 
         Exit Function
 
 handleErrors:
 
+        If Not SFile1 Is Nothing Then SFile1.Class_Terminate_Renamed()
         SFile1 = Nothing
         MoveToObject = False
 
@@ -489,6 +494,7 @@ handleErrors:
         Exit Function
 
 L_Err:
+        If Not SFile1 Is Nothing Then SFile1.Class_Terminate_Renamed()
         SFile1 = Nothing
         OpenSHPFile = 0
 
@@ -496,7 +502,7 @@ L_Err:
 
     Public Property SHPType() As shapeType
         Get
-            SHPType = shapeType.shpLine
+            SHPType = m_curShapeType
         End Get
         Set(ByVal Value As shapeType)
             m_curShapeType = Value
@@ -600,24 +606,24 @@ Class IShape
     End Function
 
 
-    Public ReadOnly Property Left_Renamed() As Double
+    Public ReadOnly Property Left_Renamed() As Double Implements _IShape.Left_Renamed
         Get
             Left_Renamed = Nothing
         End Get
     End Property
-    Public ReadOnly Property Right_Renamed() As Double
+    Public ReadOnly Property Right_Renamed() As Double Implements _IShape.Right_Renamed
         Get
             Right_Renamed = Nothing
         End Get
     End Property
 
-    Public ReadOnly Property Top() As Double
+    Public ReadOnly Property Top() As Double Implements _IShape.Top
         Get
             Top = Nothing
         End Get
     End Property
 
-    Public ReadOnly Property Bottom() As Double
+    Public ReadOnly Property Bottom() As Double Implements _IShape.Bottom
         Get
             Bottom = Nothing
         End Get

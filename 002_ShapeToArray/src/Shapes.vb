@@ -160,7 +160,7 @@ Class CRect
     '
     '   Implements the following properties in the C_IShape Interface
     '
-    Private ReadOnly Property _IShape_Bottom() As Double
+    Private ReadOnly Property _IShape_Bottom() As Double Implements _IShape.Bottom
         Get
             _IShape_Bottom = POINT2.Y
         End Get
@@ -170,7 +170,7 @@ Class CRect
             _IShape_IsNull = NullShape
         End Get
     End Property
-    Private ReadOnly Property _IShape_Left_Renamed() As Double
+    Private ReadOnly Property _IShape_Left_Renamed() As Double Implements _IShape.Left_Renamed
         Get
             _IShape_Left_Renamed = POINT1.X
         End Get
@@ -180,12 +180,12 @@ Class CRect
             NullShape = Value
         End Set
     End Property
-    Private ReadOnly Property _IShape_Right_Renamed() As Double
+    Private ReadOnly Property _IShape_Right_Renamed() As Double Implements _IShape.Right_Renamed
         Get
             _IShape_Right_Renamed = POINT2.X
         End Get
     End Property
-    Private ReadOnly Property _IShape_Top() As Double
+    Private ReadOnly Property _IShape_Top() As Double Implements _IShape.Top
         Get
             _IShape_Top = POINT1.Y
         End Get
@@ -285,7 +285,7 @@ Class CPolyLine
     '
     ' Implements the following properties in the C_IShape Interface
     '
-    Private ReadOnly Property _IShape_Bottom() As Double
+    Private ReadOnly Property _IShape_Bottom() As Double Implements _IShape.Bottom
         Get
             _IShape_Bottom = Extent.Bottom
         End Get
@@ -295,7 +295,7 @@ Class CPolyLine
             _IShape_IsNull = NullShape
         End Get
     End Property
-    Private ReadOnly Property _IShape_Left_Renamed() As Double
+    Private ReadOnly Property _IShape_Left_Renamed() As Double Implements _IShape.Left_Renamed
         Get
             _IShape_Left_Renamed = Extent.Left_Renamed
         End Get
@@ -305,12 +305,12 @@ Class CPolyLine
             NullShape = Value
         End Set
     End Property
-    Private ReadOnly Property _IShape_Right_Renamed() As Double
+    Private ReadOnly Property _IShape_Right_Renamed() As Double Implements _IShape.Right_Renamed
         Get
             _IShape_Right_Renamed = Extent.Right_Renamed
         End Get
     End Property
-    Private ReadOnly Property _IShape_Top() As Double
+    Private ReadOnly Property _IShape_Top() As Double Implements _IShape.Top
         Get
             _IShape_Top = Extent.Top
         End Get
@@ -505,7 +505,7 @@ Class CPolygon
             Extent.Bottom = Value
         End Set
     End Property
-    Private ReadOnly Property _IShape_Bottom() As Double
+    Private ReadOnly Property _IShape_Bottom() As Double Implements _IShape.Bottom
         Get
             _IShape_Bottom = Extent.Bottom
         End Get
@@ -515,7 +515,7 @@ Class CPolygon
             _IShape_IsNull = NullShape
         End Get
     End Property
-    Private ReadOnly Property _IShape_Left_Renamed() As Double
+    Private ReadOnly Property _IShape_Left_Renamed() As Double Implements _IShape.Left_Renamed
         Get
             _IShape_Left_Renamed = Extent.Left_Renamed
         End Get
@@ -525,12 +525,12 @@ Class CPolygon
             NullShape = Value
         End Set
     End Property
-    Private ReadOnly Property _IShape_Right_Renamed() As Double
+    Private ReadOnly Property _IShape_Right_Renamed() As Double Implements _IShape.Right_Renamed
         Get
             _IShape_Right_Renamed = Extent.Right_Renamed
         End Get
     End Property
-    Private ReadOnly Property _IShape_Top() As Double
+    Private ReadOnly Property _IShape_Top() As Double Implements _IShape.Top
         Get
             _IShape_Top = Extent.Top
         End Get
@@ -748,7 +748,7 @@ Class CPoint
     '
     ' Implements the following properties in the C_IShape Interface
     '
-    Private ReadOnly Property _IShape_Bottom() As Double
+    Private ReadOnly Property _IShape_Bottom() As Double Implements _IShape.Bottom
         Get
             ' A point's extent collapses onto itself: Left and Right both return X, and Top and
             ' Bottom both return Y.
@@ -760,7 +760,7 @@ Class CPoint
             _IShape_IsNull = NullShape
         End Get
     End Property
-    Private ReadOnly Property _IShape_Left_Renamed() As Double
+    Private ReadOnly Property _IShape_Left_Renamed() As Double Implements _IShape.Left_Renamed
         Get
             _IShape_Left_Renamed = Xcoord
         End Get
@@ -770,12 +770,12 @@ Class CPoint
             NullShape = Value
         End Set
     End Property
-    Private ReadOnly Property _IShape_Right_Renamed() As Double
+    Private ReadOnly Property _IShape_Right_Renamed() As Double Implements _IShape.Right_Renamed
         Get
             _IShape_Right_Renamed = Xcoord
         End Get
     End Property
-    Private ReadOnly Property _IShape_Top() As Double
+    Private ReadOnly Property _IShape_Top() As Double Implements _IShape.Top
         Get
             _IShape_Top = Ycoord
         End Get
