@@ -38,17 +38,17 @@ namespace MitaTia.Tap7.Geo {
           // native libraries and plugins are loaded from this install.
           SetGdalEnvironment( _appSettings );
 
-          Gdal.AllRegister();
+          OSGeo.GDAL.Gdal.AllRegister();
           Ogr.RegisterAll();
           _isGdalInitialized = true;
 
           // log the gdal environment, for diagnostics
-          var gdalVersion = Gdal.VersionInfo( "--version" );
+          var gdalVersion = OSGeo.GDAL.Gdal.VersionInfo( "--version" );
           Osr.UseExceptions();
           LogManager.GetCurrentClassLogger().Info( gdalVersion );
 
           // Passing int.MaxValue sets the largest GDAL raster cache this call accepts.
-          Gdal.SetCacheMax( int.MaxValue );
+          OSGeo.GDAL.Gdal.SetCacheMax( int.MaxValue );
         }
       }
 
@@ -171,7 +171,7 @@ namespace MitaTia.Tap7.Geo {
       if( string.IsNullOrWhiteSpace( pathRaw ) ) {
         LogManager.GetCurrentClassLogger().Error( "Error retrieving PATH environment variable" );
       } else {
-        var path = pathRaw.Split( ';' );
+        var path = pathRaw.Split( Path.PathSeparator );
         var pathList = path.ToList();
 
         // find index associated with a different GDAL install, if any
@@ -207,7 +207,7 @@ namespace MitaTia.Tap7.Geo {
         foreach( var item in pathList ) {
           if( Directory.Exists( item ) ) {
             sb.Append( item );
-            sb.Append( ';' );
+            sb.Append( Path.PathSeparator );
           } else {
             LogManager.GetCurrentClassLogger().Warn( "PATH contains a directory that does not exist: |{0}|", item );
           }

@@ -110,7 +110,7 @@ namespace MitaTia.Tap7.Geo.GdalImplementation
             bool success = false;
             try
             {
-                var gdalDs = Gdal.Open( path, Access.GA_ReadOnly );
+                var gdalDs = OSGeo.GDAL.Gdal.Open( path, Access.GA_ReadOnly );
                 success = VerifyAssumptions( gdalDs );
                 success = CacheDatasetProperties( gdalDs, srsFactory );
                 // Only derived values are kept. Pixel reads later reopen the file by
@@ -261,7 +261,7 @@ namespace MitaTia.Tap7.Geo.GdalImplementation
             double[] geoToPix = new double[6];
             // Returns 0 when the transform cannot be inverted, for example with a zero pixel size.
             // The method then stops before any SRS work.
-            int ok = Gdal.InvGeoTransform( pixToGeo, geoToPix );
+            int ok = OSGeo.GDAL.Gdal.InvGeoTransform( pixToGeo, geoToPix );
             if (ok == 0)
             {
                 Logger.Error( "GdalDataset.CacheDatasetProperties - path = |{0}|, InvGeoTransform failed", DataSourceFilePath );
@@ -400,7 +400,7 @@ namespace MitaTia.Tap7.Geo.GdalImplementation
         {
             // TransformPoint takes an x, y, z array and transforms it in place; z stays 0.
             double[] geoPoint = new double[3];
-            Gdal.ApplyGeoTransform( this.TransformDatasetPixelToGeo, xpix, ypix, out geoPoint[0], out geoPoint[1] );
+            OSGeo.GDAL.Gdal.ApplyGeoTransform( this.TransformDatasetPixelToGeo, xpix, ypix, out geoPoint[0], out geoPoint[1] );
             XformDsGeoToWgs84.TransformPoint( geoPoint );
             var pt = new Wgs84Point( geoPoint[0], geoPoint[1] );
             return pt;

@@ -1,7 +1,6 @@
 using System;
 using NLog;
 using MitaTia.Tap7.Common;
-using MitaTia.Tap7.Common.Exceptions;
 using MitaTia.Tap7.Common.Units;
 using MitaTia.Tap7.Common.Utility;
 using MitaTia.Tap7.Common.Utility.Extensions;
@@ -120,9 +119,9 @@ namespace MitaTia.Tap7.Geo.GdalImplementation
                 if (y < 0.0) y = 0.0;
 
                 retval = interpolator.Interpolate(_raster, x, y);
-                // An AllNoData result is not scaled. It stays equal to NoData, so IsNoData still
+                // A NoData result is not scaled. It stays equal to NoData, so IsNoData still
                 // recognises it after the meter conversion.
-                if ((int)interpolator.Status != (int)RasterInterpolationStatus.AllNoData)
+                if ((int)interpolator.Status != (int)RasterInterpolationStatus.NoData)
                     retval *= ToMeters; // Lookup function specifies elevations in meters.
                 
                 pt.ElevationDescriptor.Elevation_m = retval;

@@ -12,7 +12,7 @@ namespace MitaTia.Tap7.Geo.GdalImplementation {
 		/// with another instance. iBand is GDAL's 1-based band index.
 		/// </summary>
 		public GdalThreadState(string datasetPath, int iBand) {
-			Dataset = Gdal.Open(datasetPath, Access.GA_ReadOnly);
+			Dataset = OSGeo.GDAL.Gdal.Open(datasetPath, Access.GA_ReadOnly);
 			Band = Dataset.GetRasterBand(iBand);
 		}
 

@@ -264,8 +264,8 @@ namespace MitaTia.Tap7.Geo.GdalImplementation {
 						var t = feature.GetFieldAsInteger("T7SF_TYPE");
 						// A missing description becomes an empty string, never null.
 						var d = feature.GetFieldAsString("T7SF_DESC") ?? string.Empty;
-						var type = SurfaceFeatureType.Unknown;
-						// A type code with no matching SurfaceFeatureType member stays Unknown.
+						var type = SurfaceFeatureType.KnifeEdgeObstruction;
+						// A type code with no matching SurfaceFeatureType member stays KnifeEdgeObstruction.
 						var et = Enum.ToObject(typeof(SurfaceFeatureType), t);
 						if (Enum.IsDefined(typeof(SurfaceFeatureType), et)) {
 							type = (SurfaceFeatureType) et;

@@ -5,9 +5,9 @@ namespace MitaTia.Tap7.Geo.Vector
     /// <summary>
     /// Maps OGR geometry kinds onto the application's geometry enum.
     /// </summary>
-    internal sealed class VectorGeometryTypeExtensions
+    internal static class VectorGeometryTypeExtensions
     {
-        public static VectorGeometryType ToTap7(wkbGeometryType gdalGeometryType)
+        public static VectorGeometryType ToTap7(this wkbGeometryType gdalGeometryType)
         {
             // Anything not listed below, such as 2.5D/Z variants, unknown or geometry collections,
             // maps to None rather than throwing, so callers must handle None.
