@@ -1,5 +1,5 @@
 Imports TwoDGeom
-Imports PointStream
+Imports Point3D = _3DTopography.PointStream.Point3D
 
 ''' <summary>
 ''' Accumulates the union of every xy rectangle and z range it is given. Points inside those

@@ -203,7 +203,7 @@ Public Class BoundaryFileControl
         Else
             m_lblFilename.Text = m_filename
         End If
-        m_lblFilename.BackColor = Windows.Forms.SystemColors.Control
+        m_lblFilename.BackColor = SystemColors.Control
         m_lblFilename.BorderStyle = Windows.Forms.BorderStyle.None
         m_lblFilename.ReadOnly = True
         ' Leaves 63 pixels on the right for the 42-wide preview and the 21-wide delete button.
@@ -332,7 +332,7 @@ Public Class BoundaryFileControl
 
     ' Function: public property minimumSize()
     ' Abstract: Tell the caller what the minimum size of our LineStyle example + our caption is.
-    Public ReadOnly Property minimumSize(ByVal g As Graphics, ByVal l As Legend) As System.Drawing.Size
+    Public ReadOnly Property minimumSize(ByVal g As Graphics, ByVal l As Legend) As System.Drawing.Size Implements LegendEntry.minimumSize
         Get
             Dim textSize As SizeF = g.MeasureString(Me.legendString, l.drawSettings.smallFont)
             ' Rounded up so the caption is not clipped: a 57.2 by 13.1 text needs 58 by 14.
@@ -350,7 +350,7 @@ Public Class BoundaryFileControl
 
     ' Function: public property sectionName
     ' Abstract: Tell the parent object what the section name is.
-    Public ReadOnly Property sectionName() As String
+    Public ReadOnly Property sectionName() As String Implements LegendEntry.sectionName
         Get
             Return "Boundary Files"
         End Get
@@ -451,13 +451,13 @@ Public Class BoundaryFileControl
 
     ' returns editControl, visible
     ' For our purposes, we always return true and the BoundaryList handles widget control.
-    Public ReadOnly Property editControl() As System.Windows.Forms.Control
+    Public ReadOnly Property editControl() As System.Windows.Forms.Control Implements LegendEntry.editControl
         Get
             Return m_legendEdit
         End Get
     End Property
 
-    Public ReadOnly Property visible() As Boolean
+    Public ReadOnly Property visible() As Boolean Implements LegendEntry.visible
         Get
             ' Always True; showing and hiding the row is left to BoundaryFileList.
             Return True

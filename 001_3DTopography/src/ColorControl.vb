@@ -339,7 +339,7 @@ Public Class ColorControl
     ''' Width is sample width, padding and text width rounded up; height is the larger of sample and
     ''' text. A 16 by 12 sample, padding 4 and text of 50.3 by 13.2 give 70 by 14.
     ''' </summary>
-    Public Overloads ReadOnly Property minimumSize(ByVal g As System.Drawing.Graphics, ByVal l As Legend) As System.Drawing.Size
+    Public Overloads ReadOnly Property minimumSize(ByVal g As System.Drawing.Graphics, ByVal l As Legend) As System.Drawing.Size Implements LegendEntry.minimumSize
         Get
 
             'calculate the minimum size of this item
@@ -358,7 +358,7 @@ Public Class ColorControl
         End Get
     End Property
 
-    Public ReadOnly Property sectionName() As String
+    Public ReadOnly Property sectionName() As String Implements LegendEntry.sectionName
         Get
             Return "Coloring"
         End Get
@@ -407,13 +407,13 @@ Public Class ColorControl
         End Set
     End Property
 
-    Public ReadOnly Property editControl() As System.Windows.Forms.Control
+    Public ReadOnly Property editControl() As System.Windows.Forms.Control Implements LegendEntry.editControl
         Get
             Return m_legendEdit
         End Get
     End Property
 
-    Public ReadOnly Property visible() As Boolean
+    Public ReadOnly Property visible() As Boolean Implements LegendEntry.visible
         Get
             Return True
         End Get

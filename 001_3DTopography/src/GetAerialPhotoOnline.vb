@@ -27,17 +27,17 @@ Public Class GetAerialPhotoOnline
 		Dim sizeX As Single = CType(Math.Min (region.width, region.height), Single)
 		Dim targetScale As Scale
 		If sizeX <= 0.25f Then
-		targetScale = Scale.Scale16m
+		targetScale = com.terraserver_usa.Scale.Scale16m
 		ElseIf sizeX <= 0.5f Then
-		targetScale = Scale.Scale32m
+		targetScale = com.terraserver_usa.Scale.Scale32m
 		ElseIf sizeX <= 1.0f Then
-		targetScale = Scale.Scale64m
+		targetScale = com.terraserver_usa.Scale.Scale64m
 		ElseIf sizeX <= 2.0f Then
-		targetScale = Scale.Scale128m
+		targetScale = com.terraserver_usa.Scale.Scale128m
 		ElseIf sizeX <= 4.0f Then
-		targetScale = Scale.Scale256m
+		targetScale = com.terraserver_usa.Scale.Scale256m
 		Else
-		targetScale = Scale.Scale512m
+		targetScale = com.terraserver_usa.Scale.Scale512m
 		End If
 		
 		' If no item has the target value, SelectedIndex is never set here.

@@ -1,4 +1,4 @@
-Imports PointStream
+Imports Point3D = _3DTopography.PointStream.Point3D
 
 ''' <summary>
 ''' One shared set of extents for every registered element, so all layers scale into the same

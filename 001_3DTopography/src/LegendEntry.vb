@@ -7,6 +7,10 @@ Public Interface LegendEntry
     Inherits IComparable
 
     Sub draw(ByVal region As Rectangle, ByVal g As Graphics, ByVal l As Legend)
+    ReadOnly Property minimumSize(ByVal g As Graphics, ByVal l As Legend) As Size
+    ReadOnly Property sectionName() As String
+    ReadOnly Property editControl() As System.Windows.Forms.Control
+    ReadOnly Property visible() As Boolean
 
 End Interface
 

@@ -47,14 +47,14 @@ Partial Public Class MainWindow2
             g.DrawString(caption, l.drawSettings.smallFont, New System.Drawing.SolidBrush(System.Drawing.Color.Black), region.X, region.Y)
         End Sub
 
-        Public ReadOnly Property minimumSize(ByVal g As System.Drawing.Graphics, ByVal l As Legend) As System.Drawing.Size
+        Public ReadOnly Property minimumSize(ByVal g As System.Drawing.Graphics, ByVal l As Legend) As System.Drawing.Size Implements LegendEntry.minimumSize
             Get
                 Dim result As System.Drawing.SizeF = g.MeasureString(caption, l.drawSettings.smallFont)
                 Return New System.Drawing.Size(result.Width, result.Height)
             End Get
         End Property
 
-        Public ReadOnly Property sectionName() As String
+        Public ReadOnly Property sectionName() As String Implements LegendEntry.sectionName
             Get
                 Return SECTION_IMAGE
             End Get
@@ -64,13 +64,13 @@ Partial Public Class MainWindow2
             Return 0
         End Function
 
-        Public ReadOnly Property editControl() As System.Windows.Forms.Control
+        Public ReadOnly Property editControl() As System.Windows.Forms.Control Implements LegendEntry.editControl
             Get
                 Return m_edit
             End Get
         End Property
 
-        Public ReadOnly Property visible() As Boolean
+        Public ReadOnly Property visible() As Boolean Implements LegendEntry.visible
             Get
                 Return m_visible
             End Get
@@ -81,7 +81,7 @@ Partial Public Class MainWindow2
             m_autoUpdateCaption = False
             m_form.triggerRedraw()
         End Sub
-        Public ReadOnly Property caption() As String
+        Public ReadOnly Property caption() As String Implements ModifyVisibleLegendEntry.caption
             Get
                 If m_autoUpdateCaption Then Return m_name
                 Return m_caption
@@ -184,14 +184,14 @@ Partial Public Class MainWindow2
             g.DrawString(caption, l.drawSettings.smallFont, New System.Drawing.SolidBrush(System.Drawing.Color.Black), region.X, region.Y)
         End Sub
 
-        Public ReadOnly Property minimumSize(ByVal g As System.Drawing.Graphics, ByVal l As Legend) As System.Drawing.Size
+        Public ReadOnly Property minimumSize(ByVal g As System.Drawing.Graphics, ByVal l As Legend) As System.Drawing.Size Implements LegendEntry.minimumSize
             Get
                 Dim result As System.Drawing.SizeF = g.MeasureString(caption, l.drawSettings.smallFont)
                 Return New System.Drawing.Size(result.Width, result.Height)
             End Get
         End Property
 
-        Public ReadOnly Property sectionName() As String
+        Public ReadOnly Property sectionName() As String Implements LegendEntry.sectionName
             Get
                 Return "Coloring Data"
             End Get
@@ -203,13 +203,13 @@ Partial Public Class MainWindow2
         End Function
 
 
-        Public ReadOnly Property editControl() As System.Windows.Forms.Control
+        Public ReadOnly Property editControl() As System.Windows.Forms.Control Implements LegendEntry.editControl
             Get
                 Return m_edit
             End Get
         End Property
 
-        Public ReadOnly Property visible() As Boolean
+        Public ReadOnly Property visible() As Boolean Implements LegendEntry.visible
             Get
                 Return m_visible
             End Get
@@ -221,7 +221,7 @@ Partial Public Class MainWindow2
             m_autoUpdateCaption = False
             m_form.triggerRedraw()
         End Sub
-        Public ReadOnly Property caption() As String
+        Public ReadOnly Property caption() As String Implements ModifyVisibleLegendEntry.caption
             Get
                 If m_autoUpdateCaption Then Return m_name
                 Return m_caption
@@ -304,7 +304,7 @@ Partial Public Class MainWindow2
             g.DrawString(m_value, s.smallFont, New System.Drawing.SolidBrush(System.Drawing.Color.Black), region.X + findWidestTitle(g, l), region.Y)
         End Sub
 
-        Public ReadOnly Property minimumSize(ByVal g As System.Drawing.Graphics, ByVal l As Legend) As System.Drawing.Size
+        Public ReadOnly Property minimumSize(ByVal g As System.Drawing.Graphics, ByVal l As Legend) As System.Drawing.Size Implements LegendEntry.minimumSize
             Get
                 Dim s As Legend.DrawingSettings, titleSize, valueSize As System.Drawing.SizeF
                 s = l.drawSettings
@@ -314,7 +314,7 @@ Partial Public Class MainWindow2
             End Get
         End Property
 
-        Public ReadOnly Property sectionName() As String
+        Public ReadOnly Property sectionName() As String Implements LegendEntry.sectionName
             Get
                 Return "Grid Data"
             End Get
@@ -332,19 +332,19 @@ Partial Public Class MainWindow2
             End Get
         End Property
 
-        Public ReadOnly Property editControl() As System.Windows.Forms.Control
+        Public ReadOnly Property editControl() As System.Windows.Forms.Control Implements LegendEntry.editControl
             Get
                 Return m_editControl
             End Get
         End Property
 
-        Public ReadOnly Property visible() As Boolean
+        Public ReadOnly Property visible() As Boolean Implements LegendEntry.visible
             Get
                 Return CType(m_visArray(m_index), Boolean)
             End Get
         End Property
 
-        Public ReadOnly Property caption() As String
+        Public ReadOnly Property caption() As String Implements ModifyVisibleLegendEntry.caption
             Get
                 Return m_title & m_value
             End Get
@@ -807,9 +807,8 @@ Partial Public Class MainWindow2
 
 #Region "Saving & Loading"
     'Serialization
-    Private Property m_fileSaveNameLbl As System.Windows.Forms.TextBox 'Save file path label
 
-    Private Sub saveDocument(ByVal filename As String, ByVal formatter As System.Runtime.Serialization.IFormatter) Handles m_fileSaveCmd.Click
+    Private Sub saveDocument(ByVal filename As String, ByVal formatter As System.Runtime.Serialization.IFormatter)
         Const ERROR_SAVE_FILE As String = "An error prevented the file from being saved."
         Dim dataStream As System.IO.Stream
         Dim cursor As System.Windows.Forms.Cursor
@@ -834,7 +833,7 @@ Partial Public Class MainWindow2
         End Try
     End Sub
 
-    Private Sub openDocument(ByVal filename As String, ByVal formatter As System.Runtime.Serialization.IFormatter) Handles m_fileLoadCmd.Click
+    Private Sub openDocument(ByVal filename As String, ByVal formatter As System.Runtime.Serialization.IFormatter)
         Const ERROR_LOAD_FILE As String = "The file could not be loaded.  It may be corrupted or of an invalid format."
         Dim dataStream As System.IO.Stream
         Dim snapshot As Snapshot, cursor As System.Windows.Forms.Cursor

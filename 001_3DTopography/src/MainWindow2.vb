@@ -50,7 +50,6 @@ Partial Public Class MainWindow2
 
 #Region " Designer Variables "
 
-    Friend WithEvents m_lightNE As System.Windows.Forms.RadioButton
     ''' <summary>
     ''' Created in the constructor rather than by the designer, so it stays Nothing until after
     ''' InitializeComponent.

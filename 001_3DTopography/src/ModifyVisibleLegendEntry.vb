@@ -5,5 +5,6 @@ Public Interface ModifyVisibleLegendEntry
     Inherits LegendEntry
 
     Sub setVisible(ByVal newValue As Boolean)
+    ReadOnly Property caption() As String
 
 End Interface

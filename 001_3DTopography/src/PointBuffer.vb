@@ -95,6 +95,27 @@ Public Class PointBuffer : Inherits SegmentedVertexBuffer : Implements Dimension
         m_texture = New GeoTexture.GeoTexture(m_xMin, m_yMax, m_xMax, m_yMin, renderer.maximumTextureSize, renderer.device, New GeoTexture.TextureLoader.IntermediateLoader(IO.Path.Combine(Compatibility.VB6.Support.GetPath, "texture.bmp")))
         GlobalDimensioner.addElement(Me)
     End Sub
+    ''' <summary>
+    ''' Fills the buffer with two triangles (six vertices) for each grid cell, each vertex scaled,
+    ''' lit from its north and west neighbours, coloured by the colorer and placed on the texture,
+    ''' then uploads it.
+    ''' </summary>
+    Public Sub build()
+        numVerticies = 6 * (m_numRows - 1) * (m_numCols - 1)
+        Dim index As Integer = 0
+        For row As Integer = 0 To m_numRows - 2
+            For col As Integer = 0 To m_numCols - 2
+                For Each corner As Point In New Point() {New Point(col, row), New Point(col + 1, row), New Point(col, row + 1), _
+                                                         New Point(col + 1, row), New Point(col + 1, row + 1), New Point(col, row + 1)}
+                    Dim p As PointStream.Point3D = point(corner.Y, corner.X)
+                    Me(index) = New PointVertex(p, point(Math.Min(corner.Y + 1, m_numRows - 1), corner.X), point(corner.Y, Math.Max(corner.X - 1, 0)), _
+                                                m_colorer.getColor(Me, p), New PointF((p.x - m_xMin) / (m_xMax - m_xMin), (m_yMax - p.y) / (m_yMax - m_yMin)))
+                    index += 1
+                Next
+            Next
+        Next
+        makeReady()
+    End Sub
     Public ReadOnly Property geoTexture() As GeoTexture.GeoTexture
         Get
             Return m_texture
@@ -168,7 +189,7 @@ Public Class PointBuffer : Inherits SegmentedVertexBuffer : Implements Dimension
             Return m_numCols
         End Get
     End Property
-    Public ReadOnly Property rowY(ByVal row As Integer) As Single
+    Public ReadOnly Property rowY(ByVal row As Integer) As Single Implements PointField.rowY
         Get
             ' Bounds follow the row count rather than the array length, so the spare slot from the
             ' ReDim is never exposed.

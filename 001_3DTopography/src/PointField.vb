@@ -6,6 +6,7 @@ Public Interface PointField
     ReadOnly Property numRows() As Integer
     ReadOnly Property numColumns() As Integer
 
+    Default ReadOnly Property rowY(ByVal row As Integer) As Single
     ReadOnly Property colX(ByVal col As Integer) As Single
     ReadOnly Property point(ByVal row As Integer, ByVal col As Integer) As PointStream.Point3D
 

@@ -12,6 +12,12 @@ Public MustInherit Class RandomPointStream : Implements OrthogonalPointStream
     Private m_colWidth As Single, m_rowHeight As Single
 
     Public MustOverride Function nextPoint() As PointStream.Point3D Implements PointStream.nextPoint
+    ''' <summary>
+    ''' The grid shown when no file is loaded: 20 x 20 points over 0..100 in x and y, heights 0 to 100.
+    ''' </summary>
+    Sub New()
+        Me.New(Rectangle.fromLTRB(0, 100, 100, 0), 0, 100, 20, 20)
+    End Sub
     Sub New(ByVal extent As Rectangle, ByVal zMin As Single, ByVal zMax As Single, ByVal numRows As Integer, ByVal numCols As Integer)
         ' Equal zMin and zMax is allowed and gives flat heights.
         If zMax < zMin Or numRows <= 0 Or numCols <= 0 Then Throw New ArgumentOutOfRangeException()

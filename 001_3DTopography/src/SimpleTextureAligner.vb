@@ -288,7 +288,7 @@ Partial Public Class SimpleTextureAligner
     ''' <summary>
     ''' We allow visitors to see what bitmap we currently have.
     ''' </summary>
-    Public ReadOnly Property bitmap() As System.Drawing.Bitmap
+    Public ReadOnly Property bitmap() As System.Drawing.Bitmap Implements TextureAligner.bitmap
         Get
             Return m_data
         End Get

@@ -81,7 +81,7 @@ Public Class StupidTextureAligner
     ''' </summary>
     ''' <value>This read-only property returns the current bitmap image.</value>
     ''' <returns>The current bitmap image.</returns>
-    Public ReadOnly Property bitmap() As System.Drawing.Bitmap
+    Public ReadOnly Property bitmap() As System.Drawing.Bitmap Implements TextureAligner.bitmap
         Get
             Return m_data
         End Get

@@ -15,6 +15,8 @@ Public Interface TextureAligner
     End Enum
 
     Function configure(ByVal owner As Form) As ConfigureResults
+    Property calibrationData() As Object
+    ReadOnly Property bitmap() As Bitmap
     Function setBitmap(ByVal filename As String, ByVal device As Microsoft.DirectX.Direct3D.Device) As ConfigureResults
     Function setBitmap(ByVal bitmap As Bitmap, ByVal device As Microsoft.DirectX.Direct3D.Device) As ConfigureResults
 
