@@ -26,7 +26,8 @@ namespace MitaTia.Tap7.Geo
             var iy = (int) Math.Round(py, MidpointRounding.AwayFromZero);
 
             // A no-data cell, or a failed read, leaves Status and InterpolatedValue unchanged from
-            // the last call or reset, so callers should call ResetState between points.
+            // the last call or reset, so callers should call ResetState between points; while Status
+            // is NoData the source's no-data value is returned, which the source's IsNoData knows.
             var value = pointSource.NoDataValue;
             if(pointSource.PointValue(ix, iy, 0, 0, ref value ) &&
                 Math.Abs(pointSource.NoDataValue - value ) > 1E-8 )
@@ -35,7 +36,7 @@ namespace MitaTia.Tap7.Geo
                 InterpolatedValue = value;
             }
 
-            return InterpolatedValue;
+            return Status == RasterInterpolationStatus.NoData ? pointSource.NoDataValue : InterpolatedValue;
         }
 
         #endregion

@@ -26,7 +26,7 @@ namespace MitaTia.Tap7.Geo
             var iy = (int)Math.Floor(py);
 
             // As with closest point, a failed or no-data read keeps the previous Status and value;
-            // reset first to detect missing data.
+            // reset first to detect missing data, which then returns the source's no-data value.
             var value = pointSource.NoDataValue;
             if (pointSource.PointValue(ix, iy, 0, 0, ref value)  && Math.Abs(pointSource.NoDataValue - value) > 1E-8 )
             {
@@ -34,7 +34,7 @@ namespace MitaTia.Tap7.Geo
                 InterpolatedValue = value;
             }
 
-            return InterpolatedValue;
+            return Status == RasterInterpolationStatus.NoData ? pointSource.NoDataValue : InterpolatedValue;
         }
 
         #endregion
