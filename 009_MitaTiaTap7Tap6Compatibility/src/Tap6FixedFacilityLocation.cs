@@ -1,5 +1,5 @@
 using System;
-using MitaTia.Tap7.Common.Ranges;
+using static MitaTia.Tap7.Common.Ranges;
 using MitaTia.Tap7.Common.Utility;
 using MitaTia.Tap7.Common.Utility.Extensions;
 using MitaTia.Tap7.Geo;

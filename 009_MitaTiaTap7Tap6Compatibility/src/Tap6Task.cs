@@ -12,6 +12,7 @@ using MitaTia.Tap7.Infrastructure.Transmitter;
 using MitaTia.Tap7.Common;
 using MitaTia.Tap7.Common.IO;
 using MitaTia.Tap7.Common.Utility;
+using Units = MitaTia.Tap7.Common.Units;
 using MitaTia.Tap7.Common.Utility.Extensions;
 using MitaTia.Tap7.PropagationModel.Itm;
 using NLog;
@@ -428,7 +429,7 @@ namespace MitaTia.Tap7.Tap6Compatibility
                     // The radial parameters are built with this object while it is still loading;
                     // only the task id and the properties read before it are set at this point.
                     RadialStudyParameters = new Tap6RadialStudyParameters(this, ini);
-                    TaskType = RadialStudyParameters.IsTargetStudy ? Tap6TaskType.Threshold : Tap6TaskType.RadialStudy;
+                    TaskType = RadialStudyParameters.IsTargetStudy ? Tap6TaskType.TargetThreshold : Tap6TaskType.RadialThreshold;
                     break;
                 case "THRESHOLD (TILE)":
                     TaskType = Tap6TaskType.TileThreshold;

@@ -137,7 +137,7 @@ namespace MitaTia.Tap7.Tap6Compatibility.SurfaceFeatures
 
             // Tap7 Surface feature fields
             char tp6tp = surfFeat.OBS_TYPE == null ? 'K' : surfFeat.OBS_TYPE[0];
-            SurfaceFeatureType tap7feattype = SurfaceFeatureType.Terrain;
+            SurfaceFeatureType tap7feattype = SurfaceFeatureType.KnifeEdgeObstruction;
             switch (tp6tp)
             {
                 case 'C':
