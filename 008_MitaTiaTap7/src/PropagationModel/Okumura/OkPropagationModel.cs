@@ -10,7 +10,7 @@ namespace MitaTia.Tap7.PropagationModel.Okumura
 {
     /// <summary>
     /// Okumura model: the basic median field of Figure 41 plus the corrections the parameters
-    /// switch on. Its result is a field strength in dBuV, not a loss.
+    /// switch on. Its result is the loss below the free-space field in dB.
     /// </summary>
     public class OkPropagationModel : IPropagationModel
     {

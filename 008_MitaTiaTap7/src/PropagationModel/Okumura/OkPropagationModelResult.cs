@@ -4,11 +4,12 @@ using System.Text;
 namespace MitaTia.Tap7.PropagationModel.Okumura
 {
     /// <summary>
-    /// Okumura result: Value is the field strength in dBuV, so IsValueLoss_dB is false.
+    /// Okumura result: Value is the loss in dB below the free-space field (free-space field less
+    /// the Okumura field), as the other models give it.
     /// </summary>
     internal class OkPropagationModelResult : IPropagationModelResult
     {
-        private const string CsvHeader = "Field (dBuV),Error Number,Is Error,Error Message";
+        private const string CsvHeader = "Loss (dB),Error Number,Is Error,Error Message";
 
         public OkPropagationModelResult()
         {
@@ -17,7 +18,7 @@ namespace MitaTia.Tap7.PropagationModel.Okumura
 
         public double Value { get; internal set; }
 
-        public bool IsValueLoss_dB { get { return false; } }
+        public bool IsValueLoss_dB { get { return true; } }
 
         public bool IsError { get; internal set; }
 
@@ -39,7 +40,7 @@ namespace MitaTia.Tap7.PropagationModel.Okumura
 
         public override string ToString()
         {
-            return string.Format(CultureInfo.InvariantCulture, "OkPropagationModelResult: field={0} dBuV, error num={1}, is error={2}, error msg={3}", Value, ErrorNum, IsError, ErrorMessage);
+            return string.Format(CultureInfo.InvariantCulture, "OkPropagationModelResult: loss={0} dB, error num={1}, is error={2}, error msg={3}", Value, ErrorNum, IsError, ErrorMessage);
         }
     }
 }
