@@ -97,6 +97,11 @@ namespace MitaTia.Tap7.Core.Tests.Unit
             Assert.Equal(4.0, box.Width_deg, 9);
             Assert.Equal(5.0, box.Height_deg, 9);
             Assert.Equal("POLYGON(( 10 20, 10 15, 14 15, 14 20, 10 20 ))", box.ToWellKnownTextPolygon());
+
+            // a corner with no elevation yet (the double.MinValue marker) is copied as it is
+            var bare = new Wgs84Point(1, 2);
+            bare.ElevationDescriptor.Elevation_m = double.MinValue;
+            Assert.Equal(double.MinValue, new GeoBoundingBox(bare).TopLeft.Elevation_m);
         }
 
         [Fact]

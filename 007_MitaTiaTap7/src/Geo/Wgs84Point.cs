@@ -119,7 +119,9 @@ namespace MitaTia.Tap7.Geo
 			{
 				X_deg = wgs.X_deg;
 				Y_deg = wgs.Y_deg;
-				Z_m = wgs.Z_m;
+				// A point with no elevation yet keeps the copied descriptor's double.MinValue marker.
+				if( Math.Abs( wgs.Z_m - double.MinValue ) >= _TARGET_ACCURACY )
+					Z_m = wgs.Z_m;
 			}
 		}
 
