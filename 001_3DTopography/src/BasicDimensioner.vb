@@ -83,7 +83,7 @@ Public Class BasicDimensioner
         Dim sx As Single = (point.x - m_xySquare.left) / m_xySquare.width
         ' Bottom is the low y, so y runs upward from the square's lower edge.
         Dim sy As Single = (point.y - m_xySquare.bottom) / m_xySquare.height
-        Dim sz As Single = (point.z - m_zLow) / (m_zHigh - m_zLow)
+        Dim sz As Single = If(m_zHigh = m_zLow, 0, (point.z - m_zLow) / (m_zHigh - m_zLow))
 
         'center
         sx -= 0.5F

@@ -33,3 +33,20 @@ Public Class StartTests
     End Sub
 
 End Class
+
+''' <summary>The scaling that every vertex of the display goes through.</summary>
+Public Class DimensionerTests
+
+    <Fact>
+    Public Sub AFlatGridScalesToHeightZeroAndIsCentred()
+        ' The start-up grid is flat (every height 1), so its z range is empty.
+        Dim d As New _3DTopography.BasicDimensioner
+        d.addDimensions(TwoDGeom.Rectangle.fromLTRB(0, 100, 100, 0))
+        d.addZDimensions(1, 1)
+        Dim p As _3DTopography.PointStream.Point3D = d.scalePoint(New _3DTopography.PointStream.Point3D(100, 0, 1))
+        Assert.Equal(0.0F, p.z)
+        Assert.Equal(0.5F, p.x)
+        Assert.Equal(-0.5F, p.y)
+    End Sub
+
+End Class
