@@ -51,7 +51,7 @@ namespace MitaTia.Tap7.Tap6Compatibility
             string oldPath = Environment.GetEnvironmentVariable("PATH");
             if (String.IsNullOrWhiteSpace(oldPath)) throw new Tap7Exception("Error retrieving PATH environment variable");
 
-            string[] paths = oldPath.Split (new[]{';'});
+            string[] paths = oldPath.Split (new[]{Path.PathSeparator});
             var pathList = paths.ToList();
             Predicate<string> matchGdalDll = strPath =>
             {
@@ -94,7 +94,7 @@ namespace MitaTia.Tap7.Tap6Compatibility
                 if (Directory.Exists(strPath))
                 {
                     sb.Append(strPath);
-                    sb.Append(';');
+                    sb.Append(Path.PathSeparator);
                 }
                 else
                 {

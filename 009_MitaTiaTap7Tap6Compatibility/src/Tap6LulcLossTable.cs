@@ -17,8 +17,8 @@ namespace MitaTia.Tap7.Tap6Compatibility
     public class Tap6LulcLossTable : ILulcLossTable
     {
         /// <summary>
-        /// These three tables stay null when no template file is found, so the Lookup methods then
-        /// throw a NullReferenceException.
+        /// When no template file is found, the three tables are built empty, so every lookup gives
+        /// 0 dB, as for a code the template does not list.
         /// </summary>
         private readonly LulcLossTable _lulcLossTable;
         private readonly LulcLossTable _okArea;
@@ -29,13 +29,7 @@ namespace MitaTia.Tap7.Tap6Compatibility
             swDefaults.ThrowIfNull();
             templateName.ThrowIfNull();
 
-            // initial check for the lulc loss template file
-            string filename = Tap6Environment.GetLulcLossTemplateFilename();
-            // Without the template file the constructor returns early and leaves every table
-            // unset.
-            if (string.IsNullOrWhiteSpace(filename))
-                return;
-
+            // ReadLossTable leaves the dictionaries empty when there is no template file.
             Dictionary<byte, double> lulcDict = new Dictionary<byte, double>();
             Dictionary<byte, double> areaDict = new Dictionary<byte, double>();
             Dictionary<byte, double> streetDict = new Dictionary<byte, double>();

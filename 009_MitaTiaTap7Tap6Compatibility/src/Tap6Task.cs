@@ -314,9 +314,8 @@ namespace MitaTia.Tap7.Tap6Compatibility
                 readLandUse(ini);
                 readObstructions(ini);
                 readElevationData(ini);
-                // Runs last so TaskId is already set for its log messages; it also resets
-                // ContourFraction, overwriting the value readRxFacilitySection took from the first
-                // level.
+                // Runs last so TaskId is already set for its log messages; a valid percent here
+                // replaces the fraction readRxFacilitySection took from the first level.
                 ReadQuickSection(ini);
             }
             catch (Tap6TaskFileFormatException e)
@@ -346,9 +345,9 @@ namespace MitaTia.Tap7.Tap6Compatibility
 
             IDictionary<string, string> quickSections = ini.Section("Quick Coverage");
 
-            // Double.MinValue is negative, marking the fraction as unknown; percents outside (0,
-            // 100] or unparsable text leave it there.
-            ContourFraction = Double.MinValue;  // default = unknown or unused
+            // Double.MinValue is negative, marking the fraction as unknown where no RX Facility
+            // level gave one; percents outside (0, 100] or unparsable text leave it there.
+            if (!(ContourFraction > 0)) ContourFraction = Double.MinValue;  // default = unknown or unused
             string percent;
             if (quickSections.TryGetValue("percent", out percent))
             {

@@ -50,19 +50,19 @@ namespace MitaTia.Tap7.Tap6Compatibility
             System.Collections.Generic.IDictionary<string, string> dict = f.Section("Elevation Data");
             // -999 is the value used if the text does not convert, and it falls outside the
             // latitude and longitude ranges checked below.
-            double north = TextConverter.Convert(dict["elt_nlat"], -999, "Tap6TileStudyParameters.Read");
-            double south = TextConverter.Convert(dict["elt_slat"], -999, "Tap6TileStudyParameters.Read");
-            double west = TextConverter.Convert(dict["elt_wlon"], -999, "Tap6TileStudyParameters.Read");
-            double east = TextConverter.Convert(dict["elt_elon"], -999, "Tap6TileStudyParameters.Read");
+            double north = TextConverter.Convert(dict["elt_nlat"], -999.0, "Tap6TileStudyParameters.Read");
+            double south = TextConverter.Convert(dict["elt_slat"], -999.0, "Tap6TileStudyParameters.Read");
+            double west = TextConverter.Convert(dict["elt_wlon"], -999.0, "Tap6TileStudyParameters.Read");
+            double east = TextConverter.Convert(dict["elt_elon"], -999.0, "Tap6TileStudyParameters.Read");
 
-            double posts = TextConverter.Convert(dict["elt_nss"], -999, "Tap6TileStudyParameters.Read");
+            double posts = TextConverter.Convert(dict["elt_nss"], -999.0, "Tap6TileStudyParameters.Read");
             string psuns = dict["elt_nssun"];
             // Spacings are stored in the study's own unit, so the value is scaled to meters before
             // rounding; 100 with a feet unit gives 30.48.
             posts *= Length.GetToMetersConversion(psuns);
             posts = Math.Round(posts, Tap6Task.SignificantDigits);
 
-            double postw = TextConverter.Convert(dict["elt_ews"], -999, "Tap6TileStudyParameters.Read");
+            double postw = TextConverter.Convert(dict["elt_ews"], -999.0, "Tap6TileStudyParameters.Read");
             psuns = dict["elt_ewsun"];
             postw *= Length.GetToMetersConversion(psuns);
             postw = Math.Round(postw, Tap6Task.SignificantDigits);
@@ -89,7 +89,7 @@ namespace MitaTia.Tap7.Tap6Compatibility
 
             // The elevation step is not range checked, so a bad value can come through as -999 or
             // less than zero.
-            double step = TextConverter.Convert(dict["elt_els"], -999, "Tap6TileStudyParameters.Read");
+            double step = TextConverter.Convert(dict["elt_els"], -999.0, "Tap6TileStudyParameters.Read");
             psuns = dict["elt_elsun"];
             step *= Length.GetToMetersConversion(psuns);
             step = Math.Round(step, Tap6Task.SignificantDigits);
