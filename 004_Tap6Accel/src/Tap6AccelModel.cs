@@ -110,8 +110,8 @@ namespace Tap6Accel
             {
                 switch (_tap6Task.TaskType)
                 {
-                    case Tap6TaskType.Radial:
-                    case Tap6TaskType.ElevationList:
+                    case Tap6TaskType.RadialThreshold:
+                    case Tap6TaskType.TargetThreshold:
                     case Tap6TaskType.Contour:
                         {
                             this.RadialParams = _tap6Task.RadialStudyParameters;
@@ -120,7 +120,7 @@ namespace Tap6Accel
                             this.StudyExtent = TopoExtent;
                             break;
                         }
-                    case Tap6TaskType.Tile:
+                    case Tap6TaskType.TileThreshold:
                         {
                             this.TileParams = _tap6Task.GetTileDefinition();
                             // The topo extent also covers the facility, which may lie outside the
@@ -165,7 +165,7 @@ namespace Tap6Accel
             IList<string> topoFileList = Tap6ElevationIndex.GetElevationFileList(this.TopoExtent, _gm.ElevationSourceFactory);
 
             // A study cannot run without terrain, so an empty list fails the whole task.
-            if (topoFileList.Count <= 0)
+            if (topoFileList == null || topoFileList.Count <= 0)
             {
                 throw new Tap7Exception("No elevation sources were found");
             }

@@ -16,10 +16,7 @@ using Ookii.CommandLine;
 using MitaTia.Tap7.Common.IO;
 using MitaTia.Tap7.Common.Logging;
 using MitaTia.Tap7.Common.Utility;
-using MitaTia.Tap7.Domain.TaskRunner;
 using MitaTia.Tap7.Geo;
-using MitaTia.Tap7.Geo.Raster;
-using MitaTia.Tap7.Geo.UnitsOfMeasure;
 using MitaTia.Tap7.Study;
 using MitaTia.Tap7.Study.Contour;
 using MitaTia.Tap7.Tap6Compatibility;
@@ -197,6 +194,7 @@ namespace Tap6Accel
             try
             {
                 Initialize();
+                if (!_initialized) return;
                 if (_cmdLine.JustMapper)
                 {
                     foreach (int id in _taskBatch.TaskIdList)
@@ -528,17 +526,17 @@ namespace Tap6Accel
                 _dispatcher.BeginInvoke(new EventHandler((s,e) => IncrementTaskProgress()));
             }
 
-            // Radial and RadialContour share the radial worker; OnStudyComplete depends on this
+            // Radial and Contour tasks share the radial worker; OnStudyComplete depends on this
             // when it casts the worker for either type.
-            if (_model.Task.TaskType == Tap6TaskType.Radial || _model.Task.TaskType == Tap6TaskType.RadialContour)
+            if (_model.Task.TaskType == Tap6TaskType.RadialThreshold || _model.Task.TaskType == Tap6TaskType.Contour)
             {
                 _studyWorker = new RadialStudyBackgroundWorker(_model, ReportProgress, OnStudyComplete, this);
             }
-            else if (_model.Task.TaskType == Tap6TaskType.Tile)
+            else if (_model.Task.TaskType == Tap6TaskType.TileThreshold)
             {
                 _studyWorker = new TileStudyBackgroundWorker(_model, ReportProgress, OnStudyComplete, this);
             }
-            else if (_model.Task.TaskType == Tap6TaskType.Targeted)
+            else if (_model.Task.TaskType == Tap6TaskType.TargetThreshold)
             {
                 _studyWorker = new TargetStudyBackgroundWorker(_model, ReportProgress, OnStudyComplete, this);
             }
@@ -546,6 +544,9 @@ namespace Tap6Accel
             {
                 okToLoop = false;
                 SetMessage("Unsupported study type", true);
+                _taskBatch.PushTap6Task(_model.TaskId);
+                IncrementTaskProgress();
+                CmdRunStudy.Execute();
             }
 
             if (okToLoop)
@@ -642,10 +643,16 @@ namespace Tap6Accel
         /// </summary>
         private void OnStudyComplete()
         {
-            // A failed study writes no results, updates no INI file and does not advance the
-            // batch, so the remaining tasks and the map generation are not started from here.
+            // A failed study writes no results and updates no INI file; the batch goes on with the
+            // next task, or with the maps and the TAP 6.1 run when none is left.
             if (!_studyWorker.Success)
+            {
+                _studyWorker = null;
+                CmdCancelStudy.RaiseCanExecuteChanged();
+                IncrementTaskProgress();
+                CmdRunStudy.Execute();
                 return;
+            }
 
             // A cancelled study that still reports Success falls through and writes its partial
             // results like a finished one.
@@ -663,7 +670,7 @@ namespace Tap6Accel
             SetMessage(msg,false);
 
             IEnumerable<IStudyPathResult> results = null;
-            if (Task.TaskType == Tap6TaskType.Radial)
+            if (Task.TaskType == Tap6TaskType.RadialThreshold)
             {
                 var radialStudy = study as RadialStudyBackgroundWorker;
                 if (radialStudy == null) throw new InvalidOperationException("Study type is radial but background worker is NOT");
@@ -673,7 +680,7 @@ namespace Tap6Accel
                 CreateTap6ResultsDatabase(results);
                 SummarizeTimers(results,SetMessage);
             }
-            else if (Task.TaskType == Tap6TaskType.Targeted)
+            else if (Task.TaskType == Tap6TaskType.TargetThreshold)
             {
                 var targetStudy = study as TargetStudyBackgroundWorker;
                 if (targetStudy == null) throw new InvalidOperationException("Study type is target but background worker is NOT");
@@ -683,7 +690,7 @@ namespace Tap6Accel
                 CreateTap6ResultsDatabase(results);
                 SummarizeTimers(results,SetMessage);
             }
-            else if (Task.TaskType == Tap6TaskType.Tile)
+            else if (Task.TaskType == Tap6TaskType.TileThreshold)
             {
                 var tileStudy = study as TileStudyBackgroundWorker;
                 if (tileStudy == null) throw new InvalidOperationException("Study type is tile but background worker is NOT");
@@ -693,7 +700,7 @@ namespace Tap6Accel
                 CreateTap6ResultsDatabase(results);
                 SummarizeTimers(results, SetMessage);
             }
-            else if (Task.TaskType == Tap6TaskType.RadialContour)
+            else if (Task.TaskType == Tap6TaskType.Contour)
             {
                 var radialStudy = study as RadialStudyBackgroundWorker;
                 if (radialStudy == null) throw new InvalidOperationException("Study type is contour but background worker is NOT");
@@ -730,14 +737,14 @@ namespace Tap6Accel
             string labelSuffix = "???";
             switch (Task.TaskType)
             {
-                case Tap6TaskType.Radial:
-                case Tap6TaskType.RadialContour:
+                case Tap6TaskType.RadialThreshold:
+                case Tap6TaskType.Contour:
                     labelSuffix = "RAD";
                     break;
-                case Tap6TaskType.Targeted:
+                case Tap6TaskType.TargetThreshold:
                     labelSuffix = "TGT";
                     break;
-                case Tap6TaskType.Tile:
+                case Tap6TaskType.TileThreshold:
                     labelSuffix = "TIL";
                     break;
                 default:
@@ -752,7 +759,7 @@ namespace Tap6Accel
             tini.Read(Task.IniPath);
             IDictionary<string, string> section = AddResultsDatabaseValue(tini, resultDbLabel);
 
-            if (Task.TaskType == Tap6TaskType.RadialContour)
+            if (Task.TaskType == Tap6TaskType.Contour)
             {
                 var contourDescription = GetContourDescription();
                 AddResultsDatabaseValue(tini, contourDescription);
@@ -995,10 +1002,10 @@ namespace Tap6Accel
             {
                 switch (ris)
                 {
-                    case RasterInterpolationStatus.InterpolatedDegraded:
+                    case RasterInterpolationStatus.Degraded:
                         _degradedElevationCount++;
                         break;
-                    case RasterInterpolationStatus.Nodata:
+                    case RasterInterpolationStatus.NoData:
                         _nodataElevationCount++;
                         break;
                 }

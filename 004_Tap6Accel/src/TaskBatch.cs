@@ -29,6 +29,10 @@ namespace Tap6Accel
 			{
 				_taskIdList.Add(_cmdLine.TaskId);
 			}
+			else if (_cmdLine.TaskIdBatch == null)
+			{
+				throw new ArgumentException("No task id was given: use -TaskId or -TaskIdBatch.");
+			}
 			else
 			{
 				foreach (var id in _cmdLine.TaskIdBatch) _taskIdList.Add(id);
