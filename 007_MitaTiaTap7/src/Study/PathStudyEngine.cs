@@ -362,9 +362,9 @@ namespace MitaTia.Tap7.Study
                 if (add)
                 {
                     swInclude.Start();
-                    // The filter is given the point at iPath, which may not be iStudy. An excluded
+                    // The filter is given the point to be studied. An excluded
                     // point does not move the target distance forward.
-                    var include = job.StudyPointFilter.Include(path.Path[iPath].Point);
+                    var include = job.StudyPointFilter.Include(path.Path[iStudy].Point);
                     swInclude.Stop();
 
                     if (!include)
