@@ -44,21 +44,20 @@ Namespace Direct3D
     Public Class RenderStates
         Public Lighting As Boolean
         Public ZBufferEnable As Boolean
-        Public ZBufferFunction As Compare = Compare.LessEqual
+        Public ZBufferFunction As Compare
         Public NormalizeNormals As Boolean
-        Public CullMode As Cull = Cull.CounterClockwise
+        Public CullMode As Cull
         Public DiffuseMaterialSource As ColorSource
         Public AmbientMaterialSource As ColorSource
     End Class
 
     Public Class Transforms
         Public World As Matrix = Matrix.Identity
-        Public View As Matrix = Matrix.Identity
         Public Projection As Matrix = Matrix.Identity
     End Class
 
     Public Class Light
-        Public Type As LightType = LightType.Point
+        Public Type As LightType
         Public Diffuse As Color
         Public Ambient As Color
         Public Direction As Vector3

@@ -16,12 +16,10 @@ Namespace Direct3D
     End Enum
 
     <Flags()> Public Enum PresentFlag
-        None = 0
         LockableBackBuffer = 1
     End Enum
 
     Public Enum DepthFormat
-        Unknown = 0
         D16Lockable = 70
         D32 = 71
         D15S1 = 73
@@ -51,7 +49,6 @@ Namespace Direct3D
     End Enum
 
     <Flags()> Public Enum VertexFormats
-        None = 0
         Position = &H2
         Normal = &H10
         Diffuse = &H40
@@ -81,18 +78,13 @@ Namespace Direct3D
 
     Public Enum Cull
         None = 1
-        Clockwise = 2
-        CounterClockwise = 3
     End Enum
 
     Public Enum ColorSource
-        Material = 0
         Color1 = 1
     End Enum
 
     Public Enum LightType
-        Point = 1
-        Spot = 2
         Directional = 3
     End Enum
 

@@ -44,7 +44,7 @@ Public Structure Matrix
         Return m
     End Function
 
-    Public Shared Function Multiply(ByVal left As Matrix, ByVal right As Matrix) As Matrix
+    Private Shared Function product(ByVal left As Matrix, ByVal right As Matrix) As Matrix
         Dim v(15) As Single
         For r As Integer = 0 To 3
             For c As Integer = 0 To 3
@@ -60,7 +60,7 @@ Public Structure Matrix
 
     ''' <summary>Appends a transform: this = this * other, so other applies after this one.</summary>
     Public Sub Multiply(ByVal other As Matrix)
-        Dim m As Matrix = Multiply(Me, other)
+        Dim m As Matrix = product(Me, other)
         M11 = m.M11 : M12 = m.M12 : M13 = m.M13 : M14 = m.M14
         M21 = m.M21 : M22 = m.M22 : M23 = m.M23 : M24 = m.M24
         M31 = m.M31 : M32 = m.M32 : M33 = m.M33 : M34 = m.M34
@@ -87,7 +87,7 @@ Public Structure Matrix
         Dim rz As Matrix = fromCells(New Single() {cz, sz, 0, 0, -sz, cz, 0, 0, 0, 0, 1, 0, 0, 0, 0, 1})
         Dim rx As Matrix = fromCells(New Single() {1, 0, 0, 0, 0, cx, sx, 0, 0, -sx, cx, 0, 0, 0, 0, 1})
         Dim ry As Matrix = fromCells(New Single() {cy, 0, -sy, 0, 0, 1, 0, 0, sy, 0, cy, 0, 0, 0, 0, 1})
-        Return Multiply(Multiply(rz, rx), ry)
+        Return product(product(rz, rx), ry)
     End Function
 
     ''' <summary>Left-handed orthographic projection of the box left..right, bottom..top, zNear..zFar.</summary>
