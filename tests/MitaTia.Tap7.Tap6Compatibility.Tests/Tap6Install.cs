@@ -38,6 +38,16 @@ namespace MitaTia.Tap7.Tap6Compatibility.Tests
                 "[Land Use]\nUseNlcd=1\nUseModis=1\nUseLUdata=0\nNLCD2006_Open_Water=50\nNLCD2006_Deciduous_Forest=41\nNLCD2006_Mixed_Forest=41\n"
                 + "MODIS2012_Water=50\nMODIS2012_Mixed_Forest=43\nMODIS2012_Savannas=30\n[LULC Directories]\nDir1=" + Path.Combine(Folder, "NLCD") + "/\nDir2=" + Path.Combine(Folder, "none") + "\n");
 
+            foreach (var f in new[] { "a.flt", "b.flt", "c.xyz", "far.flt" }) File.WriteAllText(Path.Combine(Folder, "DEM", f), "");
+            var dem = Path.Combine(Folder, "DEM");
+            WriteDbf(Path.Combine(Folder, "FileScript", "swsrcidx.dbf"), new[] { Char("SOURCEPATH", 200), Char("SOURCEFILE", 40), Num("WLON"), Num("ELON"), Num("SLAT"), Num("NLAT") },
+                new object[] { dem, "a.flt", -86.0, -85.0, 34.0, 35.0 }, new object[] { dem, "gone.flt", -86.0, -85.0, 34.0, 35.0 },
+                new object[] { dem, "c.xyz", -86.0, -85.0, 34.0, 35.0 }, new object[] { dem, "far.flt", -100.0, -99.0, 40.0, 41.0 },
+                new object[] { dem, "b.flt", -85.45, -85.0, 34.0, 34.45 });
+            WriteDbf(Path.Combine(Folder, "LULC", "swlulcdb.dbf"), new[] { Char("TEMPLATE", 20), Num("FREQLOW"), Num("FREQHIGH"), Num("LULCCODE"), Num("DBLOSS"), Num("OKAREA"), Num("OKSTREET") },
+                new object[] { "URBAN", 30.0, 300.0, 41.0, 5.0, 0.0, 0.0 }, new object[] { "URBAN", 300.0, 1000.0, 41.0, 8.0, 0.0, 0.0 },
+                new object[] { "urban", 300.0, 1000.0, 50.0, 1.0, 2.0, 3.0 }, new object[] { "RURAL", 300.0, 1000.0, 41.0, 20.0, 0.0, 0.0 });
+
             Registry.SetValue(AppPaths + "swtap32.exe", "Path", Folder);
             PathBefore = Environment.GetEnvironmentVariable("PATH");
             GdalTap6.SetRuntimeEnvironment(false, e => throw e);
@@ -85,6 +95,9 @@ namespace MitaTia.Tap7.Tap6Compatibility.Tests
                 + "vrec1=1|-10|-6\nvrec2=2|0|0\nvrec3=3|10|-6\n");
             return path;
         }
+
+        public static DBFField Char(string name, int length) => new DBFField(name, NativeDbType.Char, length);
+        public static DBFField Num(string name) => new DBFField(name, NativeDbType.Numeric, 15, 6);
 
         public static void WriteDbf(string path, DBFField[] fields, params object[][] rows)
         {
