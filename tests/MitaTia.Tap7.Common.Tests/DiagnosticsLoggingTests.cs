@@ -37,15 +37,17 @@ namespace MitaTia.Tap7.Common.Tests
             var first = timer.Split;
             timer.Start(); Thread.Sleep(60);
             var elapsed = timer.Stop();
+            var second = timer.Split;
             timer.Stop();
 
             Assert.Equal(2, timer.NumSamples);
             Assert.True(timer.Total >= 0.09 && timer.Total < 5, "Total " + timer.Total + " sec");
-            Assert.Equal(timer.Total, elapsed, 6);
-            Assert.Equal(first, timer.Min, 6);
-            Assert.Equal(timer.Split, timer.Max, 6);
-            Assert.Equal(timer.Total / 2, timer.Ave, 9);
-            Assert.Equal(timer.Elapsed * 1000, timer.Elapsedms, 6);
+            Assert.Equal(timer.Total, elapsed, 1e-9);
+            Assert.Equal(first + second, timer.Total, 1e-9);
+            Assert.Equal(System.Math.Min(first, second), timer.Min, 1e-9);
+            Assert.Equal(System.Math.Max(first, second), timer.Max, 1e-9);
+            Assert.Equal(timer.Total / 2, timer.Ave, 1e-9);
+            Assert.Equal(timer.Elapsed * 1000, timer.Elapsedms, 1e-9);
 
             timer.Reset();
             Assert.Equal(0.0, timer.Elapsed);

@@ -64,5 +64,43 @@ namespace MitaTia.Tap7.Common.Tests
                 server.Stop();
             }
         }
+
+        [Fact]
+        public void ClientReconnectsToARestartedServer()
+        {
+            var name = "Tap7CommonTests_" + Guid.NewGuid().ToString("N");
+            var client = new NamedPipeClient<PipeMessage>(name);
+            var connects = new SemaphoreSlim(0);
+            var disconnected = new ManualResetEventSlim();
+            client.Connected += c => connects.Release();
+            client.Disconnected += c => disconnected.Set();
+            var server = new NamedPipeServer<PipeMessage>(name);
+            var accepted = new ManualResetEventSlim();
+            server.ClientConnected += c => accepted.Set();
+            try
+            {
+                client.Start();
+                server.Start();
+                Assert.True(connects.Wait(Wait_ms), "first connect");
+                Assert.True(accepted.Wait(Wait_ms), "server did not accept");
+                server.Stop();
+                Assert.True(disconnected.Wait(Wait_ms), "client did not see the server go");
+
+                server = new NamedPipeServer<PipeMessage>(name);
+                var atServer = new BlockingCollection<string>();
+                server.ClientMessage += (c, m) => atServer.Add(m.Text);
+                server.Start();
+                Assert.True(connects.Wait(Wait_ms), "no reconnect");
+                client.PushMessage(new PipeMessage { Text = "again" });
+                string s;
+                Assert.True(atServer.TryTake(out s, Wait_ms));
+                Assert.Equal("again", s);
+            }
+            finally
+            {
+                client.Stop();
+                server.Stop();
+            }
+        }
     }
 }

@@ -1,4 +1,5 @@
 using System;
+using System.IO;
 using System.IO.Pipes;
 
 namespace MitaTia.Tap7.Common.IO.Pipes.NamedPipeWrapper
@@ -6,9 +7,13 @@ namespace MitaTia.Tap7.Common.IO.Pipes.NamedPipeWrapper
 	/// <summary>
 	/// Connects to a NamedPipeServer of the same pipe name on this machine. Start returns at once;
 	/// Connected is raised when the server has accepted. Messages pushed before then are dropped.
+	/// When the server goes away the client waits for it again (a restarted server is met with a
+	/// new connection) until Stop is called.
 	/// </summary>
 	public class NamedPipeClient<T> where T : class
 	{
+		private const int HelloTimeout_ms = 2000;
+
 		private readonly string _pipeName;
 		private volatile NamedPipeConnection<T, T> _connection;
 		private volatile bool _stopped;
@@ -31,6 +36,11 @@ namespace MitaTia.Tap7.Common.IO.Pipes.NamedPipeWrapper
 		public void Start()
 		{
 			_stopped = false;
+			Launch();
+		}
+
+		private void Launch()
+		{
 			var worker = new Worker();
 			worker.Error += OnError;
 			worker.DoWork(Connect);
@@ -51,17 +61,23 @@ namespace MitaTia.Tap7.Common.IO.Pipes.NamedPipeWrapper
 
 		private void Connect()
 		{
-			var stream = new NamedPipeClientStream(".", _pipeName, PipeDirection.InOut, PipeOptions.Asynchronous);
-			while (!stream.IsConnected)
+			NamedPipeClientStream stream = null;
+			while (stream == null)
 			{
-				if (_stopped) { stream.Dispose(); return; }
+				if (_stopped) return;
+				stream = new NamedPipeClientStream(".", _pipeName, PipeDirection.InOut, PipeOptions.Asynchronous);
 				try { stream.Connect(100); }
 				catch (TimeoutException) { }
+				if (!stream.IsConnected || !ReceivedHello(stream))
+				{
+					stream.Dispose();
+					stream = null;
+				}
 			}
 
 			var connection = new NamedPipeConnection<T, T>(_pipeName, stream);
 			connection.ReceiveMessage += (c, message) => { var evt = ServerMessage; if (evt != null) evt(c, message); };
-			connection.Disconnected += c => { var evt = Disconnected; if (evt != null) evt(c); };
+			connection.Disconnected += c => { var evt = Disconnected; if (evt != null) evt(c); if (!_stopped) Launch(); };
 			connection.Error += (c, exception) => OnError(exception);
 			_connection = connection;
 
@@ -69,6 +85,17 @@ namespace MitaTia.Tap7.Common.IO.Pipes.NamedPipeWrapper
 			if (connected != null) connected(connection);
 			connection.Open();
 			if (_stopped) connection.Close();
+		}
+
+		/// <summary>
+		/// The server's first byte says that it has accepted this client. A connection that only
+		/// reached the queue of a server that is going away never gets it, and is tried again.
+		/// </summary>
+		private static bool ReceivedHello(Stream stream)
+		{
+			var read = stream.ReadAsync(new byte[1], 0, 1);
+			try { return read.Wait(HelloTimeout_ms) && read.Result == 1; }
+			catch (AggregateException) { return false; }
 		}
 
 		private void OnError(Exception exception)

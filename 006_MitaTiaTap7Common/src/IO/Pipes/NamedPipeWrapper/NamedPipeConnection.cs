@@ -92,7 +92,8 @@ namespace MitaTia.Tap7.Common.IO.Pipes.NamedPipeWrapper
 		}
 
 		/// <summary>
-		/// Reads exactly <paramref name="count"/> bytes; null at the end of the stream or once closed.
+		/// Reads exactly <paramref name="count"/> bytes; null at the end of the stream, when the
+		/// other end has broken the pipe (IOException), or once closed.
 		/// </summary>
 		private byte[] ReadBytes(int count)
 		{
@@ -100,6 +101,7 @@ namespace MitaTia.Tap7.Common.IO.Pipes.NamedPipeWrapper
 			for (int done = 0, n; done < count; done += n)
 			{
 				try { n = _stream.Read(buffer, done, count - done); }
+				catch (IOException) { return null; }
 				catch (Exception) { if (_closed != 0) return null; throw; }
 				if (n == 0) return null;
 			}

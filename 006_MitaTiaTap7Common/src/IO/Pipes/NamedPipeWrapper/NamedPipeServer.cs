@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.IO;
 using System.IO.Pipes;
 
 namespace MitaTia.Tap7.Common.IO.Pipes.NamedPipeWrapper
@@ -13,6 +14,7 @@ namespace MitaTia.Tap7.Common.IO.Pipes.NamedPipeWrapper
 		private readonly string _pipeName;
 		private readonly List<NamedPipeConnection<T, T>> _connections = new List<NamedPipeConnection<T, T>>();
 		private volatile bool _shouldKeepRunning;
+		private NamedPipeServerStream _listening;
 
 		public event ConnectionEventHandler<T, T> ClientConnected;
 		public event ConnectionEventHandler<T, T> ClientDisconnected;
@@ -49,26 +51,34 @@ namespace MitaTia.Tap7.Common.IO.Pipes.NamedPipeWrapper
 		/// </summary>
 		public void Stop()
 		{
-			_shouldKeepRunning = false;
 			lock (_connections)
 			{
+				_shouldKeepRunning = false;
+				// Disposing the stream that waits for a client ends that wait.
+				if (_listening != null) _listening.Dispose();
 				foreach (var connection in _connections.ToArray())
 					connection.Close();
-			}
-			// Wake the listener that waits for a client, so that its thread ends.
-			using (var dummy = new NamedPipeClientStream(".", _pipeName))
-			{
-				try { dummy.Connect(50); }
-				catch (Exception) { }
 			}
 		}
 
 		private void WaitForConnection()
 		{
-			var stream = new NamedPipeServerStream(_pipeName, PipeDirection.InOut, NamedPipeServerStream.MaxAllowedServerInstances,
-				PipeTransmissionMode.Byte, PipeOptions.Asynchronous);
-			stream.WaitForConnection();
-			if (!_shouldKeepRunning)
+			NamedPipeServerStream stream;
+			lock (_connections)
+			{
+				if (!_shouldKeepRunning) return;
+				stream = _listening = new NamedPipeServerStream(_pipeName, PipeDirection.InOut, NamedPipeServerStream.MaxAllowedServerInstances,
+					PipeTransmissionMode.Byte, PipeOptions.Asynchronous);
+			}
+			try { stream.WaitForConnection(); }
+			catch (Exception) { if (!_shouldKeepRunning) return; throw; }
+			// Tell the client that it has been accepted (see NamedPipeClient); one that has gone is dropped.
+			try
+			{
+				stream.WriteByte(1);
+				stream.Flush();
+			}
+			catch (IOException)
 			{
 				stream.Dispose();
 				return;
@@ -78,7 +88,16 @@ namespace MitaTia.Tap7.Common.IO.Pipes.NamedPipeWrapper
 			connection.ReceiveMessage += (c, message) => { var evt = ClientMessage; if (evt != null) evt(c, message); };
 			connection.Disconnected += OnClientDisconnected;
 			connection.Error += (c, exception) => OnError(exception);
-			lock (_connections) _connections.Add(connection);
+			lock (_connections)
+			{
+				_listening = null;
+				if (!_shouldKeepRunning)
+				{
+					stream.Dispose();
+					return;
+				}
+				_connections.Add(connection);
+			}
 
 			var connected = ClientConnected;
 			if (connected != null) connected(connection);
