@@ -32,10 +32,10 @@ namespace MitaTia.Tap7.Geo
             new NumericRange<double>(-RadMaxLongitude, false, RadMaxLongitude, false);
         /// <summary> Default latitude range in degrees. </summary>
         public static readonly NumericRange<double> DegLatitudeRange = 
-            new NumericRange<double>(-DegMaxLatitude, false, DegMaxLatitude, false);
+            MitaTia.Tap7.Common.Ranges.Latitude_deg;
         /// <summary> Default longitude range in degrees. </summary>
         public static readonly NumericRange<double> DegLongitudeRange = 
-            new NumericRange<double>(-DegMaxLongitude, false, DegMaxLongitude, false);
+            MitaTia.Tap7.Common.Ranges.Longitude_deg;
 
         /// <summary> Default value, in meters, for no Digital or Surface Elevation data. </summary>
         public const double NoDataElevation = -9999.0;     // TAP7-359
