@@ -869,10 +869,11 @@ Partial Public Class MainWindow2
 #End Region
 
 #Region "Event Handlers"
-    Private Sub MainWindow2_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated
+    Private Sub MainWindow2_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Activated, Me.Shown
         Static this_is_the_first_time_displayed As Boolean = True
         If this_is_the_first_time_displayed Then
             this_is_the_first_time_displayed = False
+            reformSettingsPanel()
         End If
     End Sub
 #End Region

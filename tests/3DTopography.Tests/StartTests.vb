@@ -14,16 +14,22 @@ Public Class StartTests
             Assert.StartsWith("(Random) (", window.Controls.Find("m_pointFileNameLbl", True)(0).Text)
 
             ' file, display & print, grid, view, lighting, colouring, boundary files, image overlay:
-            ' each header link opens its panel below it.
-            Dim clickLink As Reflection.MethodInfo = GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
-            For Each pair As String() In New String()() { _
+            ' the headers stand one below the other, and each opens its panel below it.
+            Dim names()() As String = { _
                     New String() {"m_fileHeader", "m_filePanel"}, New String() {"m_DisplayHeader", "m_displayPanel"}, _
                     New String() {"m_pointsFileHeader", "m_pointsFilePanel"}, New String() {"m_viewHeader", "m_viewPanel"}, _
                     New String() {"m_lightingHeader", "m_lightingPanel"}, New String() {"m_coloringHeader", "m_coloringPanel"}, _
                     New String() {"m_boundaryFilesHeader", "m_boundaryFilesPanel"}, New String() {"m_textureHeader", "m_texturePanel"}}
+            Dim previousTop As Integer = -1
+            For Each pair As String() In names
+                Dim header As Control = window.Controls.Find(pair(0), True)(0)
+                Assert.True(header.Visible And header.Top > previousTop, pair(0) & " is hidden or not below the header above it")
+                previousTop = header.Top
+            Next
+            Dim clickLink As Reflection.MethodInfo = GetType(LinkLabel).GetMethod("OnLinkClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+            For Each pair As String() In names
                 Dim header As LinkLabel = CType(window.Controls.Find(pair(0), True)(0), LinkLabel)
                 Dim panel As Control = window.Controls.Find(pair(1), True)(0)
-                Assert.True(header.Visible, pair(0) & " is hidden")
                 clickLink.Invoke(header, New Object() {New LinkLabelLinkClickedEventArgs(header.Links(0))})
                 Assert.True(panel.Visible And panel.Top > header.Top, pair(1) & " did not open below its header")
             Next
