@@ -108,5 +108,62 @@ namespace Tap6Accel.Tests
             Assert.Equal(2, contours.Count);
             Assert.All(contours, c => Assert.IsType<ContourStudyResult>(c));
         }
+    
+        [Fact]
+        public void Cancel_StopsTheRadialStudyAfterThePathInHand_WhichStillCompletes()
+        {
+            _fx.WriteTask(206, "Threshold (Radial)");
+            var rep = new Reporter();
+            var batch = new TaskBatch(_fx.CmdLine("-TaskId", "206"), rep);
+            Assert.True(batch.GetNextTask(_fx.Geo) && batch.Model.ReadTaskFile());
+            using (var done = new ManualResetEventSlim())
+            {
+                var w = new RadialStudyBackgroundWorker(batch.Model, (i, n, e) => true, done.Set, rep);
+                w.CancelStudy = true;
+                Assert.True(done.Wait(TimeSpan.FromMinutes(2)), rep.All);
+
+                Assert.True(w.Success, rep.All);
+                Assert.Single(w.RadialStudyResult.Results);
+            }
+        }
+
+        [Fact]
+        public void NoElevationIndex_FailsTheStudyWithItsReason_AndStillCompletes()
+        {
+            _fx.WriteTask(207, "Threshold (Radial)");
+            var rep = new Reporter();
+            var batch = new TaskBatch(_fx.CmdLine("-TaskId", "207"), rep);
+            File.Move(_fx.ElevationIndex, _fx.ElevationIndex + ".away");
+            try
+            {
+                var w = Radial(_fx, batch, rep);
+
+                Assert.False(w.Success);
+                Assert.Null(w.RadialStudyResult);
+                Assert.Contains("Error: No elevation sources were found", rep.Messages);
+            }
+            finally
+            {
+                File.Move(_fx.ElevationIndex + ".away", _fx.ElevationIndex);
+            }
+        }
+
+        [Fact]
+        public void TaskThatDoesNotRead_IsReportedAndNotStudied()
+        {
+            _fx.WriteTask(208, "Threshold (Radial)");
+            File.Delete(Path.Combine(_fx.Work, "T0000209.ini"));
+            var rep = new Reporter();
+            var batch = new TaskBatch(_fx.CmdLine("-TaskIdBatch", "0,209,208"), rep);
+
+            Assert.True(batch.GetNextTask(_fx.Geo));
+            Assert.False(batch.Model.ReadTaskFile());
+            Assert.Contains("Error: Invalid task id 0.", rep.Messages);
+            Assert.True(batch.GetNextTask(_fx.Geo));
+            Assert.False(batch.Model.ReadTaskFile());
+            Assert.Null(batch.Model.Task);
+            Assert.True(batch.GetNextTask(_fx.Geo));
+            Assert.True(batch.Model.ReadTaskFile());
+        }
     }
 }
