@@ -506,7 +506,7 @@ namespace Tap6Accel
             {
                 if (!_taskBatch.GetNextTask(_gm))
                 {
-                    _dispatcher.BeginInvoke(new EventHandler((s,e) => OnAllTasksComplete()));
+                    _dispatcher.BeginInvoke(new Action(() => OnAllTasksComplete()));
                     return;
                 }
 
@@ -523,7 +523,7 @@ namespace Tap6Accel
                 _taskBatch.PushTap6Task(_model.TaskId);
                 string warn = String.Format("Task {0} will be run by by TAP 6.1 after all accelerated tasks have been completed", _model.TaskId);
                 ((IAccelModelStatusReporter)this).SetMessage(warn,true);
-                _dispatcher.BeginInvoke(new EventHandler((s,e) => IncrementTaskProgress()));
+                _dispatcher.BeginInvoke(new Action(() => IncrementTaskProgress()));
             }
 
             // Radial and Contour tasks share the radial worker; OnStudyComplete depends on this
@@ -727,7 +727,7 @@ namespace Tap6Accel
             }
             else
             {
-                _dispatcher.BeginInvoke(new EventHandler((s, e) => OnAllTasksComplete()));
+                _dispatcher.BeginInvoke(new Action(() => OnAllTasksComplete()));
             }
             
         }
