@@ -17,8 +17,9 @@ Namespace com.terraserver_usa
 
         Public Sub New()
             MyBase.New()
-            ' Default endpoint. Callers can set Url to another address after construction.
-            Me.Url = "http://terraserver-usa.com/TerraService2.asmx"
+            ' The endpoint is a setting, as a web reference with a dynamic URL has it: the
+            ' program's .config names the server.
+            Me.Url = Global._3DTopography.My.MySettings.Default._3DTopography_com_terraserver_usa_TerraService
         End Sub
 
         ''' <summary>
