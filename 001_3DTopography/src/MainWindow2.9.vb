@@ -326,7 +326,7 @@ Partial Public Class MainWindow2
       Public Sub restore(ByVal window As MainWindow2) Implements [Element].restore
         With window
           ' The aspect lock is turned off before the dimensions are written, so each saved width,
-          ' height and depth is applied as stored. The lock is switched back on afterwards.
+          ' height and depth is applied as stored. The lock then takes its saved value.
           .m_viewLockAspectOpt.Checked = False
           .m_viewXShift.value = m_xPos
           .m_viewYShift.value = m_yPos
@@ -335,7 +335,7 @@ Partial Public Class MainWindow2
           .m_viewDepth.value = m_depth
           .m_viewPitch.value = m_pitch
           .m_viewRoll.value = m_roll
-          .m_viewLockAspectOpt.Checked = True
+          .m_viewLockAspectOpt.Checked = m_lock
         End With
       End Sub
     End Class

@@ -1,0 +1,166 @@
+Imports System.Collections.Generic
+Imports System.IO
+Imports System.Linq
+Imports System.Reflection
+Imports System.Runtime.Serialization.Formatters.Binary
+Imports System.Runtime.Serialization.Formatters.Soap
+
+''' <summary>
+''' Documents (*.sw3dd, *.xml), templates (*.sw3dt) and the command line, through MainWindow2 as
+''' Main creates it. The file dialogs are passed over: the tests call the work the handlers call
+''' with the chosen name.
+''' </summary>
+Public Class DocumentTemplateTests
+
+    <Fact>
+    Public Sub SaveAndOpenRoundTripTheWholeDocumentInBothFormats()
+        Dim dir As String = NewFolder(), grid As String = WriteGrid(dir), bna As String = WriteBoundary(dir)
+        For Each doc As String In New String() {Path.Combine(dir, "doc.xml"), Path.Combine(dir, "doc.sw3dd")}
+            Using boxes As New MessageBoxes, w As MainWindow = MainWindow.Open()
+                w.Run("loadPoints", New _3DTopography.GRDPointStream(grid), grid)
+                w.Run("applyTexturer", WriteImage(dir))
+                w!m_boundaryList.addFile(bna)
+                w!m_colorSchemeOpt.SelectedIndex = 2
+                w!m_colorList.addColor(5.0F, Drawing.Color.Blue)
+                w!m_displayCompassOpt.Checked = True
+                w!m_displayCompassPosOpt.SelectedIndex = 3
+                w!m_displayPointsOpt.Checked = True
+                w!m_viewLockAspectOpt.Checked = False
+                w!m_viewWidth.value = 60.0F
+                w!m_viewPitch.value = -30.0F
+                w!m_lightOption.Checked = True
+                w!m_lightW.Checked = True
+                w!m_lightColor.BackColor = Drawing.Color.Red
+                w!m_displayLegendOpt.Checked = True
+                w!m_visibleGridCells(8) = True
+                w.Run("saveDocument", doc, Formatter(doc))
+                ' Save writes the next change to the same file in the same format, with no dialog.
+                w!m_redrawAlwaysOpt.Checked = True
+                w.Run("m_fileHeader_LinkClicked", Nothing, Nothing)
+                w!m_fileSaveCmd.PerformClick()
+                Assert.Empty(boxes.said)
+            End Using
+
+            Using boxes As New MessageBoxes, w As MainWindow = MainWindow.Open()
+                w.Run("openDocument", doc, Formatter(doc))
+                Assert.Empty(boxes.said)
+                Assert.Equal(doc, w!m_filename)
+                Assert.Equal("(Saved) (1.00 to 9.00)", w!m_pointFileNameLbl.Text)
+                Assert.Equal(3, w!m_points.numRows)
+                Assert.Equal("(Saved)", w!m_textureFileLbl.Text)
+                Assert.Equal(1, w!m_boundaryList.numFiles)
+                Assert.Equal(2, w!m_colorSchemeOpt.SelectedIndex)
+                Assert.True(w!m_displayCompassOpt.Checked And w!m_displayPointsOpt.Checked, "display")
+                Assert.Equal(3, w!m_displayCompassPosOpt.SelectedIndex)
+                Assert.False(w!m_viewLockAspectOpt.Checked)
+                Assert.Equal(60.0F, w!m_viewWidth.value)
+                Assert.Equal(-30.0F, w!m_viewPitch.value)
+                Assert.True(w!m_lightOption.Checked And w!m_lightW.Checked, "lighting")
+                Assert.Equal(Drawing.Color.Red.ToArgb, w!m_lightColor.BackColor.ToArgb)
+                Assert.True(w!m_displayLegendOpt.Checked And w!m_visibleGridCells(8), "legend")
+                Assert.True(w!m_redrawAlwaysOpt.Checked, "redraw")
+            End Using
+        Next
+    End Sub
+
+#Region "Helpers"
+
+    ''' <summary>The window as Main creates it, reached through its own (private) members.</summary>
+    Private Class MainWindow
+        Implements IDisposable
+        Public ReadOnly form As New _3DTopography.MainWindow2
+
+        Public Shared Function Open() As MainWindow
+            Dim w As New MainWindow
+            w.form.Show()
+            Application.DoEvents()
+            Return w
+        End Function
+
+        Default Public ReadOnly Property member(ByVal name As String) As Object
+            Get
+                Const flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance
+                Dim p As PropertyInfo = form.GetType().GetProperty(name, flags)
+                If p IsNot Nothing Then Return p.GetValue(form, Nothing)
+                Return form.GetType().GetField(name, flags).GetValue(form)
+            End Get
+        End Property
+
+        Public Function Run(ByVal name As String, ByVal ParamArray args() As Object) As Object
+            Try
+                Return form.GetType().InvokeMember(name, BindingFlags.InvokeMethod Or BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, form, args)
+            Finally
+                Application.DoEvents()
+            End Try
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            form.Close()
+            form.Dispose()
+        End Sub
+    End Class
+
+    ''' <summary>Answers each message box the window shows with Yes (or OK), keeping its text.</summary>
+    Private Class MessageBoxes
+        Implements IDisposable
+        Public ReadOnly said As New List(Of String)
+        Private WithEvents m_timer As New Timer With {.Interval = 50, .Enabled = True}
+
+        Private Sub answer(ByVal sender As Object, ByVal e As EventArgs) Handles m_timer.Tick
+            For Each f As Form In New List(Of Form)(Application.OpenForms.Cast(Of Form))
+                If f.GetType().Name = "MessageBoxForm" Then
+                    said.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
+                    f.DialogResult = DialogResult.Yes
+                End If
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            m_timer.Dispose()
+        End Sub
+    End Class
+
+    Private Shared Function Formatter(ByVal file As String) As Runtime.Serialization.IFormatter
+        If file.EndsWith(".xml") Then Return New SoapFormatter
+        Return New BinaryFormatter
+    End Function
+
+    Private Shared Function NewFolder() As String
+        Dim dir As String = Path.Combine(Path.GetTempPath(), "3dd-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Return dir
+    End Function
+
+    ''' <summary>A Surfer ASCII grid, 4 columns by 3 rows over 0..30 x 0..20, z from 1 to 9.</summary>
+    Private Shared Function WriteGrid(ByVal dir As String, Optional ByVal name As String = "hills.grd") As String
+        Dim file As String = Path.Combine(dir, name)
+        IO.File.WriteAllText(file, "DSAA " & vbLf & "4 3 " & vbLf & "0 30 " & vbLf & "0 20 " & vbLf & "1 9 " & vbLf & _
+                                   "1 2 3 4 " & vbLf & "5 6 7 8 " & vbLf & "9 8 7 6 " & vbLf)
+        Return file
+    End Function
+
+    ''' <summary>An Atlas boundary file holding one polygon inside the grid.</summary>
+    Private Shared Function WriteBoundary(ByVal dir As String) As String
+        Dim file As String = Path.Combine(dir, "area.bna")
+        IO.File.WriteAllText(file, """Area"",""A"",4" & vbLf & "5,5" & vbLf & "25,5" & vbLf & "25,15" & vbLf & "5,5" & vbLf)
+        Return file
+    End Function
+
+    ''' <summary>A bitmap, placed over the grid in 3DD.INI beside the program as the aerial-photo download places it.</summary>
+    Private Shared Function WriteImage(ByVal dir As String) As String
+        Dim file As String = Path.Combine(dir, "photo.bmp")
+        Using b As New Drawing.Bitmap(8, 8)
+            b.Save(file, Drawing.Imaging.ImageFormat.Bmp)
+        End Using
+        Dim ini As String = Path.Combine(Microsoft.VisualBasic.Compatibility.VB6.GetPath, "3DD.INI")
+        INIWriter.INI.saveKey(ini, file, "exists", "true")
+        INIWriter.INI.saveKey(ini, file, "left", "0")
+        INIWriter.INI.saveKey(ini, file, "top", "20")
+        INIWriter.INI.saveKey(ini, file, "right", "30")
+        INIWriter.INI.saveKey(ini, file, "bottom", "0")
+        Return file
+    End Function
+
+#End Region
+
+End Class
