@@ -58,7 +58,7 @@ namespace MitaTia.Tap7.Tests
                 var pt = Cell(2.3, 2.3);
                 var v = dem.Lookup_m(pt, interp);
                 Assert.Equal(RasterInterpolationStatus.NoData, pt.ElevationDescriptor.InterpolationStatus);
-                Assert.Equal(interp.InterpolatedValue, v);
+                Assert.True(dem.IsNoData(v));
                 Assert.Equal(1, dem.GetStatusCount(RasterInterpolationStatus.NoData));
 
                 var outside = new Wgs84Point(-99.9, 40.02);
