@@ -721,7 +721,7 @@ Partial Public Class MainWindow2
                 End If
 
                 If m_source.m_visibleGridCells Is Nothing Then
-                    Return "10000000"
+                    Return "100000000"
                 End If
 
 

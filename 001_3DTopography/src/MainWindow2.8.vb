@@ -188,9 +188,9 @@ Partial Public Class MainWindow2
         End Sub
 
         Public Sub New(ByVal value As String)
-            ' The value is upper-cased on parse, so filename and value return the path in upper
-            ' case and "(RANDOM)" matches in any case.
-            m_value = value.Trim.ToUpper
+            ' The path keeps its case, as file names on this OS are case-sensitive; "(RANDOM)"
+            ' matches in any case.
+            m_value = value.Trim
         End Sub
 
         Public ReadOnly Property filename() As String
@@ -200,7 +200,7 @@ Partial Public Class MainWindow2
         End Property
 
         Public Sub applyTo(ByVal window As MainWindow2) Implements WindowSetting.applyTo
-            If m_value = "(RANDOM)" Then
+            If m_value.ToUpper = "(RANDOM)" Then
                 window.randomPointFile(Nothing, Nothing)
             Else
 
@@ -234,12 +234,12 @@ Partial Public Class MainWindow2
                     Dim val As String = m_source.m_pointFileNameLbl.Text
 
                     ' Same label rule as the colour data file: the text before the last "(" is
-                    ' kept, then trimmed and upper-cased, so "C:\grids\hills.grd (120 x 80)" gives
-                    ' "C:\GRIDS\HILLS.GRD". The label must contain "(".
-                    val = Microsoft.VisualBasic.Left(val, InStrRev(val, "(") - 1).Trim.ToUpper
+                    ' kept, then trimmed, so "C:\grids\hills.grd (120 x 80)" gives
+                    ' "C:\grids\hills.grd". The label must contain "(".
+                    val = Microsoft.VisualBasic.Left(val, InStrRev(val, "(") - 1).Trim
                     ' A label of the form "(SAVED) (...)" is written as "(RANDOM)". Loading the
                     ' template then generates a new random grid instead of looking for a file.
-                    If val = "(SAVED)" Then
+                    If val.ToUpper = "(SAVED)" Then
                         Return "(RANDOM)"
                     Else
                         Return val

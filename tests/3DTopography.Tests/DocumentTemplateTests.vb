@@ -63,6 +63,48 @@ Public Class DocumentTemplateTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub MakeTemplateAndLoadTemplateReapplyTheSettingsAndReloadTheFiles()
+        Dim dir As String = NewFolder(), grid As String = WriteGrid(dir), data As String = WriteGrid(dir, "rain.grd")
+        Dim bna As String = WriteBoundary(dir), image As String = WriteImage(dir), file As String = Path.Combine(dir, "look.sw3dt")
+        Dim colors As Integer
+        Using boxes As New MessageBoxes, w As MainWindow = MainWindow.Open()
+            w.Run("loadPoints", New _3DTopography.GRDPointStream(grid), grid)
+            w.Run("applyTexturer", image)
+            w!m_boundaryList.addFile(bna)
+            w!m_colorSchemeOpt.SelectedIndex = 4
+            w.Run("setupDataFileColorer", New _3DTopography.GRDPointStream(data), data)
+            w!m_colorList.addColor(5.0F, Drawing.Color.Blue)
+            colors = w!m_colorList.numColors
+            w!m_displayPointsOpt.Checked = True
+            w!m_viewLockAspectOpt.Checked = False
+            w!m_viewWidth.value = 60.0F
+            w!m_lightOption.Checked = True
+            w!m_lightW.Checked = True
+            w!m_redrawAlwaysOpt.Checked = True
+            ' Make Template: the dialog's OK generates the template of the checked classes, which is written as INI.
+            Using writer As New StreamWriter(file)
+                Call New Templates.INIPersistence().writeTemplate(writer, w.form.generateTemplate())
+            End Using
+            Assert.Empty(boxes.said)
+        End Using
+
+        Using boxes As New MessageBoxes, w As MainWindow = MainWindow.Open()
+            w.Run("loadTemplate", file, Nothing)
+            ' The only question: whether to clear the colour list first (answered Yes).
+            Assert.Equal(New String() {"Would you like to clear the existing color list before applying the template settings?"}, boxes.said)
+            Assert.Equal(grid & " (1.00 to 9.00)", w!m_pointFileNameLbl.Text)
+            Assert.Equal(4, w!m_colorSchemeOpt.SelectedIndex)
+            Assert.StartsWith(data & " (", w!m_colorSchemeDataFileLbl.Text)
+            Assert.Equal(colors, w!m_colorList.numColors)
+            Assert.Equal(bna, w!m_boundaryList.file(0).filename)
+            Assert.Equal(image, w!m_textureFileLbl.Text)
+            Assert.True(w!m_displayPointsOpt.Checked And w!m_lightOption.Checked And w!m_lightW.Checked And w!m_redrawAlwaysOpt.Checked)
+            Assert.False(w!m_viewLockAspectOpt.Checked)
+            Assert.Equal(60.0F, w!m_viewWidth.value)
+        End Using
+    End Sub
+
 #Region "Helpers"
 
     ''' <summary>The window as Main creates it, reached through its own (private) members.</summary>
