@@ -5,7 +5,7 @@ namespace MitaTia.Tap7.Common.Utility.Extensions
     /// <summary>
     /// Indented lines for the dataset details text.
     /// </summary>
-    internal static class StringBuilderExtensions
+    public static class StringBuilderExtensions
     {
         public static StringBuilder IndentAppendLine(this StringBuilder sb, string indent, string text)
         {
