@@ -41,7 +41,7 @@ Partial Public Class MainWindow2
         End Sub
 
         Public Function makeNew(ByVal data As String) As WindowSetting Implements WindowSetting.makeNew
-            Return New LegendColorDataFileEntrySetting(data)
+            Return New LegendImageOverlayEntrySetting(data)
         End Function
 
         Public ReadOnly Property name() As String Implements WindowSetting.name
@@ -907,7 +907,7 @@ Partial Public Class MainWindow2
 
         Public Sub New(ByVal value As String)
             ' The path is only trimmed here, so it keeps its case; the special values "(none)" and
-            ' "(random)" are matched case-insensitively in applyTo.
+            ' "(random set)" are matched case-insensitively in applyTo.
             m_val = value.Trim
         End Sub
 
@@ -930,7 +930,7 @@ Partial Public Class MainWindow2
                     Case 4
                         window.m_colorSchemeOpt.SelectedIndex = 2
                 End Select
-            ElseIf m_val.ToLower = "(random)" Then
+            ElseIf m_val.ToLower = "(random set)" Then
                 Select Case window.m_colorSchemeOpt.SelectedIndex
                     Case 0, 1
                         window.m_colorSchemeOpt.SelectedIndex = 3

@@ -105,6 +105,41 @@ Public Class DocumentTemplateTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub TemplateSettingsAreReadBackUnderTheValuesAndNamesTheyAreWrittenWith()
+        ' Random colouring data is written as "(Random Set)"; the overlay's legend entry line is
+        ' as Make Template writes it for a hidden entry with its own caption.
+        Dim dir As String = NewFolder(), image As String = WriteImage(dir), file As String = Path.Combine(dir, "random.sw3dt")
+        Using boxes As New MessageBoxes, w As MainWindow = MainWindow.Open()
+            w.Run("applyTexturer", image)
+            w!m_colorSchemeOpt.SelectedIndex = 3
+            Using writer As New StreamWriter(file)
+                Call New Templates.INIPersistence().writeTemplate(writer, w.form.generateTemplate())
+                writer.WriteLine("[Legend]" & vbLf & "Legend Image Overlay Entry=INVISIBLE,Aerial, north")
+            End Using
+        End Using
+
+        Dim overlayCell As Type = GetType(_3DTopography.MainWindow2).GetNestedType("ImageOverlayCell", BindingFlags.NonPublic)
+        Using boxes As New MessageBoxes, w As MainWindow = MainWindow.Open()
+            Try
+                w.Run("loadTemplate", file, Nothing)
+                Assert.Equal(New String() {"Would you like to clear the existing color list before applying the template settings?"}, boxes.said)
+                Assert.Equal(3, w!m_colorSchemeOpt.SelectedIndex)
+                Assert.StartsWith("(Random Set) (", w!m_colorSchemeDataFileLbl.Text)
+                w.form.resetCellStream()
+                Dim cell As _3DTopography.LegendEntry = w.form.getNext()
+                Do Until overlayCell.IsInstanceOfType(cell)
+                    cell = w.form.getNext()
+                Loop
+                Assert.Equal("Aerial, north", CType(cell, _3DTopography.ModifyVisibleLegendEntry).caption)
+                Assert.False(cell.visible)
+            Finally
+                overlayCell.GetProperty("staticVisible").SetValue(Nothing, True, Nothing)
+                overlayCell.GetProperty("staticCaption").SetValue(Nothing, "", Nothing)
+            End Try
+        End Using
+    End Sub
+
 #Region "Helpers"
 
     ''' <summary>The window as Main creates it, reached through its own (private) members.</summary>
