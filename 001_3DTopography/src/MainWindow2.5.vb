@@ -70,11 +70,11 @@ Partial Public Class MainWindow2
                 If System.IO.File.Exists(cmd) Then
                     Dim ext As String
                     ext = System.IO.Path.GetExtension(cmd).ToUpper
-                    If ext = TEMPLATE_FILE_EXT.ToUpper Or _
-                       UCase(ext) = ".SW3DT Then" _
+                    If ext = "." & TEMPLATE_FILE_EXT.ToUpper Or _
+                       UCase(ext) = ".SW3DT" _
                     Then
                         Me.loadTemplate(cmd, Nothing)
-                    ElseIf ext = DOC_XML_EXT.ToUpper Then
+                    ElseIf ext = "." & DOC_XML_EXT.ToUpper Then
                         Me.openDocument(cmd, New SoapFormatter)
                     Else
                         Me.openDocument(cmd, New BinaryFormatter)

@@ -140,6 +140,56 @@ Public Class DocumentTemplateTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub ATemplateOrDocumentGivenOnTheCommandLineOpensAtStart()
+        Dim dir As String = NewFolder(), grid As String = WriteGrid(dir), template As String = Path.Combine(dir, "look.sw3dt")
+        Dim xml As String = Path.Combine(dir, "doc.xml"), binary As String = Path.Combine(dir, "doc.sw3dd")
+        Using w As MainWindow = MainWindow.Open()
+            w.Run("loadPoints", New _3DTopography.GRDPointStream(grid), grid)
+            w!m_viewWidth.value = 60.0F
+            w.Run("saveDocument", xml, New SoapFormatter)
+            w.Run("saveDocument", binary, New BinaryFormatter)
+            Using writer As New StreamWriter(template)
+                Call New Templates.INIPersistence().writeTemplate(writer, w.form.generateTemplate())
+            End Using
+        End Using
+        Assert.Equal("|" & grid & " (1.00 to 9.00)|60|Would you like to clear the existing color list before applying the template settings?", StartWith(template))
+        Assert.Equal(xml & "|(Saved) (1.00 to 9.00)|60", StartWith(xml))
+        Assert.Equal(binary & "|(Saved) (1.00 to 9.00)|60", StartWith(binary))
+    End Sub
+
+    ''' <summary>
+    ''' Runs the program's start in a process of its own, with the file as its command line: an
+    ''' entry point made here calls OpenAtStart, which writes what the window opened.
+    ''' </summary>
+    Private Shared Function StartWith(ByVal file As String) As String
+        Dim bin As String = AppDomain.CurrentDomain.BaseDirectory
+        Dim start As Emit.AssemblyBuilder = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName("Start3DTopography"), Emit.AssemblyBuilderAccess.Save, bin)
+        Dim type As Emit.TypeBuilder = start.DefineDynamicModule("Start3DTopography", "Start3DTopography.exe").DefineType("Start")
+        Dim main As Emit.MethodBuilder = type.DefineMethod("Main", MethodAttributes.Public Or MethodAttributes.Static, Nothing, Type.EmptyTypes)
+        main.GetILGenerator().Emit(Emit.OpCodes.Call, GetType(DocumentTemplateTests).GetMethod("OpenAtStart"))
+        main.GetILGenerator().Emit(Emit.OpCodes.Ret)
+        type.CreateType()
+        start.SetEntryPoint(main)
+        start.Save("Start3DTopography.exe")
+
+        Dim info As New Diagnostics.ProcessStartInfo("mono", """" & Path.Combine(bin, "Start3DTopography.exe") & """ " & file)
+        info.UseShellExecute = False
+        info.RedirectStandardOutput = True
+        Using child As Diagnostics.Process = Diagnostics.Process.Start(info)
+            Dim output As Threading.Tasks.Task(Of String) = child.StandardOutput.ReadToEndAsync()
+            If Not child.WaitForExit(60000) Then child.Kill()
+            Return output.Result
+        End Using
+    End Function
+
+    ''' <summary>The start in the child process: the window as Main creates it, then what it opened.</summary>
+    Public Shared Sub OpenAtStart()
+        Using boxes As New MessageBoxes, w As MainWindow = MainWindow.Open()
+            Console.Write(String.Join("|", New String() {w!m_filename, w!m_pointFileNameLbl.Text, w!m_viewWidth.value.ToString()}.Concat(boxes.said)))
+        End Using
+    End Sub
+
 #Region "Helpers"
 
     ''' <summary>The window as Main creates it, reached through its own (private) members.</summary>
