@@ -190,6 +190,62 @@ Public Class DocumentTemplateTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub AFailedSaveOrADocumentOfAnotherVersionLeavesTheWindowAsItWas()
+        Dim dir As String = NewFolder(), doc As String = Path.Combine(dir, "doc.xml")
+        Using boxes As New MessageBoxes, w As MainWindow = MainWindow.Open()
+            w.Run("saveDocument", Path.Combine(dir, "missing", "doc.xml"), New SoapFormatter)
+            Assert.True(String.IsNullOrEmpty(w!m_filename))
+            w.Run("saveDocument", doc, New SoapFormatter)
+            IO.File.WriteAllText(doc, IO.File.ReadAllText(doc).Replace("<m_version>1</m_version>", "<m_version>2</m_version>"))
+            w!m_viewWidth.value = 60.0F
+            w.Run("openDocument", doc, New SoapFormatter)
+            Assert.Equal(New String() {"An error prevented the file from being saved.", _
+                                       "The file could not be loaded.  It may be corrupted or of an invalid format."}, boxes.said)
+            Assert.Equal(60.0F, w!m_viewWidth.value)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ATemplateOfAnOpenedDocumentNamesNoFileForItsGridOrImage()
+        ' A document keeps its grid and image in itself, so its template starts a random grid and clears the overlay.
+        Dim dir As String = NewFolder(), grid As String = WriteGrid(dir), image As String = WriteImage(dir)
+        Dim doc As String = Path.Combine(dir, "doc.sw3dd"), file As String = Path.Combine(dir, "look.sw3dt")
+        Using w As MainWindow = MainWindow.Open()
+            w.Run("loadPoints", New _3DTopography.GRDPointStream(grid), grid)
+            w.Run("applyTexturer", image)
+            w.Run("saveDocument", doc, New BinaryFormatter)
+        End Using
+        Using w As MainWindow = MainWindow.Open()
+            w.Run("openDocument", doc, New BinaryFormatter)
+            Using writer As New StreamWriter(file)
+                Call New Templates.INIPersistence().writeTemplate(writer, w.form.generateTemplate())
+            End Using
+        End Using
+        Using boxes As New MessageBoxes, w As MainWindow = MainWindow.Open()
+            w.Run("loadPoints", New _3DTopography.GRDPointStream(grid), grid)
+            w.Run("applyTexturer", image)
+            w.Run("loadTemplate", file, Nothing)
+            Assert.Equal(New String() {"Would you like to clear the existing color list before applying the template settings?"}, boxes.said)
+            Assert.StartsWith("(Random) (", w!m_pointFileNameLbl.Text)
+            Assert.Equal("(None)", w!m_textureFileLbl.Text)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ATemplateNamingAMissingGridOrABrokenBoundaryLineSaysSoAndKeepsTheGrid()
+        Dim dir As String = NewFolder(), grid As String = WriteGrid(dir), file As String = Path.Combine(dir, "broken.sw3dt")
+        IO.File.WriteAllText(file, "[Grid File]" & vbLf & "Set=" & Path.Combine(dir, "gone.grd") & vbLf & "[Boundary Files]" & vbLf & "File 0=gone.bna" & vbLf)
+        Using boxes As New MessageBoxes, w As MainWindow = MainWindow.Open()
+            w.Run("loadPoints", New _3DTopography.GRDPointStream(grid), grid)
+            w.Run("loadTemplate", file, Nothing)
+            Assert.Equal(New String() {"The grid file """ & Path.Combine(dir, "gone.grd") & """ specified by the template could not be located.", _
+                                       "There was a syntax error in the template file's boundary files section"}, boxes.said)
+            Assert.Equal(grid & " (1.00 to 9.00)", w!m_pointFileNameLbl.Text)
+            Assert.Equal(0, w!m_boundaryList.numFiles)
+        End Using
+    End Sub
+
 #Region "Helpers"
 
     ''' <summary>The window as Main creates it, reached through its own (private) members.</summary>
