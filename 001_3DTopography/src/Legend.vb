@@ -494,7 +494,7 @@ Public Class Legend
             Case Positions.TopLeft
                 location = New Point(m_settings.padding, m_settings.padding)
             Case Positions.TopRight
-                location = New Point(clientSize.Width - regionSize.Width, m_settings.padding)
+                location = New Point(clientSize.Width - regionSize.Width - m_settings.padding, m_settings.padding)
         End Select
 
         Return New Rectangle(location, regionSize)
