@@ -293,6 +293,7 @@ Public Class BoundaryFileControl
     ' Tell the BoundaryFileList that the styling for this BoundaryFileControl
     ' has changed.  Caller must check for the m_ignoreEvents.
     Private Sub changed()
+        m_legendEdit.refreshGUI()
         If Not m_changedDelegate Is Nothing Then m_changedDelegate(Me, Nothing)
     End Sub
 

@@ -54,6 +54,8 @@ Public Class BoundaryDisplayOverlayTests
             ' The caption typed in the legend's entry for the file.
             checkBox(window, "m_displayLegendOpt").Checked = True
             Dim entry As Control = window.Controls.Find("m_displayLegendConfigPanel", True)(0).Controls.OfType(Of _3DTopography.BoundaryFileEntryControl)().Single()
+            Dim sample As Bitmap = CType(CType(entry.Controls.Find("m_pbStyle", True)(0), PictureBox).Image, Bitmap)
+            Assert.Contains(Color.Red.ToArgb, Enumerable.Range(0, sample.Width).Select(Function(x) sample.GetPixel(x, sample.Height \ 2).ToArgb))
             entry.Controls.Find("m_txtCaption", True)(0).Text = "Main roads"
             Assert.Equal("Main roads", list(0).legendString)
             Assert.Equal("Main roads", list(0).overrideString)
