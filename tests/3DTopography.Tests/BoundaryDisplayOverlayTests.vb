@@ -24,10 +24,9 @@ Public Class BoundaryDisplayOverlayTests
             window.Show()
             Application.DoEvents()
             Dim list As _3DTopography.BoundaryFileList = field(window, "m_boundaryList")
-            list.addFile(bna)     ' what the add button does with each file the dialog returns
-
             Dim panel As Control = window.Controls.Find("m_boundaryFilesPanel", True)(0)
             panel.Show()
+            Assert.Empty(addBoundaryFile(window, bna))
             Assert.Equal(1, list.numFiles)
             Assert.Contains(panel.Controls.OfType(Of TextBox)(), Function(t) t.Text = bna)
 
@@ -66,6 +65,40 @@ Public Class BoundaryDisplayOverlayTests
             Assert.Empty(panel.Controls.OfType(Of TextBox)())
             texture = redrawnTexture(window)
             Assert.Equal(Color.White.ToArgb, texture.GetPixel(geoPixel(window, 50, 10).X, geoPixel(window, 50, 10).Y).ToArgb)
+            window.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheAddButtonRefusesAFileTwiceAndOneWithoutDataAndADeletionClosesTheGap()
+        Dim dir As String = tempDir()
+        Dim roads As String = Path.Combine(dir, "roads.bna"), rivers As String = Path.Combine(dir, "rivers.bna")
+        Dim empty As String = Path.Combine(dir, "empty.bna")
+        File.WriteAllText(roads, """Road"","""",2" & vbLf & "10,10" & vbLf & "90,10" & vbLf)
+        File.WriteAllText(rivers, """River"","""",2" & vbLf & "10,90" & vbLf & "90,90" & vbLf)
+        File.WriteAllText(empty, "")
+        Using window As New _3DTopography.MainWindow2
+            window.Show()
+            Application.DoEvents()
+            Dim list As _3DTopography.BoundaryFileList = field(window, "m_boundaryList")
+            Dim panel As Control = window.Controls.Find("m_boundaryFilesPanel", True)(0)
+            panel.Show()
+            Assert.Empty(addBoundaryFile(window, roads))
+            Assert.Equal(New String() {"The file """ & roads & """ has already been added."}, addBoundaryFile(window, roads))
+            Assert.Equal(New String() {"The file """ & empty & """ does not contain any data that can be added to the current image."}, addBoundaryFile(window, empty))
+            Assert.Equal(1, list.numFiles)
+            Assert.Single(panel.Controls.OfType(Of TextBox)())
+
+            ' A second file stands below the first; deleting the first moves it up and leaves
+            ' only its line in the texture.
+            Assert.Empty(addBoundaryFile(window, rivers))
+            Assert.Equal(24, list(1).top)
+            panel.Controls.OfType(Of Button)().First(Function(b) b.Text = "X" And b.Top = 0).PerformClick()
+            Assert.Equal(rivers, list(0).filename)
+            Assert.Equal(0, list(0).top)
+            Dim texture As Bitmap = redrawnTexture(window)
+            Assert.Equal(Color.White.ToArgb, pixel(window, texture, 50, 10))
+            Assert.Equal(Color.Black.ToArgb, pixel(window, texture, 50, 90))
             window.Close()
         End Using
     End Sub
@@ -172,6 +205,46 @@ Public Class BoundaryDisplayOverlayTests
         End Using
     End Sub
 
+    <Fact>
+    Public Sub CornersOutOfOrderAskAgainTheDialogTakesOnlyARegionAndAFileThatIsNoImageIsReported()
+        Dim dir As String = tempDir()
+        Dim photo As String = Path.Combine(dir, "photo.bmp"), notImage As String = Path.Combine(dir, "notes.bmp")
+        Using image As New Bitmap(4, 4)
+            image.Save(photo, Imaging.ImageFormat.Bmp)
+        End Using
+        File.WriteAllText(notImage, "not an image")
+        Dim ini As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "3DD.INI")
+        For Each key As String() In New String()() {New String() {"exists", "true"}, New String() {"left", "80"}, _
+                                                    New String() {"right", "20"}, New String() {"top", "75"}, New String() {"bottom", "25"}}
+            INIWriter.INI.saveKey(ini, photo, key(0), key(1))
+        Next
+        Using window As New _3DTopography.MainWindow2
+            window.Show()
+            Application.DoEvents()
+            Dim okEnabled As New List(Of Boolean)
+            Dim shown As List(Of String) = withDialog(Of _3DTopography.SimpleTextureAligner)( _
+                Sub(dialog)
+                    Dim ok As Control = CType(dialog.AcceptButton, Control)
+                    dialog.Controls.Find("m_txtLeftX", True)(0).Text = "20"
+                    dialog.Controls.Find("m_txtRightX", True)(0).Text = "80"
+                    dialog.Controls.Find("m_txtTopY", True)(0).Text = "25"
+                    dialog.Controls.Find("m_txtBottomY", True)(0).Text = "75"
+                    okEnabled.Add(ok.Enabled)
+                    dialog.Controls.Find("m_txtTopY", True)(0).Text = "north"
+                    okEnabled.Add(ok.Enabled)
+                    calibrate(dialog, 20, 75, 80, 25)
+                End Sub, Sub() invoke(window, "applyTexturer", photo))
+            Assert.Empty(shown)
+            Assert.Equal(New Boolean() {False, False}, okEnabled)
+            Assert.Equal("20", INIWriter.INI.readINIString(ini, photo, "left", ""))
+
+            shown = withDialog(Of _3DTopography.SimpleTextureAligner)(Sub(dialog) dialog.Close(), Sub() invoke(window, "applyTexturer", notImage))
+            Assert.Equal(New String() {"An error prevented the texture from being loaded."}, shown)
+            Assert.Equal("(None)", window.Controls.Find("m_textureFileLbl", True)(0).Text)
+            window.Close()
+        End Using
+    End Sub
+
 #Region " Helpers "
 
     Private Shared Function combo(ByVal window As Form, ByVal name As String) As ComboBox
@@ -251,18 +324,35 @@ Public Class BoundaryDisplayOverlayTests
 
     ''' <summary>
     ''' Runs work, which opens a modal T; answer fills it in and closes it. Any other window that
-    ''' opens meanwhile is closed, and its caption is returned.
+    ''' opens meanwhile (a message box) is closed, and its text is returned.
     ''' </summary>
     Private Shared Function withDialog(Of T As Form)(ByVal answer As Action(Of T), ByVal work As Action) As List(Of String)
+        Return answering(Function(f) TypeOf f Is T, Sub(f) answer(CType(f, T)), work)
+    End Function
+
+    ''' <summary>Clicks the Add Boundary File button and chooses file in its file dialog.</summary>
+    Private Shared Function addBoundaryFile(ByVal window As Form, ByVal file As String) As List(Of String)
+        Dim panel As Control = window.Controls.Find("m_boundaryFilesPanel", True)(0)
+        Dim add As Button = panel.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Add Boundary File...")
+        Return answering(Function(f) f.GetType().Name = "DialogForm", _
+            Sub(dialog)
+                dialog.Controls.OfType(Of ComboBox)().Single(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+                dialog.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Open").PerformClick()
+            End Sub, AddressOf add.PerformClick)
+    End Function
+
+    Private Shared Function answering(ByVal isDialog As Func(Of Form, Boolean), ByVal answer As Action(Of Form), ByVal work As Action) As List(Of String)
         Dim others As New List(Of String)
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick, _
             Sub()
                 For Each open As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                    If TypeOf open Is T AndAlso open.Visible Then
-                        answer(CType(open, T))
-                    ElseIf open.Modal AndAlso Not TypeOf open Is T Then
-                        others.Add(open.Text)
+                    If Not open.Modal Or Not open.Visible Then Continue For
+                    If isDialog(open) Then
+                        answer(open)
+                    Else
+                        Dim text As FieldInfo = open.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
+                        others.Add(If(text Is Nothing, open.Text, CStr(text.GetValue(open))))
                         open.Close()
                     End If
                 Next
