@@ -199,10 +199,10 @@ Public Class GetAerialPhotoOnline
 			
 			' Ratios of tiles
 			location = Format (Now, df) &"Setting Ratios"
-			' Pixels per degree. For example, a 1000 pixel wide bitmap over 0.5 degrees of
-			' tiles gives 2000.
-			Dim ratw = record.Width / reg_rw
-			Dim rath = record.Height / reg_rh
+			' Pixels per degree of the region the bitmap covers. For example, a 1000 pixel wide
+			' bitmap over 0.5 degrees gives 2000.
+			Dim ratw = record.Width / m_region.width
+			Dim rath = record.Height / m_region.height
 			
 			location = Format (Now, df) &"Setting for Download"
 			m_lblSearching.Visible = False
@@ -225,7 +225,7 @@ Public Class GetAerialPhotoOnline
 			val &= vbCrLf &"yStart = " &Format (yStart, FifteenDigits)
 			val &= vbCrLf &"yEnd = " &Format (yEnd, FifteenDigits)
 			
-			Dim xpos As Single = CType (arBB.NorthWest.TileMeta.NorthWest.Lon, Single)
+			Dim xpos As Single = CType (arBB.NorthWest.TileMeta.NorthWest.Lon, Single) -rw
 			Dim ypos As Single
 			' Columns run from one tile west of the northwest tile to the northeast tile, and
 			' rows from one tile north of it down to the southwest row. That border is why
