@@ -309,7 +309,7 @@ Public Class BoundaryFileControl
         If m_ignoreEvents Then Exit Sub
 
         Dim styler As New LineStyles.PickLineStyle(Nothing)
-        styler.currentStyle = m_style
+        styler.currentStyle = LineStyles.PickLineStyle.restoreStyle(m_style.getSnapshot)
         If styler.ShowDialog(m_owner) = Windows.Forms.DialogResult.OK Then
             ' The style is replaced only on OK; cancelling leaves both the line and the preview
             ' unchanged.

@@ -70,7 +70,7 @@ Public Class BoundaryDisplayOverlayTests
     End Sub
 
     <Fact>
-    Public Sub TheAddButtonRefusesAFileTwiceAndOneWithoutDataAndADeletionClosesTheGap()
+    Public Sub TheAddButtonRefusesAFileTwiceAndOneWithoutDataACancelledStyleStaysAndADeletionClosesTheGap()
         Dim dir As String = tempDir()
         Dim roads As String = Path.Combine(dir, "roads.bna"), rivers As String = Path.Combine(dir, "rivers.bna")
         Dim empty As String = Path.Combine(dir, "empty.bna")
@@ -89,6 +89,16 @@ Public Class BoundaryDisplayOverlayTests
             Assert.Equal(1, list.numFiles)
             Assert.Single(panel.Controls.OfType(Of TextBox)())
 
+            ' A colour changed in the style dialog and then cancelled leaves the line as it was.
+            Dim preview As PictureBox = panel.Controls.OfType(Of PictureBox)().Single()
+            Assert.Empty(withDialog(Of LineStyles.PickLineStyle)( _
+                Sub(dialog)
+                    CType(dialog.currentStyle, LineStyles.LineStyleBase).color = Color.Blue
+                    dialog.CancelButton.PerformClick()
+                End Sub, _
+                Sub() invoke(preview, "OnDoubleClick", EventArgs.Empty)))
+            Assert.Equal(Color.Black.ToArgb, CType(list(0).style, LineStyles.LineStyleBase).color.ToArgb)
+
             ' A second file stands below the first; deleting the first moves it up and leaves
             ' only its line in the texture.
             Assert.Empty(addBoundaryFile(window, rivers))
@@ -100,6 +110,51 @@ Public Class BoundaryDisplayOverlayTests
             Assert.Equal(Color.White.ToArgb, pixel(window, texture, 50, 10))
             Assert.Equal(Color.Black.ToArgb, pixel(window, texture, 50, 90))
             window.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheImageEntryTakesItsCaptionAndVisibilityAndARenamedSectionIsKept()
+        Dim photo As String = Path.Combine(tempDir(), "valley.bmp")
+        Using image As New Bitmap(4, 4)
+            image.Save(photo, Imaging.ImageFormat.Bmp)
+        End Using
+        Dim ini As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "3DD.INI")
+        For Each key As String() In New String()() {New String() {"exists", "true"}, New String() {"left", "0"}, _
+                                                    New String() {"right", "100"}, New String() {"top", "100"}, New String() {"bottom", "0"}}
+            INIWriter.INI.saveKey(ini, photo, key(0), key(1))
+        Next
+        Dim overlayCell As Type = GetType(_3DTopography.MainWindow2).GetNestedType("ImageOverlayCell", BindingFlags.NonPublic)
+        Using window As New _3DTopography.MainWindow2
+            Try
+                window.Show()
+                Application.DoEvents()
+                Assert.Empty(withDialog(Of _3DTopography.SimpleTextureAligner)(Sub(dialog) dialog.Close(), Sub() invoke(window, "applyTexturer", photo)))
+                window.Controls.Find("m_displayPanel", True)(0).Show()
+                checkBox(window, "m_displayLegendOpt").Checked = True
+                combo(window, "m_displayLegendPosOpt").SelectedIndex = _3DTopography.Legend.Positions.TopLeft
+                Dim withName As Size = legendBox(redrawnTarget(window))
+
+                ' The image's entry in the legend panel: a long caption widens the box, and
+                ' unticking it drops its section.
+                Dim config As Control = window.Controls.Find("m_displayLegendConfigPanel", True)(0)
+                Dim entry As Control = config.Controls.OfType(Of _3DTopography.BasicLegendEntryControl)().Single()
+                entry.Controls.Find("m_txtText", True)(0).Text = "An aerial photograph of the whole valley"
+                Dim withCaption As Size = legendBox(redrawnTarget(window))
+                Assert.True(withCaption.Width > withName.Width)
+                CType(entry.Controls.Find("m_chkVisible", True)(0), CheckBox).Checked = False
+                Assert.True(legendBox(redrawnTarget(window)).Height < withCaption.Height)
+
+                ' A section's heading is renamed in its box; the separators of the saved names
+                ' cannot enter.
+                config.Controls.OfType(Of TextBox)().Single(Function(t) t.Text = "Grid Data").Text = "Grid=Info;x"
+                Assert.Equal("Grid Data=Grid_Info_x", _3DTopography.Legend.sectionRemapTemplateString)
+            Finally
+                _3DTopography.Legend.sectionRemapTemplateString = "(Default)"
+                overlayCell.GetProperty("staticCaption").SetValue(Nothing, "", Nothing)
+                overlayCell.GetProperty("staticVisible").SetValue(Nothing, True, Nothing)
+                window.Close()
+            End Try
         End Using
     End Sub
 
