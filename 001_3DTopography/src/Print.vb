@@ -166,10 +166,11 @@ Public Class Print
             m_printer = printDlg.PrinterSettings
             m_doc.PrinterSettings = m_printer
             m_printerLbl.Text = m_printer.PrinterName
-            ' Clearing and then reassigning the document makes the preview lay out the pages again
-            ' with the new printer settings.
+            ' The preview lays out the pages again with the new printer settings (reassigning the
+            ' document alone does not do that under Mono, so the preview is invalidated too).
             m_preview.Document = Nothing
             m_preview.Document = m_doc
+            m_preview.InvalidatePreview()
             m_preview.AutoZoom = True
         End If
     End Sub
@@ -184,6 +185,7 @@ Public Class Print
         If pageDlg.ShowDialog(Me) = DialogResult.OK Then
             m_preview.Document = Nothing
             m_preview.Document = m_doc
+            m_preview.InvalidatePreview()
             m_preview.AutoZoom = True
         End If
     End Sub
@@ -192,12 +194,15 @@ Public Class Print
         If m_preview.Document IsNot Nothing Then
             m_preview.Document = Nothing
             m_preview.Document = m_doc
+            m_preview.InvalidatePreview()
             m_preview.AutoZoom = True
         End If
     End Sub
 
     Private Sub m_cmdOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles m_cmdOK.Click
         ' This prints straight away. The form then closes because m_cmdOK has DialogResult.OK.
+        ' Mono's preview leaves its own controller on the document, so the printer's is set back.
+        m_doc.PrintController = New PrintControllerWithStatusDialog(New StandardPrintController)
         m_doc.Print()
     End Sub
 End Class
