@@ -106,7 +106,7 @@ Public Class Print
             Case 0, 1, 2
                 ' A top title leaves a 10 unit gap, and the image gets the rest of the margin
                 ' height below it.
-                Return New Rectangle(pageBounds.Left, CInt(textRect.Top + textRect.Height + 10), pageBounds.Width, CInt(pageBounds.Height - textRect.Top - textRect.Height - 10))
+                Return New Rectangle(pageBounds.Left, CInt(textRect.Top + textRect.Height + 10), pageBounds.Width, CInt(pageBounds.Bottom - textRect.Top - textRect.Height - 10))
             Case Else
                 ' A bottom title keeps the image at the top margin and shortens it by the title
                 ' height plus the 10 unit gap.

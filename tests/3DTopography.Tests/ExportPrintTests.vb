@@ -29,7 +29,11 @@ Public Class ExportPrintTests
                 Dim file As String = Path.Combine(ms_folder, "display." & extensions(i))
                 IO.File.Delete(file)
                 Dim index As Integer = i
-                WhenShown("Export Image", Sub(dialog As Form) SaveAs(dialog, file, index))
+                WhenShown("Export Image", Sub(dialog As Form)
+                                              ' After the first export the dialog opens in its folder (kept under Directories/Export).
+                                              If index > 0 Then Assert.Equal(Path.GetFileName(ms_folder), dialog.Controls.OfType(Of ComboBox)().Last().Text)
+                                              SaveAs(dialog, file, index)
+                                          End Sub)
                 Click(window.Controls.Find("m_displayExportCmd", True)(0))
                 Check()
                 Using picture As New Bitmap(file)
@@ -85,6 +89,113 @@ Public Class ExportPrintTests
         Assert.StartsWith("%!PS", IO.File.ReadAllText(file))
         Assert.Contains("%%Pages: 1", IO.File.ReadAllText(file))
     End Sub
+
+    ' Print.vb's layout, on the page the preview draws: without a title the image is the largest
+    ' that fits the margins, scaled by the slider, and placed by the position list.
+    <Fact>
+    Public Sub TheImageFitsTheMarginsScalesWithTheSliderAndTakesItsPosition()
+        Using print As New _3DTopography.Print(Filled(300, 150))
+            CType(print.Controls.Find("m_chkShowTitle", True)(0), CheckBox).Checked = False
+            Dim slider As TrackBar = CType(print.Controls.Find("m_sldImageSize", True)(0), TrackBar)
+            Dim position As ComboBox = CType(print.Controls.Find("m_cboImgPos", True)(0), ComboBox)
+            Dim m As Rectangle
+            Dim image As Rectangle = Box(PreviewPage(print, m), AddressOf IsBlue)
+            Assert.InRange(image.Width, m.Width - 2, m.Width)
+            Assert.InRange(image.Top + image.Height \ 2 - (m.Top + m.Height \ 2), -2, 2)
+            slider.Value = 50
+            Dim w As Integer = m.Width \ 2, h As Integer = m.Width \ 4
+            For i As Integer = 0 To 8
+                position.SelectedIndex = i
+                image = Box(PreviewPage(print, m), AddressOf IsBlue)
+                Dim x() As Integer = {m.Left, m.Left + m.Width \ 2 - w \ 2, m.Right - w}
+                Dim y() As Integer = {m.Top, m.Top + m.Height \ 2 - h \ 2, m.Bottom - h}
+                Assert.True(Math.Abs(image.Left - x(i Mod 3)) <= 2 And Math.Abs(image.Top - y(i \ 3)) <= 2 And Math.Abs(image.Width - w) <= 2, _
+                            position.Text & ": " & image.ToString())
+            Next
+            slider.Value = 0
+            Assert.True(Box(PreviewPage(print, m), AddressOf IsBlue).IsEmpty)
+        End Using
+    End Sub
+
+    ' A title sits at its place inside the margins, 10 units from the image, which gets the rest
+    ' of the margins; a long title is cut at the margins.
+    <Fact>
+    Public Sub TheTitleTakesItsPlaceAndTheImageTheRestOfTheMargins()
+        Using print As New _3DTopography.Print(Filled(400, 200))
+            Dim title As Control = print.Controls.Find("m_txtTitle", True)(0)
+            Dim place As ComboBox = CType(print.Controls.Find("m_cboTitleLoc", True)(0), ComboBox)
+            Dim position As ComboBox = CType(print.Controls.Find("m_cboImgPos", True)(0), ComboBox)
+            Dim m As Rectangle
+            title.Text = "Ridge"
+            place.SelectedIndex = 1
+            position.SelectedIndex = 7
+            Dim page As Bitmap = PreviewPage(print, m)
+            Dim text As Rectangle = Box(page, AddressOf IsDark), image As Rectangle = Box(page, AddressOf IsBlue)
+            Assert.True(text.Top >= m.Top And text.Bottom + 10 <= image.Top, "top title " & text.ToString() & " image " & image.ToString())
+            Assert.InRange(text.Left + text.Width \ 2 - (m.Left + m.Width \ 2), -3, 3)
+            Assert.InRange(image.Bottom, m.Bottom - 2, m.Bottom)
+            place.SelectedIndex = 5
+            position.SelectedIndex = 1
+            page = PreviewPage(print, m)
+            text = Box(page, AddressOf IsDark)
+            image = Box(page, AddressOf IsBlue)
+            Assert.True(text.Right <= m.Right And text.Right > m.Right - 10 And text.Bottom <= m.Bottom And text.Bottom > m.Bottom - 30, "bottom-right title " & text.ToString())
+            Assert.True(Math.Abs(image.Top - m.Top) <= 2 And image.Bottom + 10 <= text.Top, "image " & image.ToString())
+            title.Text = String.Join(" ", Enumerable.Repeat("Ridge", 60))
+            place.SelectedIndex = 0
+            text = Box(PreviewPage(print, m), AddressOf IsDark)
+            Assert.True(text.Left >= m.Left And text.Right <= m.Right, "long title " & text.ToString())
+        End Using
+    End Sub
+
+    Private Shared Function Filled(ByVal width As Integer, ByVal height As Integer) As Bitmap
+        Dim b As New Bitmap(width, height)
+        Using g As Graphics = Graphics.FromImage(b)
+            g.Clear(Color.Blue)
+        End Using
+        Return b
+    End Function
+
+    ' The page as the preview draws it, and the margins it was drawn in.
+    Private Shared Function PreviewPage(ByVal print As Form, ByRef margins As Rectangle) As Bitmap
+        Dim doc As PrintDocument = Document(print)
+        Dim preview As New PreviewPrintController
+        Dim m As Rectangle
+        Dim handler As PrintPageEventHandler = Sub(s As Object, e As PrintPageEventArgs) m = e.MarginBounds
+        AddHandler doc.PrintPage, handler
+        doc.PrintController = preview
+        doc.Print()
+        RemoveHandler doc.PrintPage, handler
+        margins = m
+        Return New Bitmap(preview.GetPreviewPageInfo()(0).Image)
+    End Function
+
+    ' The bounds of the pixels that pass.
+    Private Shared Function Box(ByVal page As Bitmap, ByVal pass As Func(Of Color, Boolean)) As Rectangle
+        Dim left As Integer = Integer.MaxValue, top As Integer = Integer.MaxValue, right As Integer = -1, bottom As Integer = -1
+        Dim data As BitmapData = page.LockBits(New Rectangle(Point.Empty, page.Size), ImageLockMode.ReadOnly, PixelFormat.Format32bppArgb)
+        Dim pixels(page.Width * page.Height - 1) As Integer
+        Runtime.InteropServices.Marshal.Copy(data.Scan0, pixels, 0, pixels.Length)
+        page.UnlockBits(data)
+        For y As Integer = 0 To page.Height - 1
+            For x As Integer = 0 To page.Width - 1
+                If pass(Color.FromArgb(pixels(y * page.Width + x))) Then
+                    left = Math.Min(left, x) : right = Math.Max(right, x + 1)
+                    top = Math.Min(top, y) : bottom = Math.Max(bottom, y + 1)
+                End If
+            Next
+        Next
+        If right < 0 Then Return Rectangle.Empty
+        Return Rectangle.FromLTRB(left, top, right, bottom)
+    End Function
+
+    Private Shared Function IsBlue(ByVal c As Color) As Boolean
+        Return c.A > 128 And c.B > 200 And c.R < 60 And c.G < 60
+    End Function
+
+    Private Shared Function IsDark(ByVal c As Color) As Boolean
+        Return c.A > 128 And c.R < 100 And c.G < 100 And c.B < 100
+    End Function
 
     ' Runs action once a visible form with this title is open (a dialog shown by the caller's next
     ' step). What fails inside is kept for Check; a form that never shows closes the top one.
