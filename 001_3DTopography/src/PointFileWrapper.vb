@@ -296,6 +296,15 @@ Public Class PointFileWrapper
         Public Function nextPoint() As PointStream.Point3D Implements PointStream.nextPoint
             With m_wrapper
                 If m_curRow >= .m_rows Then Return Nothing
+                ' Squares that hold no point are passed over.
+                Do While .m_pts(m_curRow, m_curCol).numPoints = 0
+                    m_curCol += 1
+                    If m_curCol >= .m_cols Then
+                        m_curCol = 0
+                        m_curRow += 1
+                        If m_curRow >= .m_rows Then Return Nothing
+                    End If
+                Loop
                 Dim pt As PointStream.Point3D = .m_pts(m_curRow, m_curCol).point(m_curPoint)
                 m_curPoint += 1
                 If m_curPoint >= .m_pts(m_curRow, m_curCol).numPoints Then

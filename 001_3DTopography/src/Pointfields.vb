@@ -137,10 +137,10 @@ Public Class GRDPointStream : Implements OrthogonalPointStream
         m_maxY = getNext()
         m_minZ = getNext()
         m_maxZ = getNext()
-        ' Same spacing rule as the generated grids: 0 to 100 over 10 columns gives x at 0, 10, up
-        ' to 90.
-        m_colWidth = (m_maxX - m_minX) / m_cols
-        m_rowHeight = (m_maxY - m_minY) / m_rows
+        ' The header's x and y ranges are those of the first and last nodes: 0 to 100 over 11
+        ' columns gives x at 0, 10, up to 100.
+        m_colWidth = (m_maxX - m_minX) / (m_cols - 1)
+        m_rowHeight = (m_maxY - m_minY) / (m_rows - 1)
     End Sub
 
     Public ReadOnly Property zMin() As Single
@@ -179,7 +179,7 @@ Public Class GRDPointStream : Implements OrthogonalPointStream
 
     Public Function x2NearestCol(ByVal x As Single) As Integer Implements OrthogonalPointStream.x2NearestCol
         If x < m_minX Or x > m_maxX Then Throw New ArgumentOutOfRangeException()
-        ' Rounds like RandomPointStream: halves go to even, and x equal to maxX gives numCols.
+        ' Rounds like RandomPointStream: halves go to even, and x equal to maxX gives numCols - 1.
         Return CType((x - m_minX) / m_colWidth, Integer)
     End Function
 
@@ -217,14 +217,14 @@ Public Class GRDPointStream : Implements OrthogonalPointStream
     End Property
 
     ''' <summary>
-    ''' Only spaces separate tokens; Trim strips line breaks at a token's ends. Reaching end of file
-    ''' ends the current token and drops the reader.
+    ''' Spaces, tabs and line breaks separate tokens. Reaching end of file ends the current token
+    ''' and drops the reader.
     ''' </summary>
     Private Function getNext() As String
         Dim tChar As Char = " "
         Do
             tChar = m_stream.ReadChar
-        Loop Until tChar <> " "
+        Loop Until Not Char.IsWhiteSpace(tChar)
         getNext = tChar
         Do
             Try
@@ -239,7 +239,7 @@ Public Class GRDPointStream : Implements OrthogonalPointStream
                 End Try
                 Exit Do
             End Try
-        Loop Until tChar = " "
+        Loop Until Char.IsWhiteSpace(tChar)
         getNext = getNext.Trim
     End Function
 End Class
