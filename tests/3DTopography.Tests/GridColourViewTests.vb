@@ -164,6 +164,8 @@ Public Class GridColourViewTests
             With device.Transform.World
                 Assert.Equal(New Single() {120, 150, 40, 30, -20}, New Single() {.M11, .M22, .M33, .M41, .M42})
             End With
+            w!m_viewRoll.value = 90.0F ' the width's axis turns to y
+            Assert.Equal(120.0, Math.Round(device.Transform.World.M12, 3))
 
             For Each mode As String() In {New String() {"m_displayNormalOpt", "Normal"}, New String() {"m_displayPointsOpt", "Verticies"}, _
                                           New String() {"m_displayWireframeOpt", "Wireframe"}}
