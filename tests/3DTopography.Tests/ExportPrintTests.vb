@@ -8,7 +8,8 @@ Imports System.Reflection
 ''' <summary>
 ''' Export (the display captured by CaptureStep to bmp/jpg/gif/png/tiff) and print (the Print
 ''' window: preview, page setup, title, image position and size), run from MainWindow2's own
-''' buttons. Printing needs a print queue (CUPS) on this OS; the page goes to the preview or a file.
+''' buttons. Under Mono printing needs an installed CUPS queue (print-queue.sh beside this file sets
+''' one up); the page goes to the preview or to a file.
 ''' </summary>
 Public Class ExportPrintTests
 
