@@ -82,9 +82,15 @@ Public Class DocumentTemplateTests
             w!m_lightOption.Checked = True
             w!m_lightW.Checked = True
             w!m_redrawAlwaysOpt.Checked = True
-            ' Make Template: the dialog's OK generates the template of the checked classes, which is written as INI.
+            ' Make Template: Redraw, the last class, is unchecked; OK generates the template of the rest, written as INI.
+            Dim dialog As New Templates.SaveTemplateDialog(w.form)
+            w.form.BeginInvoke(New MethodInvoker(Sub()
+                                                     dialog.Controls.OfType(Of CheckedListBox).Single().SetItemChecked(8, False)
+                                                     dialog.AcceptButton.PerformClick()
+                                                 End Sub))
+            Assert.Equal(DialogResult.OK, dialog.ShowDialog(w.form))
             Using writer As New StreamWriter(file)
-                Call New Templates.INIPersistence().writeTemplate(writer, w.form.generateTemplate())
+                Call New Templates.INIPersistence().writeTemplate(writer, dialog.template)
             End Using
             Assert.Empty(boxes.said)
         End Using
@@ -99,7 +105,8 @@ Public Class DocumentTemplateTests
             Assert.Equal(colors, w!m_colorList.numColors)
             Assert.Equal(bna, w!m_boundaryList.file(0).filename)
             Assert.Equal(image, w!m_textureFileLbl.Text)
-            Assert.True(w!m_displayPointsOpt.Checked And w!m_lightOption.Checked And w!m_lightW.Checked And w!m_redrawAlwaysOpt.Checked)
+            Assert.True(w!m_displayPointsOpt.Checked And w!m_lightOption.Checked And w!m_lightW.Checked)
+            Assert.False(w!m_redrawAlwaysOpt.Checked)
             Assert.False(w!m_viewLockAspectOpt.Checked)
             Assert.Equal(60.0F, w!m_viewWidth.value)
         End Using
