@@ -6,56 +6,46 @@ Imports System.Reflection
 
 ''' <summary>
 ''' Boundary files, the display options (compass, legend, frame) and the image overlay, each driven
-''' through MainWindow2's own controls and handlers as Main creates the window (behind the licence
-''' check). Dialogs are answered from a timer; any other window that opens (a message box) is closed
-''' and its caption kept, so a test fails instead of hanging.
+''' through MainWindow2's own controls as Main creates the window (behind the licence check).
+''' Dialogs are answered from a timer; any other window that opens (a message box) is closed and
+''' its text kept, so a test fails instead of hanging.
 ''' </summary>
 Public Class BoundaryDisplayOverlayTests
 
     <Fact>
     Public Sub ABoundaryFileIsDrawnIntoTheSurfaceTexturePickedAStyleCaptionedAndDeleted()
-        Dim dir As String = tempDir()
-        Dim bna As String = Path.Combine(dir, "roads.bna")
         ' An open line across the bottom and up the right of the 0..100 start-up grid, and a point
         ' (a single pair, which makes no line).
-        File.WriteAllText(bna, """Road"",""A"",-3" & vbLf & "10,10" & vbLf & "90,10" & vbLf & "90,90" & vbLf & _
-                               """Well"","""",1" & vbLf & "50,50" & vbLf)
-        Using window As New _3DTopography.MainWindow2
-            window.Show()
-            Application.DoEvents()
+        Dim bna As String = writeFile("roads.bna", """Road"",""A"",-3" & vbLf & "10,10" & vbLf & "90,10" & vbLf & "90,90" & vbLf & _
+                                                   """Well"","""",1" & vbLf & "50,50" & vbLf)
+        Using window As Form = newWindow()
             Dim list As _3DTopography.BoundaryFileList = field(window, "m_boundaryList")
-            Dim panel As Control = window.Controls.Find("m_boundaryFilesPanel", True)(0)
-            panel.Show()
+            Dim panel As Control = find(window, "m_boundaryFilesPanel")
             Assert.Empty(addBoundaryFile(window, bna))
             Assert.Equal(1, list.numFiles)
             Assert.Contains(panel.Controls.OfType(Of TextBox)(), Function(t) t.Text = bna)
-
-            Dim texture As Bitmap = redrawnTexture(window)
-            Assert.Equal(Color.Black.ToArgb, texture.GetPixel(geoPixel(window, 50, 10).X, geoPixel(window, 50, 10).Y).ToArgb)
-            Assert.Equal(Color.White.ToArgb, texture.GetPixel(geoPixel(window, 50, 50).X, geoPixel(window, 50, 50).Y).ToArgb)
+            Assert.Equal(Color.Black.ToArgb, pixel(window, redrawnTexture(window), 50, 10))
+            Assert.Equal(Color.White.ToArgb, pixel(window, redrawnTexture(window), 50, 50))
 
             ' Double-clicking the style preview opens PickLineStyle; a red line is chosen.
-            Dim preview As PictureBox = panel.Controls.OfType(Of PictureBox)().Single()
-            Dim shown As List(Of String) = withDialog(Of LineStyles.PickLineStyle)( _
+            Assert.Empty(pickStyle(panel, _
                 Sub(dialog)
                     Dim red As New LineStyles.DashedLineStyle
                     red.color = Color.Red
                     dialog.currentStyle = red
                     dialog.AcceptButton.PerformClick()
-                End Sub, _
-                Sub() invoke(preview, "OnDoubleClick", EventArgs.Empty))
-            Assert.Empty(shown)
+                End Sub))
             Assert.IsType(Of LineStyles.DashedLineStyle)(list(0).style)
-            texture = redrawnTexture(window)
+            Dim texture As Bitmap = redrawnTexture(window)
             Dim p As Point = geoPixel(window, 90, 50)
             Assert.Contains(Color.Red.ToArgb, Enumerable.Range(p.Y - 20, 40).Select(Function(y) texture.GetPixel(p.X, y).ToArgb))
 
-            ' The caption typed in the legend's entry for the file.
+            ' The file's entry in the legend panel shows the new style and takes a caption.
             checkBox(window, "m_displayLegendOpt").Checked = True
-            Dim entry As Control = window.Controls.Find("m_displayLegendConfigPanel", True)(0).Controls.OfType(Of _3DTopography.BoundaryFileEntryControl)().Single()
-            Dim sample As Bitmap = CType(CType(entry.Controls.Find("m_pbStyle", True)(0), PictureBox).Image, Bitmap)
+            Dim entry As Control = find(window, "m_displayLegendConfigPanel").Controls.OfType(Of _3DTopography.BoundaryFileEntryControl)().Single()
+            Dim sample As Bitmap = CType(CType(find(entry, "m_pbStyle"), PictureBox).Image, Bitmap)
             Assert.Contains(Color.Red.ToArgb, Enumerable.Range(0, sample.Width).Select(Function(x) sample.GetPixel(x, sample.Height \ 2).ToArgb))
-            entry.Controls.Find("m_txtCaption", True)(0).Text = "Main roads"
+            find(entry, "m_txtCaption").Text = "Main roads"
             Assert.Equal("Main roads", list(0).legendString)
             Assert.Equal("Main roads", list(0).overrideString)
 
@@ -63,26 +53,18 @@ Public Class BoundaryDisplayOverlayTests
             panel.Controls.OfType(Of Button)().Single(Function(b) b.Text = "X").PerformClick()
             Assert.Equal(0, list.numFiles)
             Assert.Empty(panel.Controls.OfType(Of TextBox)())
-            texture = redrawnTexture(window)
-            Assert.Equal(Color.White.ToArgb, texture.GetPixel(geoPixel(window, 50, 10).X, geoPixel(window, 50, 10).Y).ToArgb)
-            window.Close()
+            Assert.Equal(Color.White.ToArgb, pixel(window, redrawnTexture(window), 50, 10))
         End Using
     End Sub
 
     <Fact>
     Public Sub TheAddButtonRefusesAFileTwiceAndOneWithoutDataACancelledStyleStaysAndADeletionClosesTheGap()
-        Dim dir As String = tempDir()
-        Dim roads As String = Path.Combine(dir, "roads.bna"), rivers As String = Path.Combine(dir, "rivers.bna")
-        Dim empty As String = Path.Combine(dir, "empty.bna")
-        File.WriteAllText(roads, """Road"","""",2" & vbLf & "10,10" & vbLf & "90,10" & vbLf)
-        File.WriteAllText(rivers, """River"","""",2" & vbLf & "10,90" & vbLf & "90,90" & vbLf)
-        File.WriteAllText(empty, "")
-        Using window As New _3DTopography.MainWindow2
-            window.Show()
-            Application.DoEvents()
+        Dim roads As String = writeFile("roads.bna", """Road"","""",2" & vbLf & "10,10" & vbLf & "90,10" & vbLf)
+        Dim rivers As String = writeFile("rivers.bna", """River"","""",2" & vbLf & "10,90" & vbLf & "90,90" & vbLf)
+        Dim empty As String = writeFile("empty.bna", "")
+        Using window As Form = newWindow()
             Dim list As _3DTopography.BoundaryFileList = field(window, "m_boundaryList")
-            Dim panel As Control = window.Controls.Find("m_boundaryFilesPanel", True)(0)
-            panel.Show()
+            Dim panel As Control = find(window, "m_boundaryFilesPanel")
             Assert.Empty(addBoundaryFile(window, roads))
             Assert.Equal(New String() {"The file """ & roads & """ has already been added."}, addBoundaryFile(window, roads))
             Assert.Equal(New String() {"The file """ & empty & """ does not contain any data that can be added to the current image."}, addBoundaryFile(window, empty))
@@ -90,13 +72,11 @@ Public Class BoundaryDisplayOverlayTests
             Assert.Single(panel.Controls.OfType(Of TextBox)())
 
             ' A colour changed in the style dialog and then cancelled leaves the line as it was.
-            Dim preview As PictureBox = panel.Controls.OfType(Of PictureBox)().Single()
-            Assert.Empty(withDialog(Of LineStyles.PickLineStyle)( _
+            Assert.Empty(pickStyle(panel, _
                 Sub(dialog)
                     CType(dialog.currentStyle, LineStyles.LineStyleBase).color = Color.Blue
                     dialog.CancelButton.PerformClick()
-                End Sub, _
-                Sub() invoke(preview, "OnDoubleClick", EventArgs.Empty)))
+                End Sub))
             Assert.Equal(Color.Black.ToArgb, CType(list(0).style, LineStyles.LineStyleBase).color.ToArgb)
 
             ' A second file stands below the first; deleting the first moves it up and leaves
@@ -109,118 +89,19 @@ Public Class BoundaryDisplayOverlayTests
             Dim texture As Bitmap = redrawnTexture(window)
             Assert.Equal(Color.White.ToArgb, pixel(window, texture, 50, 10))
             Assert.Equal(Color.Black.ToArgb, pixel(window, texture, 50, 90))
-            window.Close()
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub TheImageEntryTakesItsCaptionAndVisibilityAndARenamedSectionIsKept()
-        Dim photo As String = Path.Combine(tempDir(), "valley.bmp")
-        Using image As New Bitmap(4, 4)
-            image.Save(photo, Imaging.ImageFormat.Bmp)
-        End Using
-        Dim ini As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "3DD.INI")
-        For Each key As String() In New String()() {New String() {"exists", "true"}, New String() {"left", "0"}, _
-                                                    New String() {"right", "100"}, New String() {"top", "100"}, New String() {"bottom", "0"}}
-            INIWriter.INI.saveKey(ini, photo, key(0), key(1))
-        Next
-        Dim overlayCell As Type = GetType(_3DTopography.MainWindow2).GetNestedType("ImageOverlayCell", BindingFlags.NonPublic)
-        Using window As New _3DTopography.MainWindow2
-            Try
-                window.Show()
-                Application.DoEvents()
-                Assert.Empty(withDialog(Of _3DTopography.SimpleTextureAligner)(Sub(dialog) dialog.Close(), Sub() invoke(window, "applyTexturer", photo)))
-                window.Controls.Find("m_displayPanel", True)(0).Show()
-                checkBox(window, "m_displayLegendOpt").Checked = True
-                combo(window, "m_displayLegendPosOpt").SelectedIndex = _3DTopography.Legend.Positions.TopLeft
-                Dim withName As Size = legendBox(redrawnTarget(window))
-
-                ' The image's entry in the legend panel: a long caption widens the box, and
-                ' unticking it drops its section.
-                Dim config As Control = window.Controls.Find("m_displayLegendConfigPanel", True)(0)
-                Dim entry As Control = config.Controls.OfType(Of _3DTopography.BasicLegendEntryControl)().Single()
-                entry.Controls.Find("m_txtText", True)(0).Text = "An aerial photograph of the whole valley"
-                Dim withCaption As Size = legendBox(redrawnTarget(window))
-                Assert.True(withCaption.Width > withName.Width)
-                CType(entry.Controls.Find("m_chkVisible", True)(0), CheckBox).Checked = False
-                Assert.True(legendBox(redrawnTarget(window)).Height < withCaption.Height)
-
-                ' A section's heading is renamed in its box; the separators of the saved names
-                ' cannot enter.
-                config.Controls.OfType(Of TextBox)().Single(Function(t) t.Text = "Grid Data").Text = "Grid=Info;x"
-                Assert.Equal("Grid Data=Grid_Info_x", _3DTopography.Legend.sectionRemapTemplateString)
-            Finally
-                _3DTopography.Legend.sectionRemapTemplateString = "(Default)"
-                overlayCell.GetProperty("staticCaption").SetValue(Nothing, "", Nothing)
-                overlayCell.GetProperty("staticVisible").SetValue(Nothing, True, Nothing)
-                window.Close()
-            End Try
-        End Using
-    End Sub
-
-    <Fact>
-    Public Sub AnImageOverlayIsCalibratedKeptIn3DDIniDrawnReconfiguredAndCleared()
-        Dim photo As String = Path.Combine(tempDir(), "photo.bmp")
-        Using red As New Bitmap(8, 8)
-            Using g As Graphics = Graphics.FromImage(red)
-                g.Clear(Color.Red)
-            End Using
-            red.Save(photo, Imaging.ImageFormat.Bmp)
-        End Using
-        Dim ini As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "3DD.INI")
-        Using window As New _3DTopography.MainWindow2
-            window.Show()
-            Application.DoEvents()
-            window.Controls.Find("m_texturePanel", True)(0).Show()
-
-            ' What Load... does with the file its dialog returns: 3DD.INI knows nothing of it yet,
-            ' so the aligner asks for its corners.
-            Dim shown As List(Of String) = withDialog(Of _3DTopography.SimpleTextureAligner)( _
-                Sub(dialog) calibrate(dialog, 25, 75, 75, 25), Sub() invoke(window, "applyTexturer", photo))
-            Assert.Empty(shown)
-            Assert.Equal(photo, window.Controls.Find("m_textureFileLbl", True)(0).Text)
-            Assert.Equal(New String() {"true", "25", "75", "75", "25"}, _
-                         New String() {"exists", "left", "top", "right", "bottom"}.Select(Function(k) INIWriter.INI.readINIString(ini, photo, k, "")))
-            Dim texture As Bitmap = redrawnTexture(window)
-            Assert.Equal(Color.Red.ToArgb, pixel(window, texture, 50, 50))
-            Assert.Equal(Color.White.ToArgb, pixel(window, texture, 10, 50))
-
-            ' Configure... moves the left edge to 0; the new corner is kept in 3DD.INI.
-            shown = withDialog(Of _3DTopography.SimpleTextureAligner)( _
-                Sub(dialog) calibrate(dialog, 0, 75, 75, 25), _
-                Sub() CType(window.Controls.Find("m_textureConfigCmd", True)(0), Button).PerformClick())
-            Assert.Empty(shown)
-            Assert.Equal("0", INIWriter.INI.readINIString(ini, photo, "left", ""))
-            Assert.Equal(Color.Red.ToArgb, pixel(window, redrawnTexture(window), 10, 50))
-
-            ' Clear takes the image off the surface.
-            CType(window.Controls.Find("m_textureClearCmd", True)(0), Button).PerformClick()
-            Assert.Equal("(None)", window.Controls.Find("m_textureFileLbl", True)(0).Text)
-            Assert.False(window.Controls.Find("m_textureConfigCmd", True)(0).Enabled)
-            Assert.Equal(Color.White.ToArgb, pixel(window, redrawnTexture(window), 50, 50))
-
-            ' Loaded again, the image takes its corners from 3DD.INI and asks nothing.
-            shown = withDialog(Of _3DTopography.SimpleTextureAligner)( _
-                Sub(dialog) dialog.Close(), Sub() invoke(window, "applyTexturer", photo))
-            Assert.Empty(shown)
-            Assert.Equal(Color.Red.ToArgb, pixel(window, redrawnTexture(window), 10, 50))
-            window.Close()
         End Using
     End Sub
 
     <Fact>
     Public Sub CompassLegendAndFrameFollowTheDisplayOptions()
-        Using window As New _3DTopography.MainWindow2
-            window.Show()
-            Application.DoEvents()
-            window.Controls.Find("m_displayPanel", True)(0).Show()
+        Using window As Form = newWindow()
             Dim renderer As _3DTopography.Renderer = field(window, "m_renderer")
-            Dim target As Control = window.Controls.Find("m_renderTarget", True)(0)
+            Dim target As Control = find(window, "m_renderTarget")
 
             ' The compass, shown at Top-Right, is placed 50 in from that corner of the view.
             checkBox(window, "m_displayCompassOpt").Checked = True
             combo(window, "m_displayCompassPosOpt").SelectedIndex = _3DTopography.Compass.Positions.TopRight
-            redrawnTarget(window)
+            redrawnView(window)
             Assert.True(renderer.containsElement(field(window, "m_compass")))
             Assert.Equal(target.Width / 2.0F - 50, renderer.device.Transform.World.M41)
             Assert.Equal(target.Height / 2.0F - 50, renderer.device.Transform.World.M42)
@@ -231,21 +112,21 @@ Public Class BoundaryDisplayOverlayTests
             ' in its panel adds a row to it.
             checkBox(window, "m_displayLegendOpt").Checked = True
             combo(window, "m_displayLegendPosOpt").SelectedIndex = _3DTopography.Legend.Positions.TopLeft
-            Dim nameOnly As Size = legendBox(redrawnTarget(window))
+            Dim nameOnly As Size = legendBox(redrawnView(window))
             Assert.True(nameOnly.Height > 0)
-            Dim config As Control = window.Controls.Find("m_displayLegendConfigPanel", True)(0)
-            Dim numRows As Control = config.Controls.OfType(Of _3DTopography.ModifyVisibleLegendControl)().Single(Function(c) c.entry.caption.StartsWith("Num Rows"))
-            CType(numRows.Controls.Find("m_chkVisible", True)(0), CheckBox).Checked = True
-            Assert.True(legendBox(redrawnTarget(window)).Height > nameOnly.Height)
+            Dim numRows As Control = find(window, "m_displayLegendConfigPanel").Controls.OfType(Of _3DTopography.ModifyVisibleLegendControl)() _
+                                         .Single(Function(c) c.entry.caption.StartsWith("Num Rows"))
+            checkBox(numRows, "m_chkVisible").Checked = True
+            Assert.True(legendBox(redrawnView(window)).Height > nameOnly.Height)
 
             ' At Top-Right the whole box, its right edge too, stands inside the view.
             combo(window, "m_displayLegendPosOpt").SelectedIndex = _3DTopography.Legend.Positions.TopRight
-            Dim view As Bitmap = redrawnTarget(window)
+            Dim view As Bitmap = redrawnView(window)
             Assert.Contains(Color.Black.ToArgb, Enumerable.Range(view.Width - 8, 8).Select(Function(x) view.GetPixel(x, 10).ToArgb))
 
             ' Hidden, the legend leaves the view empty.
             checkBox(window, "m_displayLegendOpt").Checked = False
-            Assert.Equal(Size.Empty, legendBox(redrawnTarget(window)))
+            Assert.Equal(Size.Empty, legendBox(redrawnView(window)))
 
             ' The frame stands on the grid's corners, and goes with its check box.
             Dim frame As _3DTopography.BoxFrame = field(window, "m_frame")
@@ -256,62 +137,194 @@ Public Class BoundaryDisplayOverlayTests
             Assert.True(frame.visible)
             checkBox(window, "m_displayFrameOpt").Checked = False
             Assert.False(frame.visible)
-            window.Close()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TheImageEntryTakesItsCaptionAndVisibilityAndARenamedSectionIsKept()
+        Dim photo As String = writeImage("valley.bmp", Color.Red)
+        saveCorners(photo, "0", "100", "100", "0")
+        Dim overlayCell As Type = GetType(_3DTopography.MainWindow2).GetNestedType("ImageOverlayCell", BindingFlags.NonPublic)
+        Using window As Form = newWindow()
+            Try
+                Assert.Empty(loadImage(window, photo))
+                checkBox(window, "m_displayLegendOpt").Checked = True
+                combo(window, "m_displayLegendPosOpt").SelectedIndex = _3DTopography.Legend.Positions.TopLeft
+                Dim withName As Size = legendBox(redrawnView(window))
+
+                ' The image's entry in the legend panel: a long caption widens the box, and
+                ' unticking it drops its section.
+                Dim config As Control = find(window, "m_displayLegendConfigPanel")
+                Dim entry As Control = config.Controls.OfType(Of _3DTopography.BasicLegendEntryControl)().Single()
+                find(entry, "m_txtText").Text = "An aerial photograph of the whole valley"
+                Dim withCaption As Size = legendBox(redrawnView(window))
+                Assert.True(withCaption.Width > withName.Width)
+                checkBox(entry, "m_chkVisible").Checked = False
+                Assert.True(legendBox(redrawnView(window)).Height < withCaption.Height)
+
+                ' A section's heading is renamed in its box; the separators of the saved names
+                ' cannot enter.
+                config.Controls.OfType(Of TextBox)().Single(Function(t) t.Text = "Grid Data").Text = "Grid=Info;x"
+                Assert.Equal("Grid Data=Grid_Info_x", _3DTopography.Legend.sectionRemapTemplateString)
+            Finally
+                _3DTopography.Legend.sectionRemapTemplateString = "(Default)"
+                overlayCell.GetProperty("staticCaption").SetValue(Nothing, "", Nothing)
+                overlayCell.GetProperty("staticVisible").SetValue(Nothing, True, Nothing)
+            End Try
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AnImageOverlayIsCalibratedKeptIn3DDIniDrawnReconfiguredAndCleared()
+        Dim photo As String = writeImage("photo.bmp", Color.Red)
+        Using window As Form = newWindow()
+            ' 3DD.INI knows nothing of the image yet, so the aligner asks for its corners.
+            Assert.Empty(loadImage(window, photo, Sub(dialog) calibrate(dialog, 25, 75, 75, 25)))
+            Assert.Equal(photo, find(window, "m_textureFileLbl").Text)
+            Assert.Equal(New String() {"true", "25", "75", "75", "25"}, _
+                         New String() {"exists", "left", "top", "right", "bottom"}.Select(Function(k) INIWriter.INI.readINIString(iniPath, photo, k, "")))
+            Dim texture As Bitmap = redrawnTexture(window)
+            Assert.Equal(Color.Red.ToArgb, pixel(window, texture, 50, 50))
+            Assert.Equal(Color.White.ToArgb, pixel(window, texture, 10, 50))
+
+            ' Configure... moves the left edge to 0; the new corner is kept in 3DD.INI.
+            Assert.Empty(withDialog(Of _3DTopography.SimpleTextureAligner)(Sub(dialog) calibrate(dialog, 0, 75, 75, 25), _
+                                                                            AddressOf CType(find(window, "m_textureConfigCmd"), Button).PerformClick))
+            Assert.Equal("0", INIWriter.INI.readINIString(iniPath, photo, "left", ""))
+            Assert.Equal(Color.Red.ToArgb, pixel(window, redrawnTexture(window), 10, 50))
+
+            ' Clear takes the image off the surface.
+            CType(find(window, "m_textureClearCmd"), Button).PerformClick()
+            Assert.Equal("(None)", find(window, "m_textureFileLbl").Text)
+            Assert.False(find(window, "m_textureConfigCmd").Enabled)
+            Assert.Equal(Color.White.ToArgb, pixel(window, redrawnTexture(window), 50, 50))
+
+            ' Loaded again, the image takes its corners from 3DD.INI and asks nothing.
+            Assert.Empty(loadImage(window, photo))
+            Assert.Equal(Color.Red.ToArgb, pixel(window, redrawnTexture(window), 10, 50))
         End Using
     End Sub
 
     <Fact>
     Public Sub CornersOutOfOrderAskAgainTheDialogTakesOnlyARegionAndAFileThatIsNoImageIsReported()
-        Dim dir As String = tempDir()
-        Dim photo As String = Path.Combine(dir, "photo.bmp"), notImage As String = Path.Combine(dir, "notes.bmp")
-        Using image As New Bitmap(4, 4)
-            image.Save(photo, Imaging.ImageFormat.Bmp)
-        End Using
-        File.WriteAllText(notImage, "not an image")
-        Dim ini As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "3DD.INI")
-        For Each key As String() In New String()() {New String() {"exists", "true"}, New String() {"left", "80"}, _
-                                                    New String() {"right", "20"}, New String() {"top", "75"}, New String() {"bottom", "25"}}
-            INIWriter.INI.saveKey(ini, photo, key(0), key(1))
-        Next
-        Using window As New _3DTopography.MainWindow2
-            window.Show()
-            Application.DoEvents()
+        Dim photo As String = writeImage("photo.bmp", Color.Red)
+        Dim notImage As String = writeFile("notes.bmp", "not an image")
+        saveCorners(photo, "80", "75", "20", "25")
+        Using window As Form = newWindow()
             Dim okEnabled As New List(Of Boolean)
-            Dim shown As List(Of String) = withDialog(Of _3DTopography.SimpleTextureAligner)( _
+            Assert.Empty(loadImage(window, photo, _
                 Sub(dialog)
                     Dim ok As Control = CType(dialog.AcceptButton, Control)
-                    dialog.Controls.Find("m_txtLeftX", True)(0).Text = "20"
-                    dialog.Controls.Find("m_txtRightX", True)(0).Text = "80"
-                    dialog.Controls.Find("m_txtTopY", True)(0).Text = "25"
-                    dialog.Controls.Find("m_txtBottomY", True)(0).Text = "75"
+                    setCorners(dialog, "20", "25", "80", "75")
                     okEnabled.Add(ok.Enabled)
-                    dialog.Controls.Find("m_txtTopY", True)(0).Text = "north"
+                    setCorners(dialog, "20", "north", "80", "25")
                     okEnabled.Add(ok.Enabled)
                     calibrate(dialog, 20, 75, 80, 25)
-                End Sub, Sub() invoke(window, "applyTexturer", photo))
-            Assert.Empty(shown)
+                End Sub))
             Assert.Equal(New Boolean() {False, False}, okEnabled)
-            Assert.Equal("20", INIWriter.INI.readINIString(ini, photo, "left", ""))
+            Assert.Equal("20", INIWriter.INI.readINIString(iniPath, photo, "left", ""))
 
-            shown = withDialog(Of _3DTopography.SimpleTextureAligner)(Sub(dialog) dialog.Close(), Sub() invoke(window, "applyTexturer", notImage))
-            Assert.Equal(New String() {"An error prevented the texture from being loaded."}, shown)
-            Assert.Equal("(None)", window.Controls.Find("m_textureFileLbl", True)(0).Text)
-            window.Close()
+            Assert.Equal(New String() {"An error prevented the texture from being loaded."}, loadImage(window, notImage))
+            Assert.Equal("(None)", find(window, "m_textureFileLbl").Text)
         End Using
     End Sub
 
 #Region " Helpers "
 
-    Private Shared Function combo(ByVal window As Form, ByVal name As String) As ComboBox
-        Return CType(window.Controls.Find(name, True)(0), ComboBox)
+    ''' <summary>The window as Main opens it, with every settings panel open.</summary>
+    Private Shared Function newWindow() As Form
+        Dim window As New _3DTopography.MainWindow2
+        window.Show()
+        Application.DoEvents()
+        For Each panel As String In New String() {"m_boundaryFilesPanel", "m_displayPanel", "m_texturePanel"}
+            find(window, panel).Show()
+        Next
+        Return window
     End Function
 
+    Private Shared Function find(ByVal parent As Control, ByVal name As String) As Control
+        Return parent.Controls.Find(name, True)(0)
+    End Function
+
+    Private Shared Function checkBox(ByVal parent As Control, ByVal name As String) As CheckBox
+        Return CType(find(parent, name), CheckBox)
+    End Function
+
+    Private Shared Function combo(ByVal parent As Control, ByVal name As String) As ComboBox
+        Return CType(find(parent, name), ComboBox)
+    End Function
+
+    ''' <summary>A private field; a WithEvents one is a property over a field of the same name.</summary>
+    Private Shared Function field(ByVal owner As Object, ByVal name As String) As Object
+        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
+        Dim f As FieldInfo = owner.GetType().GetField(name, flags)
+        If f IsNot Nothing Then Return f.GetValue(owner)
+        Return owner.GetType().GetProperty(name, flags).GetValue(owner, Nothing)
+    End Function
+
+    Private Shared Function writeFile(ByVal name As String, ByVal text As String) As String
+        Dim file As String = Path.Combine(Path.GetTempPath(), "3dt-" & Guid.NewGuid().ToString("N"), name)
+        Directory.CreateDirectory(Path.GetDirectoryName(file))
+        IO.File.WriteAllText(file, text)
+        Return file
+    End Function
+
+    Private Shared Function writeImage(ByVal name As String, ByVal colour As Color) As String
+        Dim file As String = writeFile(name, "")
+        Using image As New Bitmap(8, 8)
+            Using g As Graphics = Graphics.FromImage(image)
+                g.Clear(colour)
+            End Using
+            image.Save(file, Imaging.ImageFormat.Bmp)
+        End Using
+        Return file
+    End Function
+
+    Private Shared ReadOnly iniPath As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "3DD.INI")
+
+    ''' <summary>The corners of an image as the program keeps them in 3DD.INI beside it.</summary>
+    Private Shared Sub saveCorners(ByVal image As String, ByVal left As String, ByVal top As String, ByVal right As String, ByVal bottom As String)
+        INIWriter.INI.saveKey(iniPath, image, "exists", "true")
+        INIWriter.INI.saveKey(iniPath, image, "left", left)
+        INIWriter.INI.saveKey(iniPath, image, "top", top)
+        INIWriter.INI.saveKey(iniPath, image, "right", right)
+        INIWriter.INI.saveKey(iniPath, image, "bottom", bottom)
+    End Sub
+
+    Private Shared Sub setCorners(ByVal dialog As Form, ByVal left As String, ByVal top As String, ByVal right As String, ByVal bottom As String)
+        find(dialog, "m_txtLeftX").Text = left
+        find(dialog, "m_txtTopY").Text = top
+        find(dialog, "m_txtRightX").Text = right
+        find(dialog, "m_txtBottomY").Text = bottom
+    End Sub
+
+    Private Shared Sub calibrate(ByVal dialog As Form, ByVal left As Single, ByVal top As Single, ByVal right As Single, ByVal bottom As Single)
+        setCorners(dialog, left.ToString(), top.ToString(), right.ToString(), bottom.ToString())
+        dialog.AcceptButton.PerformClick()
+    End Sub
+
     ''' <summary>Clicks Redraw and reads back the view, which the stand-in device keeps as a bitmap.</summary>
-    Private Shared Function redrawnTarget(ByVal window As Form) As Bitmap
-        CType(window.Controls.Find("m_cmdRedraw", True)(0), Button).PerformClick()
-        Dim renderer As _3DTopography.Renderer = field(window, "m_renderer")
-        Dim surface As Object = renderer.device.GetRenderTarget(0)
+    Private Shared Function redrawnView(ByVal window As Form) As Bitmap
+        CType(find(window, "m_cmdRedraw"), Button).PerformClick()
+        Dim surface As Object = CType(field(window, "m_renderer"), _3DTopography.Renderer).device.GetRenderTarget(0)
         Return CType(surface.GetType().GetProperty("bitmap", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(surface, Nothing), Bitmap)
+    End Function
+
+    ''' <summary>Clicks Redraw and reads back the surface texture, which the program writes beside itself.</summary>
+    Private Shared Function redrawnTexture(ByVal window As Form) As Bitmap
+        CType(find(window, "m_cmdRedraw"), Button).PerformClick()
+        Using saved As New Bitmap(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "texture.bmp"))
+            Return New Bitmap(saved)
+        End Using
+    End Function
+
+    Private Shared Function geoPixel(ByVal window As Form, ByVal x As Single, ByVal y As Single) As Point
+        Return CType(field(window, "m_points"), _3DTopography.PointBuffer).geoTexture.geo2pixel(New PointF(x, y))
+    End Function
+
+    Private Shared Function pixel(ByVal window As Form, ByVal texture As Bitmap, ByVal x As Single, ByVal y As Single) As Integer
+        Dim p As Point = geoPixel(window, x, y)
+        Return texture.GetPixel(p.X, p.Y).ToArgb
     End Function
 
     ''' <summary>The size of the black-edged box whose corner is at (3, 3), the legend's place at Top-Left.</summary>
@@ -327,85 +340,56 @@ Public Class BoundaryDisplayOverlayTests
         Return New Size(w, h)
     End Function
 
-    Private Shared Sub calibrate(ByVal dialog As Form, ByVal left As Single, ByVal top As Single, ByVal right As Single, ByVal bottom As Single)
-        dialog.Controls.Find("m_txtLeftX", True)(0).Text = left.ToString()
-        dialog.Controls.Find("m_txtTopY", True)(0).Text = top.ToString()
-        dialog.Controls.Find("m_txtRightX", True)(0).Text = right.ToString()
-        dialog.Controls.Find("m_txtBottomY", True)(0).Text = bottom.ToString()
-        dialog.AcceptButton.PerformClick()
-    End Sub
-
-    Private Shared Function pixel(ByVal window As Form, ByVal texture As Bitmap, ByVal x As Single, ByVal y As Single) As Integer
-        Dim p As Point = geoPixel(window, x, y)
-        Return texture.GetPixel(p.X, p.Y).ToArgb
+    ''' <summary>Clicks the Add Boundary File button and chooses file in its file dialog.</summary>
+    Private Shared Function addBoundaryFile(ByVal window As Form, ByVal file As String) As List(Of String)
+        Dim add As Button = find(window, "m_boundaryFilesPanel").Controls.OfType(Of Button)().Single(Function(b) b.Text = "Add Boundary File...")
+        Return answering(Function(dialog) chooseFile(dialog, file), AddressOf add.PerformClick)
     End Function
 
-    Private Shared Function tempDir() As String
-        Dim dir As String = Path.Combine(Path.GetTempPath(), "3dt-" & Guid.NewGuid().ToString("N"))
-        Directory.CreateDirectory(dir)
-        Return dir
+    ''' <summary>Double-clicks the first file's style preview and answers PickLineStyle.</summary>
+    Private Shared Function pickStyle(ByVal panel As Control, ByVal answer As Action(Of LineStyles.PickLineStyle)) As List(Of String)
+        Dim preview As PictureBox = panel.Controls.OfType(Of PictureBox)().First()
+        Dim onDoubleClick As MethodInfo = GetType(Control).GetMethod("OnDoubleClick", BindingFlags.NonPublic Or BindingFlags.Instance)
+        Return withDialog(answer, Sub() onDoubleClick.Invoke(preview, New Object() {EventArgs.Empty}))
     End Function
 
-    ''' <summary>A private field; a WithEvents one is a property over a field of the same name.</summary>
-    Private Shared Function field(ByVal owner As Object, ByVal name As String) As Object
-        Dim flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Instance
-        Dim f As FieldInfo = owner.GetType().GetField(name, flags)
-        If f IsNot Nothing Then Return f.GetValue(owner)
-        Return owner.GetType().GetProperty(name, flags).GetValue(owner, Nothing)
+    ''' <summary>Clicks Load... and chooses file; aligner answers the aligner if it asks, else it is closed.</summary>
+    Private Shared Function loadImage(ByVal window As Form, ByVal file As String, Optional ByVal aligner As Action(Of Form) = Nothing) As List(Of String)
+        Return answering( _
+            Function(dialog)
+                If Not TypeOf dialog Is _3DTopography.SimpleTextureAligner Then Return chooseFile(dialog, file)
+                If aligner Is Nothing Then dialog.Close() Else aligner(dialog)
+                Return True
+            End Function, AddressOf CType(find(window, "m_textureLoadCmd"), Button).PerformClick)
     End Function
 
-    Private Shared Function invoke(ByVal owner As Object, ByVal name As String, ByVal ParamArray args() As Object) As Object
-        Dim types() As Type = args.Select(Function(a) a.GetType()).ToArray()
-        Dim method As MethodInfo = owner.GetType().GetMethod(name, BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Instance, Nothing, types, Nothing)
-        Return method.Invoke(owner, args)
+    ''' <summary>Types file into Mono's file dialog and clicks Open; False for any other window.</summary>
+    Private Shared Function chooseFile(ByVal dialog As Form, ByVal file As String) As Boolean
+        If dialog.GetType().Name <> "DialogForm" Then Return False
+        dialog.Controls.OfType(Of ComboBox)().Single(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
+        dialog.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Open").PerformClick()
+        Return True
     End Function
 
-    Private Shared Function checkBox(ByVal window As Form, ByVal name As String) As CheckBox
-        Return CType(window.Controls.Find(name, True)(0), CheckBox)
-    End Function
-
-    ''' <summary>Clicks Redraw and reads back the surface texture, which the stand-in device keeps beside the program.</summary>
-    Private Shared Function redrawnTexture(ByVal window As Form) As Bitmap
-        CType(window.Controls.Find("m_cmdRedraw", True)(0), Button).PerformClick()
-        Using saved As New Bitmap(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "texture.bmp"))
-            Return New Bitmap(saved)
-        End Using
-    End Function
-
-    Private Shared Function geoPixel(ByVal window As Form, ByVal x As Single, ByVal y As Single) As Point
-        Dim points As _3DTopography.PointBuffer = field(window, "m_points")
-        Return points.geoTexture.geo2pixel(New PointF(x, y))
+    Private Shared Function withDialog(Of T As Form)(ByVal answer As Action(Of T), ByVal work As Action) As List(Of String)
+        Return answering(Function(dialog)
+                             If Not TypeOf dialog Is T Then Return False
+                             answer(CType(dialog, T))
+                             Return True
+                         End Function, work)
     End Function
 
     ''' <summary>
-    ''' Runs work, which opens a modal T; answer fills it in and closes it. Any other window that
-    ''' opens meanwhile (a message box) is closed, and its text is returned.
+    ''' Runs work, which opens modal windows; answer handles those it knows (and returns True).
+    ''' Any other (a message box) is closed, and its text is returned.
     ''' </summary>
-    Private Shared Function withDialog(Of T As Form)(ByVal answer As Action(Of T), ByVal work As Action) As List(Of String)
-        Return answering(Function(f) TypeOf f Is T, Sub(f) answer(CType(f, T)), work)
-    End Function
-
-    ''' <summary>Clicks the Add Boundary File button and chooses file in its file dialog.</summary>
-    Private Shared Function addBoundaryFile(ByVal window As Form, ByVal file As String) As List(Of String)
-        Dim panel As Control = window.Controls.Find("m_boundaryFilesPanel", True)(0)
-        Dim add As Button = panel.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Add Boundary File...")
-        Return answering(Function(f) f.GetType().Name = "DialogForm", _
-            Sub(dialog)
-                dialog.Controls.OfType(Of ComboBox)().Single(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
-                dialog.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Open").PerformClick()
-            End Sub, AddressOf add.PerformClick)
-    End Function
-
-    Private Shared Function answering(ByVal isDialog As Func(Of Form, Boolean), ByVal answer As Action(Of Form), ByVal work As Action) As List(Of String)
+    Private Shared Function answering(ByVal answer As Func(Of Form, Boolean), ByVal work As Action) As List(Of String)
         Dim others As New List(Of String)
         Dim timer As New Timer With {.Interval = 50}
         AddHandler timer.Tick, _
             Sub()
                 For Each open As Form In Application.OpenForms.Cast(Of Form)().ToArray()
-                    If Not open.Modal Or Not open.Visible Then Continue For
-                    If isDialog(open) Then
-                        answer(open)
-                    Else
+                    If open.Modal And open.Visible AndAlso Not answer(open) Then
                         Dim text As FieldInfo = open.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance)
                         others.Add(If(text Is Nothing, open.Text, CStr(text.GetValue(open))))
                         open.Close()
