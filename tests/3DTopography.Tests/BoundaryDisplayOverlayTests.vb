@@ -59,8 +59,8 @@ Public Class BoundaryDisplayOverlayTests
 
     <Fact>
     Public Sub TheAddButtonRefusesAFileTwiceAndOneWithoutDataACancelledStyleStaysAndADeletionClosesTheGap()
-        Dim roads As String = writeFile("roads.bna", """Road"","""",2" & vbLf & "10,10" & vbLf & "90,10" & vbLf)
-        Dim rivers As String = writeFile("rivers.bna", """River"","""",2" & vbLf & "10,90" & vbLf & "90,90" & vbLf)
+        Dim roads As String = writeFile("roads.bna", """Road"","""",-2" & vbLf & "10,10" & vbLf & "90,10" & vbLf)
+        Dim rivers As String = writeFile("rivers.bna", """River"","""",-2" & vbLf & "10,90" & vbLf & "90,90" & vbLf)
         Dim empty As String = writeFile("empty.bna", "")
         Using window As Form = newWindow()
             Dim list As _3DTopography.BoundaryFileList = field(window, "m_boundaryList")
