@@ -22,6 +22,7 @@ Public Class PickLineStyleTests
             Dim timer As New Timer With {.Interval = 300}
             AddHandler timer.Tick,
                 Sub()
+                    If paints = 0 Then Return ' a slow machine: wait until the dialog has shown its preview
                     timer.Stop()
                     ' The user picks Outlined, a thickness, a border and an inner colour (as the colour picker hands it back).
                     combo.SelectedIndex = 5
