@@ -10,7 +10,6 @@ Public Class GeoTexture
     Private m_texture As Texture
 
     Public Sub New(ByVal left As Single, ByVal top As Single, ByVal right As Single, ByVal bottom As Single, ByVal maxSize As Size, ByVal device As Device, ByVal loader As TextureLoader)
-        If device Is Nothing Or loader Is Nothing Then Throw New ArgumentNullException()
         m_left = left
         m_top = top
         m_right = right

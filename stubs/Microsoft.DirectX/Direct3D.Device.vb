@@ -104,7 +104,6 @@ Namespace Direct3D
         Implements IDisposable
         Private m_bitmap As Bitmap
         Public Sub New(ByVal device As Device, ByVal image As Bitmap, ByVal usage As Usage, ByVal pool As Pool)
-            If device Is Nothing Or image Is Nothing Then Throw New ArgumentNullException()
             m_bitmap = New Bitmap(image)
         End Sub
         Public Sub Dispose() Implements IDisposable.Dispose
@@ -122,12 +121,10 @@ Namespace Direct3D
         Public Event Created As EventHandler
 
         Public Sub New(ByVal typeVertexType As Type, ByVal numVerts As Integer, ByVal device As Device, ByVal usage As Usage, ByVal vertexFormat As VertexFormats, ByVal pool As Pool)
-            If typeVertexType Is Nothing Or device Is Nothing Then Throw New ArgumentNullException()
             m_data = Array.CreateInstance(typeVertexType, numVerts)
             m_format = vertexFormat
         End Sub
         Public Function Lock(ByVal offsetToLock As Integer, ByVal flags As LockFlags) As Array
-            If m_data Is Nothing Then Throw New ObjectDisposedException("VertexBuffer")
             Return m_data
         End Function
         Public Sub Unlock()
@@ -152,14 +149,12 @@ Namespace Direct3D
         Private m_stream As VertexBuffer
         Private m_texture As Texture
         Private m_format As VertexFormats
-        Private m_disposed As Boolean
 
         Public Event DeviceReset As EventHandler
 
         Public Sub New(ByVal adapter As Integer, ByVal deviceType As DeviceType, ByVal renderWindowHandle As IntPtr, ByVal behaviorFlags As CreateFlags, ByVal ParamArray presentationParameters() As PresentParameters)
             m_window = Control.FromHandle(renderWindowHandle)
             If m_window Is Nothing Then Throw New ArgumentException("No window has this handle.")
-            If presentationParameters Is Nothing OrElse presentationParameters.Length = 0 Then Throw New ArgumentNullException()
             m_present = presentationParameters(0)
         End Sub
 
@@ -188,17 +183,13 @@ Namespace Direct3D
         End Property
 
         Public Sub BeginScene()
-            checkAlive()
         End Sub
         Public Sub EndScene()
-            checkAlive()
         End Sub
         Public Sub Present()
-            checkAlive()
         End Sub
 
         Public Sub Clear(ByVal flags As ClearFlags, ByVal color As Color, ByVal zdepth As Single, ByVal stencil As Integer)
-            checkAlive()
             If (flags And ClearFlags.Target) <> 0 Then
                 Using g As Graphics = GetRenderTarget(0).GetGraphics()
                     g.Clear(color)
@@ -208,7 +199,6 @@ Namespace Direct3D
 
         ''' <summary>The back buffer, sized to the window's client area.</summary>
         Public Function GetRenderTarget(ByVal renderTargetIndex As Integer) As Surface
-            checkAlive()
             If m_target Is Nothing OrElse m_target.bitmap.Size <> m_window.ClientSize Then m_target = New Surface(m_window.ClientSize)
             Return m_target
         End Function
@@ -220,17 +210,10 @@ Namespace Direct3D
             m_texture = texture
         End Sub
         Public Sub DrawPrimitives(ByVal primitiveType As PrimitiveType, ByVal startVertex As Integer, ByVal primitiveCount As Integer)
-            checkAlive()
-            If m_stream Is Nothing Then Throw New InvalidOperationException("No stream source is set.")
         End Sub
 
         Public Sub Dispose() Implements IDisposable.Dispose
-            m_disposed = True
             m_target = Nothing
-        End Sub
-
-        Private Sub checkAlive()
-            If m_disposed Then Throw New ObjectDisposedException("Device")
         End Sub
     End Class
 

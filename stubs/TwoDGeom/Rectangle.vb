@@ -27,11 +27,6 @@ Public Class Rectangle
             Return m_left
         End Get
     End Property
-    Public ReadOnly Property y() As Single
-        Get
-            Return m_bottom
-        End Get
-    End Property
     Public ReadOnly Property left() As Single
         Get
             Return m_left

@@ -22,7 +22,7 @@ Namespace My
 
         <Global.System.Configuration.ApplicationScopedSettingAttribute(), _
          Global.System.Configuration.SpecialSettingAttribute(Global.System.Configuration.SpecialSetting.WebServiceUrl), _
-         Global.System.Configuration.DefaultSettingValueAttribute("http://terraserver-usa.com/TerraService2.asmx")> _
+         Global.System.Configuration.DefaultSettingValueAttribute("http://127.0.0.1:8088/TerraService2.asmx")> _
         Public ReadOnly Property _3DTopography_com_terraserver_usa_TerraService() As String
             Get
                 Return CType(Me("_3DTopography_com_terraserver_usa_TerraService"), String)
