@@ -75,7 +75,7 @@ namespace MitaTia.Tap7.Common.IO.Pipes.NamedPipeWrapper
 				}
 			}
 
-			var connection = new NamedPipeConnection<T, T>(_pipeName, stream);
+			var connection = new NamedPipeConnection<T, T>(stream);
 			connection.ReceiveMessage += (c, message) => { var evt = ServerMessage; if (evt != null) evt(c, message); };
 			connection.Disconnected += c => { var evt = Disconnected; if (evt != null) evt(c); if (!_stopped) Launch(); };
 			connection.Error += (c, exception) => OnError(exception);

@@ -24,15 +24,10 @@ namespace MitaTia.Tap7.Common.IO.Pipes.NamedPipeWrapper
 		where TRead : class
 		where TWrite : class
 	{
-		private static int _lastId;
-
 		private readonly PipeStream _stream;
 		private readonly BlockingCollection<TWrite> _writeQueue = new BlockingCollection<TWrite>();
 		private int _closed;
 		private int _disconnected;
-
-		public int Id { get; private set; }
-		public string Name { get; private set; }
 
 		public bool IsConnected { get { return _closed == 0 && _stream.IsConnected; } }
 
@@ -40,10 +35,8 @@ namespace MitaTia.Tap7.Common.IO.Pipes.NamedPipeWrapper
 		public event ConnectionMessageEventHandler<TRead, TWrite> ReceiveMessage;
 		public event ConnectionExceptionEventHandler<TRead, TWrite> Error;
 
-		internal NamedPipeConnection(string name, PipeStream stream)
+		internal NamedPipeConnection(PipeStream stream)
 		{
-			Id = Interlocked.Increment(ref _lastId);
-			Name = name;
 			_stream = stream;
 		}
 

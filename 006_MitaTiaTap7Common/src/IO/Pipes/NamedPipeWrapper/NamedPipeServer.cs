@@ -84,7 +84,7 @@ namespace MitaTia.Tap7.Common.IO.Pipes.NamedPipeWrapper
 				return;
 			}
 
-			var connection = new NamedPipeConnection<T, T>(_pipeName, stream);
+			var connection = new NamedPipeConnection<T, T>(stream);
 			connection.ReceiveMessage += (c, message) => { var evt = ClientMessage; if (evt != null) evt(c, message); };
 			connection.Disconnected += OnClientDisconnected;
 			connection.Error += (c, exception) => OnError(exception);
