@@ -7,8 +7,8 @@ Imports System.Runtime.Serialization.Formatters.Soap
 
 ''' <summary>
 ''' Documents (*.sw3dd, *.xml), templates (*.sw3dt) and the command line, through MainWindow2 as
-''' Main creates it. The file dialogs are passed over: the tests call the work the handlers call
-''' with the chosen name.
+''' Main creates it. Make Template runs from its button, its dialogs answered from a timer; for the
+''' other file dialogs the tests call the work the handlers call with the chosen name.
 ''' </summary>
 Public Class DocumentTemplateTests
 
@@ -82,16 +82,19 @@ Public Class DocumentTemplateTests
             w!m_lightOption.Checked = True
             w!m_lightW.Checked = True
             w!m_redrawAlwaysOpt.Checked = True
-            ' Make Template: Redraw, the last class, is unchecked; OK generates the template of the rest, written as INI.
-            Dim dialog As New Templates.SaveTemplateDialog(w.form)
-            w.form.BeginInvoke(New MethodInvoker(Sub()
-                                                     dialog.Controls.OfType(Of CheckedListBox).Single().SetItemChecked(8, False)
-                                                     dialog.AcceptButton.PerformClick()
-                                                 End Sub))
-            Assert.Equal(DialogResult.OK, dialog.ShowDialog(w.form))
-            Using writer As New StreamWriter(file)
-                Call New Templates.INIPersistence().writeTemplate(writer, dialog.template)
-            End Using
+            ' Make Template: Redraw, the last class, is unchecked; OK asks for the file, and the rest is written there as INI.
+            boxes.answers("Make Template") = Sub(dialog As Form)
+                                                 dialog.Controls.OfType(Of CheckedListBox).Single().SetItemChecked(8, False)
+                                                 dialog.AcceptButton.PerformClick()
+                                             End Sub
+            boxes.answers("Save Template") = Sub(dialog As Form)
+                                                 dialog.Controls.OfType(Of ComboBox)().ElementAt(1).Text = file
+                                                 dialog.Controls.OfType(Of Button)().First(Function(b) b.Text = "Save").PerformClick()
+                                             End Sub
+            w.Run("m_fileHeader_LinkClicked", Nothing, Nothing)
+            w!m_fileMakeTemplateCmd.PerformClick()
+            If boxes.failure IsNot Nothing Then Throw boxes.failure
+            Assert.Empty(boxes.answers)
             Assert.Empty(boxes.said)
         End Using
 
@@ -290,10 +293,15 @@ Public Class DocumentTemplateTests
         End Sub
     End Class
 
-    ''' <summary>Answers each message box the window shows with Yes (or OK), keeping its text.</summary>
+    ''' <summary>
+    ''' Answers each message box the window shows with Yes (or OK), keeping its text, and each
+    ''' dialog named in answers once, by its title (what fails there is kept and the dialog closed).
+    ''' </summary>
     Private Class MessageBoxes
         Implements IDisposable
         Public ReadOnly said As New List(Of String)
+        Public ReadOnly answers As New Dictionary(Of String, Action(Of Form))
+        Public failure As Exception
         Private WithEvents m_timer As New Timer With {.Interval = 50, .Enabled = True}
 
         Private Sub answer(ByVal sender As Object, ByVal e As EventArgs) Handles m_timer.Tick
@@ -301,6 +309,15 @@ Public Class DocumentTemplateTests
                 If f.GetType().Name = "MessageBoxForm" Then
                     said.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
                     f.DialogResult = DialogResult.Yes
+                ElseIf f.Visible AndAlso answers.ContainsKey(f.Text) Then
+                    Dim action As Action(Of Form) = answers(f.Text)
+                    answers.Remove(f.Text)
+                    Try
+                        action(f)
+                    Catch ex As Exception
+                        failure = ex
+                        f.Close()
+                    End Try
                 End If
             Next
         End Sub
