@@ -78,6 +78,10 @@ namespace MitaTia.Tap7.Tests
 
             Assert.Null(f.CreateElevationSourceFromFile(text));
             Assert.Throws<FileNotFoundException>(() => f.CreateElevationSourceFromFile(text + ".flt"));
+            // Without a .prj no transform to WGS84 can be built: the grid is not taken as opened.
+            var noPrj = _fx.WriteFlt("noprj", -100, 40.04, 0.01, Dem, GeoFixture.WgsPrj);
+            File.Delete(Path.ChangeExtension(noPrj, "prj"));
+            Assert.Null(f.CreateElevationSourceFromFile(noPrj));
 
             using (var multi = f.CreateMultiSourceFromFiles(new[] { west, text, text + ".flt", east }))
             {

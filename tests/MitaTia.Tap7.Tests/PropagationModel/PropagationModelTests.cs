@@ -54,7 +54,7 @@ namespace MitaTia.Tap7.Tests.Models
         private static Func<double, double> Ridges(params (double d, double ratio)[] ridges) =>
             x => ridges.Where(r => Math.Abs(r.d - x) < 1).Select(r => 100.0 - r.ratio * F1(r.d) - Bulge(r.d)).DefaultIfEmpty(0.0).First();
 
-        private static LrPropagationModelParameters Lr() => new LrPropagationModelParameters
+        internal static LrPropagationModelParameters Lr() => new LrPropagationModelParameters
         {
             HorizontalPolarization = false, SurfaceRefractivity = 301, SeaLevelRefractivity = 301, EffectiveCurvature = K,
             SoilPermitivity = 15, SoilConductivity = 0.005, ClimateCode = LrClimateCode.ContinentalTemperate,
@@ -62,13 +62,16 @@ namespace MitaTia.Tap7.Tests.Models
             LocationVariability = 0.5, TimeVariability = 0.5, SituationVariability = 0.5
         };
 
+        internal static double FreespaceLoss_dB(double d) => 32.45 + 20 * Math.Log10(F) + 20 * Math.Log10(d / 1000);
+
         [Fact]
         public void LongleyRice_FlatPathGivesTheTwoRayPlaneEarthLoss()
         {
-            // Beyond the two-ray break point the loss is 40 log d - 20 log(ht hr): 160 - 49.54 dB.
+            // Beyond the two-ray break point the loss is 40 log d - 20 log(ht hr): 160 - 49.54 dB,
+            // of which the model gives what lies beyond the free-space loss.
             var r = Run(Lr(), Profile(_ => 0.0), txAgl_m: 30, rxAgl_m: 10);
             Assert.False(r.IsError);
-            Assert.Equal(40 * Math.Log10(D) - 20 * Math.Log10(30 * 10), r.Value, 0);
+            Assert.Equal(40 * Math.Log10(D) - 20 * Math.Log10(30 * 10) - FreespaceLoss_dB(D), r.Value, 0);
             Assert.Contains("Line Of Sight", r.GetCsv());
         }
 
@@ -78,7 +81,7 @@ namespace MitaTia.Tap7.Tests.Models
             var ridge = Profile(d => Math.Max(0, 200 - 0.08 * Math.Abs(d - D / 2)));
             var r = Run(Lr(), ridge, txAgl_m: 30, rxAgl_m: 10);
             Assert.Contains("Single Horizon Diffraction", r.GetCsv());
-            Assert.True(r.Value > 32.45 + 20 * Math.Log10(F) + 20 * Math.Log10(D / 1000) + 10);
+            Assert.True(r.Value > 10);
 
             var low = Run(Lr(), ridge, freq_MHz: 10);
             Assert.True(low.IsError);

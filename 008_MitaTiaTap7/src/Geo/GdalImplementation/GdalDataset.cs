@@ -111,8 +111,8 @@ namespace MitaTia.Tap7.Geo.GdalImplementation
             try
             {
                 var gdalDs = OSGeo.GDAL.Gdal.Open( path, Access.GA_ReadOnly );
-                success = VerifyAssumptions( gdalDs );
-                success = CacheDatasetProperties( gdalDs, srsFactory );
+                var verified = VerifyAssumptions( gdalDs );
+                success = CacheDatasetProperties( gdalDs, srsFactory ) && verified;
                 // Only derived values are kept. Pixel reads later reopen the file by
                 // DataSourceFilePath.
                 gdalDs.Dispose();

@@ -15,7 +15,7 @@ namespace MitaTia.Tap7.PropagationModel.Itm
         private const double Third = 1.0 / 3.0;
 
         /// <summary>
-        /// Point-to-point loss over a profile of intervals+1 elevations spaced step metres apart.
+        /// Point-to-point loss beyond free space over a profile of intervals+1 elevations spaced step metres apart.
         /// seaRefractivity is N0 at sea level; a surfaceRefractivity above zero is used as Ns as it
         /// stands, otherwise Ns is N0 reduced to the profile's general elevation. time, location and
         /// situation are fractions (0.01 to 0.99); mdvar is the ITM variability mode code (base mode,
@@ -68,7 +68,6 @@ namespace MitaTia.Tap7.PropagationModel.Itm
             qlrps(frequency_MHz, zsysUsed, ens, polarization, permittivity, conductivity, prop);
             qlrpfl(pfl, propv.klim, propv.mdvar, prop, propa, propv);
 
-            var fs = 32.45 + 20.0 * Math.Log10(frequency_MHz) + 20.0 * Math.Log10(prop.dist / 1000.0);
             deltaH = prop.dh;
             var q = prop.dist - propa.dla;
             if ((int)q < 0)
@@ -82,7 +81,7 @@ namespace MitaTia.Tap7.PropagationModel.Itm
                     mode += 2;
             }
 
-            loss = avar(ztime, zloc, zconf, prop, propv) + fs;
+            loss = avar(ztime, zloc, zconf, prop, propv);
             errnum = prop.kwx;
             txEffectiveHeight = prop.he[0];
             rxEffectiveHeight = prop.he[1];
