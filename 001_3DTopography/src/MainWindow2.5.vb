@@ -64,7 +64,7 @@ Partial Public Class MainWindow2
         Me.triggerRedraw()
 
         Dim cmd As String
-        cmd = Microsoft.VisualBasic.Command.Trim
+        cmd = Microsoft.VisualBasic.Command.Trim.Trim(""""c)
         If cmd <> "" Then
             Try
                 If System.IO.File.Exists(cmd) Then
@@ -270,6 +270,7 @@ Partial Public Class MainWindow2
             Me.m_colorer = wrapper
             Me.m_points.colorer = Me.m_colorer
             Me.m_needsRebuild = True
+            Me.m_rebuildLegend = True
             Me.toggleLegend(Nothing, Nothing)
             Me.triggerRedraw()
         Catch ex As Exception

@@ -154,11 +154,13 @@ Public Class DocumentTemplateTests
     Public Sub ATemplateOrDocumentGivenOnTheCommandLineOpensAtStart()
         Dim dir As String = NewFolder(), grid As String = WriteGrid(dir), template As String = Path.Combine(dir, "look.sw3dt")
         Dim xml As String = Path.Combine(dir, "doc.xml"), binary As String = Path.Combine(dir, "doc.sw3dd")
+        Dim spaced As String = Path.Combine(Directory.CreateDirectory(Path.Combine(dir, "my docs")).FullName, "survey.sw3dd")
         Using w As MainWindow = MainWindow.Open()
             w.Run("loadPoints", New _3DTopography.GRDPointStream(grid), grid)
             w!m_viewWidth.value = 60.0F
             w.Run("saveDocument", xml, New SoapFormatter)
             w.Run("saveDocument", binary, New BinaryFormatter)
+            w.Run("saveDocument", spaced, New BinaryFormatter)
             Using writer As New StreamWriter(template)
                 Call New Templates.INIPersistence().writeTemplate(writer, w.form.generateTemplate())
             End Using
@@ -166,6 +168,8 @@ Public Class DocumentTemplateTests
         Assert.Equal("|" & grid & " (1.00 to 9.00)|60|Would you like to clear the existing color list before applying the template settings?", StartWith(template))
         Assert.Equal(xml & "|(Saved) (1.00 to 9.00)|60", StartWith(xml))
         Assert.Equal(binary & "|(Saved) (1.00 to 9.00)|60", StartWith(binary))
+        ' A path with a space comes as one quoted argument, as a file association passes it.
+        Assert.Equal(spaced & "|(Saved) (1.00 to 9.00)|60", StartWith("""" & spaced & """"))
     End Sub
 
     ''' <summary>

@@ -126,6 +126,22 @@ Public Class GridColourViewTests
     End Sub
 
     <Fact>
+    Public Sub TheLegendNamesTheColouringDataFileJustLoaded()
+        Using w As New Window
+            w.LoadGrid(WriteFile("hills.grd", Hills))
+            w!m_displayLegendOpt.Checked = True
+            w!m_colorSchemeOpt.SelectedIndex = 3
+            Dim data As String = WriteFile("rain.grd", "DSAA 3 3 0 200 1000 1200 0 80 80 70 60 50 40 30 20 10 0")
+            w.Answer(Sub(dialog) ChooseFile(dialog, data))
+            Click(w!m_colorSchemeDataFileLoadCmd)
+            ' The legend's entries stand in its configuration panel.
+            Dim entries As IEnumerable(Of _3DTopography.BasicLegendEntryControl) = _
+                CType(w!m_displayLegendConfigPanel, Control).Controls.OfType(Of _3DTopography.BasicLegendEntryControl)()
+            Assert.Equal("rain", entries.Single(Function(c) c.entry.sectionName = "Coloring Data").entry.caption)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ColourRowsSortByValueKeepTheLastValidValueAndNeverAllGo()
         Using w As New Window
             Dim rows As _3DTopography.ColorList = w!m_colorList
