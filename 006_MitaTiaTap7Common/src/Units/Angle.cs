@@ -103,6 +103,7 @@ namespace MitaTia.Tap7.Common.Units
         {
             var dms = DdToDms(angDeg);
             string str = String.Format(formatProvider, DmsFormat, dms.Item1, dms.Item2, dms.Item3);
+            if (angDeg < 0.0 && dms.Item1 == 0) { str = "-" + str; }
             return str;
         }
 
@@ -114,6 +115,7 @@ namespace MitaTia.Tap7.Common.Units
         {
             var dm = DdToDm(angDeg);
             string str = String.Format(formatProvider, DmFormat, dm.Item1, dm.Item2);
+            if (angDeg < 0.0 && dm.Item1 == 0) { str = "-" + str; }
             return str;
         }
 
@@ -143,8 +145,8 @@ namespace MitaTia.Tap7.Common.Units
         public static Tuple<int, int, double> DdToDms(double angDeg)
         {
             // Sign is recorded separately so minutes and seconds are always non-negative; for
-            // inputs between 0 and -1 the degree part becomes 0 and the sign is lost in the
-            // result.
+            // inputs between 0 and -1 the degree part becomes 0, so the formatting methods add
+            // the minus sign themselves.
             int sign = System.Math.Sign(angDeg);
             angDeg = System.Math.Abs(angDeg);
 
@@ -157,9 +159,11 @@ namespace MitaTia.Tap7.Common.Units
             d = (int)(angDeg);
             double deg = (angDeg - d) * 60;
             var deg_int = (int)deg;
-            // Seconds are not rounded here; values like 59.9999 can appear and are left to the
-            // format string.
+            // Seconds are not rounded here; a value that would display as 60 is carried into the
+            // minutes, and 60 minutes into the degrees.
             double sec_d = (deg - deg_int) * 60;
+            if (System.Math.Round(sec_d, SecondsSignificantDigits, MidpointRounding.AwayFromZero) >= 60.0) { sec_d = 0.0; deg_int++; }
+            if (deg_int >= 60) { deg_int -= 60; d++; }
             d = sign * d;
 
             return new Tuple<int, int, double>((int)d, deg_int, sec_d);
@@ -304,9 +308,8 @@ namespace MitaTia.Tap7.Common.Units
             var separators = delimiters.ToArray();
             var strs = str.Split(separators, StringSplitOptions.RemoveEmptyEntries);
 
-            // Three groups pass this check but only two are read, so a third group is ignored when
-            // this parser is reached directly.
-            if (strs.Length > 3) { return new Tuple<bool, int, double, char>(false, 0, 0.0, ' '); }
+            // More than two groups is rejected, so a third group is never silently ignored.
+            if (strs.Length > 2) { return new Tuple<bool, int, double, char>(false, 0, 0.0, ' '); }
 
             if (strs.Length >= 1)
             {
