@@ -60,16 +60,18 @@ namespace MitaTia.Tap7.Common.Units
             {
                 var dms = Angle.DdToDms(lat.Value);
                 s = String.Format(formatProvider, DmsFormat, dms.Item1, dms.Item2, dms.Item3);
+                if (lat.Value < 0.0 && dms.Item1 == 0) { s = "-" + s; }
             }
             else if (angleFormat == AngleFormat.DegMin)
             {
                 var dm = Angle.DdToDm(lat.Value);
                 s = String.Format(formatProvider, DmFormat, dm.Item1, dm.Item2);
+                if (lat.Value < 0.0 && dm.Item1 == 0) { s = "-" + s; }
             }
             else
             {
-                // The decimal-degree branch keeps the sign; the DMS and DM branches carry it only
-                // on the degree part.
+                // The decimal-degree branch keeps the sign; the DMS and DM branches carry it on
+                // the degree part, or as a leading minus when that part is zero.
                 s = lat.Value.ToString(DdFixedPointFormat, formatProvider);
             }
 
@@ -161,8 +163,9 @@ namespace MitaTia.Tap7.Common.Units
             
             double lat;
             // Last resort for values the flag-aware parsers reject, such as exactly 90;
-            // out-of-range numbers also succeed here.
+            // numbers beyond 90 in magnitude are rejected here.
             bool isOk = Double.TryParse(angDeg, out lat);
+            isOk = isOk && System.Math.Abs(lat) <= 90.0;
             return new Tuple<bool, double>(isOk, lat);
         }
 
