@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 using System.Threading;
 
@@ -118,7 +119,7 @@ namespace MitaTia.Tap7.Common.Units
             if (String.IsNullOrWhiteSpace(inValueStr) || String.IsNullOrWhiteSpace(oldUnits) || String.IsNullOrWhiteSpace(newUnits)) { return inValueStr; }
 
             double inValue;
-            if (!Double.TryParse(inValueStr, out inValue)) { return inValueStr; }
+            if (!Double.TryParse(inValueStr, NumberStyles.Float | NumberStyles.AllowThousands, formatter, out inValue)) { return inValueStr; }
 
             var result = ConvertGain(inValue, oldUnits, newUnits);
             var val = result.Item1;

@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 using System.Linq;
 using NLog;
 
@@ -205,8 +206,7 @@ namespace MitaTia.Tap7.Common.Units
           String.IsNullOrWhiteSpace(oldUnits)   ||
           String.IsNullOrWhiteSpace(newUnits))
         return inValueStr;
-      // Parsing uses the current culture, not the formatter passed in.
-      if (!Double.TryParse(inValueStr, out inValue))
+      if (!Double.TryParse(inValueStr, NumberStyles.Float | NumberStyles.AllowThousands, formatter, out inValue))
         return inValueStr;
 
       var converted = ConvertPower(inValue, oldUnits, newUnits);

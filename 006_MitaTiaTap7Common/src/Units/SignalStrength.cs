@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 
 namespace MitaTia.Tap7.Common.Units
@@ -217,7 +218,7 @@ namespace MitaTia.Tap7.Common.Units
           String.IsNullOrWhiteSpace(newUnits))
         return inValueStr;
 
-      if (!Double.TryParse(inValueStr, out inValue))
+      if (!Double.TryParse(inValueStr, NumberStyles.Float | NumberStyles.AllowThousands, formatter, out inValue))
         return inValueStr;
 
       var result = Convert(inValue, oldUnits, newUnits, rxImpedance_Ohms);
