@@ -59,11 +59,13 @@ namespace MitaTia.Tap7.Common.Units
             {
                 var dms = Angle.DdToDms(lon.Value);
                 s = String.Format(formatProvider, DmsFormat, dms.Item1, dms.Item2, dms.Item3);
+                if (lon.Value < 0.0 && dms.Item1 == 0) { s = "-" + s; }
             }
             else if (angleFormat == AngleFormat.DegMin)
             {
                 var dm = Angle.DdToDm(lon.Value);
                 s = String.Format(formatProvider, DmFormat, dm.Item1, dm.Item2);
+                if (lon.Value < 0.0 && dm.Item1 == 0) { s = "-" + s; }
             }
             else
             {
@@ -155,8 +157,8 @@ namespace MitaTia.Tap7.Common.Units
             }
             
             double lon;
-            // Accepts any plain number the current culture parses, with no range check.
-            bool isOk = Double.TryParse(angDeg, out lon);
+            // Accepts any plain number the current culture parses, within ±180 degrees.
+            bool isOk = Double.TryParse(angDeg, out lon) && System.Math.Abs(lon) <= 180.0;
             return new Tuple<bool, double>(isOk, lon);
         }
 
