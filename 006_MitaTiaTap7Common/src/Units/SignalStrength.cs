@@ -83,8 +83,7 @@ namespace MitaTia.Tap7.Common.Units
       double dBmVal = 0;
 
 
-      // An unknown input unit matches no case and leaves both intermediates 0, and the result is
-      // still reported as successful.
+      // An unknown input unit falls to the default case and is reported as a failure.
       switch(SupportedSignalStrengthUnitsList.FirstOrDefault(s => s.Equals(inUnits, StringComparison.OrdinalIgnoreCase)))
       {
         case uV:
@@ -133,6 +132,13 @@ namespace MitaTia.Tap7.Common.Units
           dBmVal = ss + 30;    // convert dBW to dBm
           dBuVal = Convert_dBm_to_dBuV( dBmVal, imp );
           break;
+        default:
+          {
+            string errMsg = string.Format("Unsupported input units: {0}", inUnits);
+            var logger = NLog.LogManager.GetCurrentClassLogger();
+            logger.Error(errMsg);
+            return new Tuple<double, bool, string>(ss, false, errMsg);
+          }
       }
 
       // Generate output
