@@ -80,11 +80,12 @@ namespace MitaTia.Tap7.Tap6Compatibility
             }
             // NOTE: Output of this conversion is available in the MainLobeGain_dBd property
             var antennaFileMajorLobeGain_dBd = AntennaGain.ConvertGain(antennaFileMajorLobeGain, antennaFileMajorLobeGainUnits, "dBd");
-            // A failed conversion is logged but its value is still used as the main lobe gain.
+            // A failed conversion is logged and refuses the antenna file.
             if (! antennaFileMajorLobeGain_dBd.Item2)
             {
                 LogManager.GetCurrentClassLogger().Error("Antenna gain units {0} are not dBd; conversion error {1}", antennaFileMajorLobeGainUnits,
                     antennaFileMajorLobeGain_dBd.Item3);
+                throw new ArgumentException(antennaFileMajorLobeGain_dBd.Item3, "tx_a1gnun");
             }
             MainLobeGain_dBd = antennaFileMajorLobeGain_dBd.Item1;
 

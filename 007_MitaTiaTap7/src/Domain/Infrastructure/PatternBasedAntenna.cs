@@ -21,8 +21,8 @@ public class PatternBasedAntenna : SimplestInpcBase, MitaTia.Tap7.Infrastructure
       private readonly Tap6TableBasedAntenna _tap6TableBasedAntenna;
 
       /// <summary>
-      /// Throws when pattern is null; a failed gain conversion is only logged, and construction
-      /// still goes on with whatever value the conversion returned.
+      /// Throws when pattern is null or the major lobe gain cannot be converted to dBd; a pattern
+      /// point whose gain cannot be converted is logged and left out of the table.
       /// </summary>
       public PatternBasedAntenna( double requiredField_dBu, double majorLobeGain, string majorLobeGainUnits, IAntennaPattern pattern )
       {
@@ -35,11 +35,12 @@ public class PatternBasedAntenna : SimplestInpcBase, MitaTia.Tap7.Infrastructure
 
          // gain
          var conversionResult = AntennaGain.ConvertGain( majorLobeGain, majorLobeGainUnits, "dBd" );
-         // Item2 is the success flag and Item3 the error text; Item1 is used below even when Item2
-         // is false.
+         // Item2 is the success flag and Item3 the error text; Item1 is used below only when Item2
+         // is true.
          if ( !conversionResult.Item2 )
          {
             LogManager.GetCurrentClassLogger().Error( "Error converting antenna pattern major lobe gain to dBd. Gain = {0} {1}, error '{2}'", majorLobeGain, majorLobeGainUnits, conversionResult.Item3 );
+            throw new ArgumentException( string.Format( "Error converting antenna pattern major lobe gain to dBd. Gain = {0} {1}, error '{2}'", majorLobeGain, majorLobeGainUnits, conversionResult.Item3 ), "majorLobeGainUnits" );
          }
 
          // patterns
@@ -56,7 +57,8 @@ public class PatternBasedAntenna : SimplestInpcBase, MitaTia.Tap7.Infrastructure
 
       /// <summary>
       /// Builds a table keyed by the angle in Item1 and sorted by it, with each Item2 gain
-      /// converted to dBd; a null pattern yields an empty table.
+      /// converted to dBd; points that fail conversion are skipped, and a null pattern yields an
+      /// empty table.
       /// </summary>
       private Table<double, double> ConvertPattern( IList<Tuple<double, double>> pattern, string gainUnits )
       {
@@ -72,6 +74,7 @@ public class PatternBasedAntenna : SimplestInpcBase, MitaTia.Tap7.Infrastructure
                if ( !gainConversionResult.Item2 )
                {
                   logger.Error( "Error converting antenna pattern gain to dBd. Az = {0}, Gain = {1} {2}, error '{3}'", tuple.Item1, tuple.Item2, gainUnits, gainConversionResult.Item3 );
+                  continue;
                }
                // SortedDictionary.Add throws ArgumentException on a repeated angle, so duplicate
                // angles in a pattern make construction fail.
