@@ -310,8 +310,8 @@ namespace MitaTia.Tap7.Domain
             // interpolator value itself is merged.
             DefaultElevationInterpolator = (newSettings.DefaultElevationInterpolator ?? DefaultElevationInterpolator);
 
-            DefaultPropagationModelName = newSettings.DefaultPropagationModelName ??
-                                          DefaultPropagationModelName;
+            if (newSettings.DefaultPropagationModelName != null)
+                DefaultPropagationModelName = newSettings.DefaultPropagationModelName;
             ElevationNodataValue_m = newSettings.ElevationNodataValue_m;
 	        ElevationInterpolator = newSettings.ElevationInterpolator ?? ElevationInterpolator;
             ElevationPortfolioId = newSettings.ElevationPortfolioId;
