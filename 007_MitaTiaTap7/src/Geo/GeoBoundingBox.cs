@@ -115,9 +115,9 @@ namespace MitaTia.Tap7.Geo
 
         private void AddWellKnownTextPolygonPoint(StringBuilder sb, double xDeg, double yDeg, bool lastPoint)
         {
-            sb.Append(xDeg);
+            sb.Append(xDeg.ToString(System.Globalization.CultureInfo.InvariantCulture));
             sb.Append(" ");
-            sb.Append(yDeg);
+            sb.Append(yDeg.ToString(System.Globalization.CultureInfo.InvariantCulture));
             if (!lastPoint) sb.Append(", ");
         }
 
@@ -321,15 +321,15 @@ namespace MitaTia.Tap7.Geo
                 return newBox;
             }
 
-            // A deflate as large as the width or more is ignored (set to 0) and logged, so the box
-            // cannot turn inside out.
-            if ((x_deg < 0.0) && (Math.Abs(x_deg) >= Width_deg))
+            // A deflate that would shrink the box by its whole width or more (each side moves by the
+            // value) is ignored (set to 0) and logged, so the box cannot turn inside out.
+            if ((x_deg < 0.0) && (Math.Abs(x_deg) * 2 >= Width_deg))
             {
                 LogManager.GetCurrentClassLogger().Warn("Deflate extent x = {0} is larger than current extent = {1}", x_deg, Width_deg);
                 x_deg = 0.0;
             }
 
-            if ((y_deg < 0.0) && (Math.Abs(y_deg) >= Height_deg))
+            if ((y_deg < 0.0) && (Math.Abs(y_deg) * 2 >= Height_deg))
             {
                 LogManager.GetCurrentClassLogger().Warn("Deflate extent y = {0} is larger than current extent = {1}", y_deg, Height_deg);
                 y_deg = 0.0;

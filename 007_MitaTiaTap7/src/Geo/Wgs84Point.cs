@@ -862,7 +862,7 @@ namespace MitaTia.Tap7.Geo
 		public string ToWellKnownTextPoint()
 		{
 			// Follows the WKT axis order: longitude, then latitude.
-			var rc = string.Format( "POINT({0} {1})", X_deg, Y_deg );
+			var rc = string.Format( System.Globalization.CultureInfo.InvariantCulture, "POINT({0} {1})", X_deg, Y_deg );
 			return rc;
 		}
 		#endregion
