@@ -131,8 +131,10 @@ namespace MitaTia.Tap7.Geo {
                     retVal = source.Lookup(pt);
                     // Each source is checked against its own NoData value, because sources may use
                     // different NoData values from this multisource's 255.
-                    if (retVal == source.NoData)
+                    if (retVal == source.NoData) {
+                        retVal = NoData;
                         continue;
+                    }
                     // pointSource stays null when no source gives a valid class.
                     pointSource = source;
                     break;
