@@ -240,14 +240,14 @@ namespace MitaTia.Tap7.Geo
         {
             // Example: 90 maps to 179 and -89.9 maps to 0. The result must stay within 0..179 to
             // index a 180-row partition.
-            var row = 89 + (Int32)Math.Truncate(latDeg);
+            var row = Math.Max(0, 89 + (Int32)Math.Truncate(latDeg));
             return row;
         }
 
         private Int32 LonIndex(Double lonDeg)
         {
             // Example: 180 maps to 359 and -179.9 maps to 0. The result must stay within 0..359.
-            var col = 179 + (Int32)Math.Truncate(lonDeg);
+            var col = Math.Max(0, 179 + (Int32)Math.Truncate(lonDeg));
             return col;
         }
     }
