@@ -121,7 +121,7 @@ namespace MitaTia.Tap7.Geo
 			{
 				// The extra row allows for the loop's inclusive bound. The loop can still add more
 				// points than this, and the List then just grows.
-				capacity = checked( ( this.NumRows + 1 ) * this.NumColumns );
+				capacity = checked( ( this.NumRows + 1 ) * Math.Max( 0, this.NumColumns ) );
 			}
 			catch( OverflowException ex )
 			{
