@@ -175,10 +175,9 @@ using System;
             }
             else if (mode == ElevationGainInterpolationMode.MajorLobe)
             {
-                // MajorLobe returns the absolute main lobe gain in dBd, not a relative value, and
+                // MajorLobe returns the gain relative to the main lobe, which is 0 dB, and
                 // skips tilt and table lookup.
-                elSumDeg = MainLobeGain_dBd;
-                return elSumDeg;
+                return 0.0;
             }
 
             var antennaCenterElevDeg = antennaInstallation.ElectricalTilt_rad.RadToDeg();
