@@ -26,6 +26,7 @@ namespace MitaTia.Tap7.Mapper
         public AnnotationLayer ( IAnnotationLayer annotationLayer )
         {
             this.IsVisible      = annotationLayer.IsVisible;
+            this.Name           = annotationLayer.Name;
             this.Annotations    = annotationLayer.Annotations;
         }
 
