@@ -69,7 +69,8 @@ namespace MitaTia.Tap7.Core.Tests.Unit
         {
             var tx = new Transmitter(100.0, 30.0);
             var omni = Freespace.CalculateField(tx, new OmnidirectionalAntenna(2.0, true), Mount(), 100, 45, 10000, 10, ElevationGainInterpolationMode.Default);
-            Assert.Equal(56.92, omni.FreespaceField_dBu, 9);                // 106.92 + 30 - 20 log 10000
+            double slantField_dBu = 106.92 + 30.0 - 20 * System.Math.Log10(System.Math.Sqrt(10000.0 * 10000.0 + 120.0 * 120.0));
+            Assert.Equal(slantField_dBu, omni.FreespaceField_dBu, 9);       // over the slant path from 130 m to 10 m
             Assert.Equal(30.0, omni.AzElErp_dBm, 9);
             Assert.Equal(0.0, new OmnidirectionalAntenna(3.0, false).InterpolateAzimuthGain_rel_dBd(45, Mount(), 1.0, out int error));
 
@@ -78,7 +79,7 @@ namespace MitaTia.Tap7.Core.Tests.Unit
             Assert.Equal(30.0 - 2.5964, directional.AzimuthErp_dBm, 4);
             Assert.Equal(directional.AzElErp_dBm, 30.0 + directional.AzimuthAntennaGain_dBd + directional.AzElAntennGain_dBd, 9);
             Assert.True(directional.AzElAntennGain_dBd < 0);                 // the receiver is 0.69 deg below the antenna
-            Assert.Equal(56.92 + directional.AzElErp_dBm - 30.0, directional.FreespaceField_dBu, 9);
+            Assert.Equal(slantField_dBu + directional.AzElErp_dBm - 30.0, directional.FreespaceField_dBu, 9);
             Assert.Throws<System.ArgumentOutOfRangeException>(() => Freespace.CalculateField(tx, Directional(), Mount(), 100, 45, 0, 10, ElevationGainInterpolationMode.Default));
         }
     }

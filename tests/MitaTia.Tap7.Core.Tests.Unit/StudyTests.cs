@@ -27,9 +27,10 @@ namespace MitaTia.Tap7.Core.Tests.Unit
             return cells;
         }
 
+        // over the slant path from the antenna at 130 m to the receiver 10 m above the 200 m terrain
         private static double FreeSpace_dBu(double distance_m)
         {
-            return 106.92 + 30.0 - 20.0 * Math.Log10(distance_m);
+            return 106.92 + 30.0 - 20.0 * Math.Log10(Math.Sqrt(distance_m * distance_m + 80.0 * 80.0));
         }
 
         [Fact]

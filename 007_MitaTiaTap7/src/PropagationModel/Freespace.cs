@@ -78,9 +78,9 @@ namespace MitaTia.Tap7.PropagationModel
             }
 
             // Free-space field in dBu, from ERP in dBm and distance in metres, e.g. 30 dBm at
-            // 10000 m gives 106.92 + 30 - 80 = 56.92 dBu. The horizontal distance is used here,
-            // not the slant length.
-            double field_dBu = 106.92 + azElErp_dBm - 20 * Math.Log10(distance_m);
+            // 10000 m gives 106.92 + 30 - 80 = 56.92 dBu. The slant path length is used here,
+            // not the horizontal distance.
+            double field_dBu = 106.92 + azElErp_dBm - 20 * Math.Log10(slantPath.Item2);
 
             FreespaceResult result = new FreespaceResult()
             {
