@@ -203,10 +203,15 @@ namespace MitaTia.Tap7.StudyEngine
                 _serverProcess = Process.Start(psi);
                 success = true;
             }
+            catch (System.ComponentModel.Win32Exception w32ex)
+            {
+                this.Status = StudyEngineClientStatus.NotAvailable;
+                NLog.LogManager.GetCurrentClassLogger().Error(string.Format("Unable to start study engine application '{0}'", _serverApplicationFilename), w32ex);
+            }
             catch (FileNotFoundException fofex)
             {
-                // Only a missing executable is caught here. Any other start failure propagates out
-                // of the connect task.
+                // Only a missing executable or a Win32 start failure is caught here. Any other
+                // start failure propagates out of the connect task.
                 this.Status = StudyEngineClientStatus.NotAvailable;
                 NLog.LogManager.GetCurrentClassLogger().Error(string.Format("Unable to find study engine application '{0}'", _serverApplicationFilename), fofex);
             }
