@@ -1,4 +1,5 @@
 using System;
+using System.Runtime.CompilerServices;
 using System.Text;
 using MitaTia.Tap7.Common.Utility.Extensions;
 
@@ -74,9 +75,9 @@ namespace MitaTia.Tap7.Geo.GdalImplementation
 
         public override int GetHashCode()
         {
-            // The hash comes from object identity, so equal but distinct instances will generally
-            // hash differently in dictionaries and sets.
-            return base.GetHashCode();
+            // The hash comes from the identity of the shared spatial reference, so equal instances
+            // always hash alike.
+            return RuntimeHelpers.GetHashCode(this.Srs);
         }
 
         #endregion // PUBLIC MEMBERS
