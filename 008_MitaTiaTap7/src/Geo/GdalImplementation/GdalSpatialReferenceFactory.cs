@@ -180,13 +180,18 @@ namespace MitaTia.Tap7.Geo.GdalImplementation
             ISpatialReference sr;
             try
             {
-                // A null result for an unknown code is not checked here, so the range check below
-                // dereferences it.
+                // A null result for an unknown code is checked below, before the range check.
                 sr = LookupByEpsg(epsg);
             }
             catch (ArgumentOutOfRangeException)
             {
                 LogManager.GetCurrentClassLogger().Warn("Invalid EPSG code {0}", epsg);
+                return null;
+            }
+
+            if (sr == null)
+            {
+                LogManager.GetCurrentClassLogger().Warn("Unknown EPSG code {0}", epsg);
                 return null;
             }
 
