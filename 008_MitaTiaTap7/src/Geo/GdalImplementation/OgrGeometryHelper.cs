@@ -55,11 +55,13 @@ namespace MitaTia.Tap7.Geo.GdalImplementation
 
             // The four corners are added clockwise from top-left, and the start point is repeated
             // to close the ring.
-            result.AddPoint_2D(box.TopLeft.X_deg, box.TopLeft.Y_deg);
-            result.AddPoint_2D(box.BottomRight.X_deg, box.TopLeft.Y_deg);
-            result.AddPoint_2D(box.BottomRight.X_deg, box.BottomRight.Y_deg);
-            result.AddPoint_2D(box.TopLeft.X_deg, box.BottomRight.Y_deg);
-            result.AddPoint_2D(box.TopLeft.X_deg, box.TopLeft.Y_deg);
+            Geometry ring = new Geometry(wkbGeometryType.wkbLinearRing);
+            ring.AddPoint_2D(box.TopLeft.X_deg, box.TopLeft.Y_deg);
+            ring.AddPoint_2D(box.BottomRight.X_deg, box.TopLeft.Y_deg);
+            ring.AddPoint_2D(box.BottomRight.X_deg, box.BottomRight.Y_deg);
+            ring.AddPoint_2D(box.TopLeft.X_deg, box.BottomRight.Y_deg);
+            ring.AddPoint_2D(box.TopLeft.X_deg, box.TopLeft.Y_deg);
+            result.AddGeometryDirectly(ring);
             return result;
         }
         #endregion
