@@ -120,6 +120,7 @@ namespace MitaTia.Tap7.Geo.GdalImplementation {
 			var success = false;
 			try {
 				var ds = Ogr.Open(filename, 0);		// 0 = Read only
+				if (ds == null) throw new IOException(string.Format("OGR could not open '{0}'", filename));
 				_ogrDataSources.Add(ds);
 				_sourceFileList.Add(filename);
 				for (var i = 0; i < ds.GetLayerCount(); ++i) {
