@@ -55,8 +55,7 @@ namespace MitaTia.Tap7.Geo.Vector
             }
 
             var source = new GdalVectorSource();
-            source.Create(path, SpatialReferenceFactory);
-            return source;
+            return source.Create(path, SpatialReferenceFactory) ? source : null;
         }
 
         private void BuildSupportedFormatList()

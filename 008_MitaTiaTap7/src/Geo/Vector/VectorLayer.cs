@@ -57,11 +57,11 @@ namespace MitaTia.Tap7.Geo.Vector
 
         private void FeatureEnumeratorCreated()
         {
-            _featureEnumeratorCount++;
-            if (_featureEnumeratorCount > 1)
+            if (_featureEnumeratorCount >= 1)
                 throw new InvalidOperationException(
                     string.Format("Attempted to create a second iterator on layer '{0}'",
                                   _vectorLayer.Name));
+            _featureEnumeratorCount++;
         }
 
         private void FeatureEnumeratorDestroyed()
@@ -612,7 +612,7 @@ namespace MitaTia.Tap7.Geo.Vector
             // already open on the same path.
             _gdalDataSource = OSGeo.OGR.Ogr.OpenShared(path, 0);
 
-            return true;
+            return _gdalDataSource != null;
         }
         #region IVectorSource Members
 
