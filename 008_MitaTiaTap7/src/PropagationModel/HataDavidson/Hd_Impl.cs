@@ -65,9 +65,9 @@ namespace MitaTia.Tap7.PropagationModel.HataDavidson {
       //  Calculate median basic transMssion loss, L50
       double l50 = 69.55 + 26.16 * Math.Log10( tx.TxFrequency_MHz ) - 13.82 * Math.Log10( hm ) + ( 44.9 - 6.55 * Math.Log10( hm ) ) * Math.Log10( d );
       double temp = 0;
-      // The default enum value is treated like UrbanMedium. Between 200 and 400 MHz no
-      // receiver-height correction is applied.
-      if( urbMR == default( HdCorrectionOption ) || urbMR == HdCorrectionOption.UrbanMedium ) {
+      // Only UrbanLarge takes the large-city receiver-height correction, and between 200 and
+      // 400 MHz none is applied; the other options take the medium/small-city correction.
+      if( urbMR == HdCorrectionOption.UrbanLarge ) {
         if( tx.TxFrequency_MHz >= 400.0 ) {
           temp -= 3.2 * Math.Pow( Math.Log10( 11.75 * rxAntennaHeightAgl_m ), 2.0 ) - 4.97;
         } else if( tx.TxFrequency_MHz <= 200.0 ) {
