@@ -213,7 +213,7 @@ namespace MitaTia.Tap7.PropagationModel.RoundedObstacle
                             // Removing a candidate shifts the later entries left, and j is
                             // decremented so that the point which moved into slot j+1 is tested
                             // next.
-                            for (int ii = j + 1; ii < iPath; ii++)
+                            for (int ii = j + 1; ii < iPath - 1; ii++)
                             {
                                 pathPoints[ii] = pathPoints[ii + 1];
                             }
@@ -317,7 +317,7 @@ namespace MitaTia.Tap7.PropagationModel.RoundedObstacle
                         }
 
                         j2++;
-                        if (j2 > 10)
+                        if ((j2 > 10) && (count == 0))
                         {
                             // 8888 marks an obstacle with no measurable curvature within 10
                             // points.
@@ -467,7 +467,7 @@ namespace MitaTia.Tap7.PropagationModel.RoundedObstacle
 
             // The scatter angle is the sum of the earth arc and both horizon slopes. varTheta
             // scales it by path length, and a non-positive value means no scatter.
-            var scatterAveHt = totalDist / 6371.009 + slopeOfFirstOb + slopeOfLastOb;
+            var scatterAveHt = totalDist / effectiveEarthRadius_km + slopeOfFirstOb + slopeOfLastOb;
             var scatterModFactor = (1.0 / txAntennaHeightMsl_m + 1.0 / rxAntennaHeightMsl_m) /
                                    (scatterAveHt * tx.TxFrequency_MHz * Abs(0.007 - 0.058 * scatterAveHt));
             if (scatterModFactor > 15.0)
