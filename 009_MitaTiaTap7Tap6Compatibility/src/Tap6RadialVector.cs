@@ -1,6 +1,7 @@
 using System;
 using MitaTia.Tap7.Common.Units;
 using System.Collections.Generic;
+using System.Globalization;
 using MitaTia.Tap7.Geo;
 
 namespace MitaTia.Tap7.Tap6Compatibility
@@ -17,14 +18,14 @@ namespace MitaTia.Tap7.Tap6Compatibility
         internal Tap6RadialVector(String efileLine)
         {
             // Assumes at least 10 fields. Fewer throw IndexOutOfRangeException. Numbers are parsed
-            // with the current culture.
+            // with the invariant culture.
             var fields = efileLine.Split(new[] {'|'});
-            Azimuth_deg = Double.Parse(fields[3]);
+            Azimuth_deg = Double.Parse(fields[3], CultureInfo.InvariantCulture);
 
             // ensure TAPRINT's significant digit precision is honored
             Azimuth_deg = Angle.WrapRange360Deg(Azimuth_deg);
 
-            var topoStep_m = Double.Parse(fields[4]);
+            var topoStep_m = Double.Parse(fields[4], CultureInfo.InvariantCulture);
             var topoStepUnit = fields[5];
             topoStep_m *= Length.GetToMetersConversion(topoStepUnit);
 
@@ -32,13 +33,13 @@ namespace MitaTia.Tap7.Tap6Compatibility
             // within the 1e-9 check. For example, 0.10 M becomes 100 m.
             TopoStep_m = Math.Round(topoStep_m, Tap6Task.SignificantDigits);
 
-            var dist_m = Double.Parse(fields[6]);
+            var dist_m = Double.Parse(fields[6], CultureInfo.InvariantCulture);
             var distUnit = fields[7];
             dist_m *= Length.GetToMetersConversion(distUnit);
             Distance_m = Math.Round(dist_m, Tap6Task.SignificantDigits);
 
-            var endLat = Double.Parse(fields[8]);
-            var endLon = Double.Parse(fields[9]);
+            var endLat = Double.Parse(fields[8], CultureInfo.InvariantCulture);
+            var endLon = Double.Parse(fields[9], CultureInfo.InvariantCulture);
             // Wgs84Point takes longitude first, while the line stores latitude first.
             EndPoint = new Wgs84Point(endLon, endLat);
         }
