@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using MitaTia.Tap7.Common.Utility;
 using MitaTia.Tap7.Common.Utility.Extensions;
 using MitaTia.Tap7.Common.Units;
@@ -110,17 +111,17 @@ namespace MitaTia.Tap7.Tap6Compatibility
                     throw new Tap6TaskFileFormatException("RX Facility Level does not have required 9 fields '" + iniValue + "'");
                 }
                 // Number fields that fail to parse become 0 without error, and parsing uses the
-                // thread culture.
-                double.TryParse(valSplit[0], out double val);
+                // invariant culture.
+                double.TryParse(valSplit[0], NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out double val);
                 Field = val;
                 FieldUnits = valSplit[1];
-                double.TryParse(valSplit[2], out val);
+                double.TryParse(valSplit[2], NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out val);
                 // The file stores a percentage, e.g. 50 becomes 0.5.
                 FieldFraction = val / 100.0;
-                double.TryParse(valSplit[3], out val);
+                double.TryParse(valSplit[3], NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out val);
                 I5010 = val;
                 SCoverage = valSplit[4];
-                double.TryParse(valSplit[5], out val);
+                double.TryParse(valSplit[5], NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out val);
                 AntennaHeight = val;
                 AntennaHeightUnits = valSplit[6].Trim();
                 IsAgl = "AGL".Equals(valSplit[7].Trim(), System.StringComparison.OrdinalIgnoreCase);

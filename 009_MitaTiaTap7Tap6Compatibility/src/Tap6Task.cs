@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 using System.Text;
 using System.IO;
@@ -352,7 +353,7 @@ namespace MitaTia.Tap7.Tap6Compatibility
             if (quickSections.TryGetValue("percent", out percent))
             {
                 double ftmp;
-                if (Double.TryParse(percent, out ftmp))
+                if (Double.TryParse(percent, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out ftmp))
                 {
                     if (ftmp > 0 && ftmp <= 100)
                     {
@@ -772,9 +773,7 @@ namespace MitaTia.Tap7.Tap6Compatibility
             pm.RollingHills         = okCorrectionSetting("rolhil_cor", propModelSection);
             pm.PercentOfLocations   = okCorrectionSetting("locs_cor", propModelSection);
             pm.DistanceFromRx_m     = getLengthSetting_m("hil_dist", "hil_distun", propModelSection);
-            // double.Parse uses the current culture, so a comma-decimal locale reads these values
-            // differently.
-            pm.LocationPercentage   = double.Parse(propModelSection["locs_prcnt"]);
+            pm.LocationPercentage   = double.Parse(propModelSection["locs_prcnt"], CultureInfo.InvariantCulture);
             // Kept as a percent for LocationPercentage and also divided by 100 for
             // LocationFraction, e.g. 50 gives 0.5.
             pm.LocationFraction     = pm.LocationPercentage/100.0;  // bug 101254: location value was a percent;have to normalize
@@ -800,7 +799,7 @@ namespace MitaTia.Tap7.Tap6Compatibility
             if (!section.TryGetValue(distKey, out s))
                 throw new Tap6TaskFileFormatException("Missing distance key " + distKey);
             double dist;
-            if (!double.TryParse(s, out dist))
+            if (!double.TryParse(s, NumberStyles.Float | NumberStyles.AllowThousands, CultureInfo.InvariantCulture, out dist))
                 throw new Tap6TaskFileFormatException("Error parsing distance |" + s + "| from key " + distKey);
 
             string u;
@@ -860,13 +859,13 @@ namespace MitaTia.Tap7.Tap6Compatibility
             // Only a lowercase leading 'h' selects horizontal polarization; "H..." counts as
             // vertical, and an empty value throws, which read() wraps as a format error.
             pp.HorizontalPolarization = propModelSection["POLARIZ"][0] == 'h';
-            pp.SurfaceRefractivity    = Double.Parse( propModelSection["SUR_REFRAC"] );
-            pp.SeaLevelRefractivity   = Double.Parse( propModelSection["SEA_REFRAC"] );
+            pp.SurfaceRefractivity    = Double.Parse( propModelSection["SUR_REFRAC"], CultureInfo.InvariantCulture );
+            pp.SeaLevelRefractivity   = Double.Parse( propModelSection["SEA_REFRAC"], CultureInfo.InvariantCulture );
             // Longley-Rice reads its own EFF_CURV value and ignores the [eff curvature] k-value
             // that every other model is given.
-            pp.EffectiveCurvature     = Double.Parse( propModelSection["EFF_CURV"] );
-            pp.SoilPermitivity        = Double.Parse( propModelSection["REL_PERMIT"] );
-            pp.SoilConductivity       = Double.Parse( propModelSection["CONDUCTIVI"] );
+            pp.EffectiveCurvature     = Double.Parse( propModelSection["EFF_CURV"], CultureInfo.InvariantCulture );
+            pp.SoilPermitivity        = Double.Parse( propModelSection["REL_PERMIT"], CultureInfo.InvariantCulture );
+            pp.SoilConductivity       = Double.Parse( propModelSection["CONDUCTIVI"], CultureInfo.InvariantCulture );
             // CLIM_CODE is cast without a range check, so an unknown integer becomes an unnamed
             // enum value rather than an error.
             pp.ClimateCode            = (LrClimateCode) Enum.ToObject(typeof (LrClimateCode), Int32.Parse(propModelSection["CLIM_CODE"]));
@@ -876,13 +875,13 @@ namespace MitaTia.Tap7.Tap6Compatibility
             pp.VariabilityMode          = GetVariabilityMode( mgmvar );
             pp.VariabilityModeOptions   = GetVariabilityModeOptions( mgmvar );
 
-            pp.LocationVariability  = Double.Parse(propModelSection["LR_VARLOC"]);
+            pp.LocationVariability  = Double.Parse(propModelSection["LR_VARLOC"], CultureInfo.InvariantCulture);
             pp.LocationVariability  = percentToFraction(pp.LocationVariability); 
 
-            pp.TimeVariability      = Double.Parse(propModelSection["LR_VARTIM"]);
+            pp.TimeVariability      = Double.Parse(propModelSection["LR_VARTIM"], CultureInfo.InvariantCulture);
             pp.TimeVariability      = percentToFraction(pp.TimeVariability);
 
-            pp.SituationVariability = Double.Parse(propModelSection["LR_VARSIT"] );
+            pp.SituationVariability = Double.Parse(propModelSection["LR_VARSIT"], CultureInfo.InvariantCulture );
             pp.SituationVariability = percentToFraction(pp.SituationVariability);
 
             
