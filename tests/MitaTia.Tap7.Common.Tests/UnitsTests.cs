@@ -49,6 +49,9 @@ namespace MitaTia.Tap7.Common.Tests
             Assert.Null(Latitude.ParseAny("10 60 00"));
             Assert.Null(Latitude.ParseAny("  "));
             Assert.Equal(Tuple.Create(36, 45.0, 'S'), Latitude.DdToDm(-36.75));
+            Assert.Equal("10 6 0", Angle.FormatDeg(10.1, AngleFormat.DegMinSec, Inv));    // not 10 5 60
+            Assert.Equal("-0 30 0", Latitude.Format(-0.5, AngleFormat.DegMinSec, Inv));
+            Assert.Equal("-0 30", Longitude.Format(-0.5, AngleFormat.DegMin, Inv));
             Assert.Equal(330.0, Angle.WrapRange360Deg(-30.0));
         }
 

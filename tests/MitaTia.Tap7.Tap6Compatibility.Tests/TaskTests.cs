@@ -18,6 +18,15 @@ namespace MitaTia.Tap7.Tap6Compatibility.Tests
 
         private Tap6Task Read(string path) => new Tap6Task(path, _fx.Geo.SpatialReferenceFactory);
 
+        /// <summary>Reads the task on a machine whose decimal separator is a comma.</summary>
+        private Tap6Task ReadWithCommaDecimals(string path)
+        {
+            var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+            try { return Read(path); }
+            finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
+        }
+
         [Fact]
         public void RadialTask_ReadsFacilityMobileModelLandUseAndInterpolator()
         {
@@ -114,6 +123,9 @@ namespace MitaTia.Tap7.Tap6Compatibility.Tests
             Assert.Equal(new[] { 1609.344, 2000.0 }, p.Radials.Select(r => r.Distance_m));
             Assert.Equal(34.4820, p.Tap6Radials[1].EndPoint.Latitude_deg);
             Assert.Equal(-85.5, p.Tap6Radials[1].EndPoint.Longitude_deg);
+            var comma = ReadWithCommaDecimals(_fx.WriteTask(117, "Threshold (Radial)")).RadialStudyParameters;
+            Assert.Equal(34.4820, comma.Tap6Radials[1].EndPoint.Latitude_deg);
+            Assert.Equal(new[] { 1609.344, 2000.0 }, comma.Radials.Select(r => r.Distance_m));
         }
 
         [Fact]
@@ -134,6 +146,8 @@ namespace MitaTia.Tap7.Tap6Compatibility.Tests
             Assert.Equal(0.9, contour.ContourFraction, 9);
             Assert.IsType<ElevationClosestPointInterpolator>(contour.Interpolator);
             Assert.Equal(0.5, quick.ContourFraction, 9);
+            var comma = ReadWithCommaDecimals(_fx.WriteTask(118, "Contour", "[Mobile Data]", "[RX Facility]\nAntenna Height=10 m AGL\nLevel 1=45.5|dBu|90|0|S|10|m|AGL|first"));
+            Assert.Equal(45.5, comma.ContourField_dBu);
         }
 
         [Fact]

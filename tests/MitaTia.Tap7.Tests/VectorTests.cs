@@ -119,10 +119,14 @@ namespace MitaTia.Tap7.Tests
                 Assert.Throws<ArgumentException>(() => layer.Features.First().GetField("width"));
                 using (layer.Features.GetEnumerator())
                     Assert.Throws<InvalidOperationException>(() => layer.Features.GetEnumerator());
+                Assert.Equal(2, layer.Features.Count());        // the refused enumerator leaves the layer free
             }
             var txt = Path.ChangeExtension(csv, "txt");
             File.Copy(csv, txt);
             Assert.Null(f.CreateSource(txt));
+            var broken = _fx.NewPath("broken.shp");
+            File.WriteAllText(broken, "not a shapefile");
+            Assert.Null(f.CreateSource(broken));
             Assert.Throws<FileNotFoundException>(() => f.CreateSource(csv + ".shp"));
         }
 
@@ -169,6 +173,10 @@ namespace MitaTia.Tap7.Tests
 
                 Assert.Throws<InvalidOperationException>(() => sfs.Create(path));
             }
+            var broken = _fx.NewPath("broken.shp");
+            File.WriteAllText(broken, "not a shapefile");
+            using (var sfs = _fx.Module.SurfaceFeatureSourceFactory.CreateSource())
+                Assert.False(sfs.Create(new[] { broken }));     // and disposes without a null source
         }
     }
 }

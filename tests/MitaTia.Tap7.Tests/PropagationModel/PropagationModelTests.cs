@@ -141,6 +141,9 @@ namespace MitaTia.Tap7.Tests.Models
             var p = new HdPropagationModelParameters {EffectiveCurvature = K, CorrectionOption = HdCorrectionOption.Suburban};
             Assert.Equal(expected, Run(p, Profile(_ => 0.0), f, hb, hm).Value, 6);
             Assert.True(Run(p, Profile(_ => 0.0), f, hb, 0).IsError);
+            // A medium city takes the same receiver correction, without the suburban one.
+            var medium = new HdPropagationModelParameters {EffectiveCurvature = K, CorrectionOption = HdCorrectionOption.UrbanMedium};
+            Assert.Equal(expected + 2 * Math.Pow(Math.Log10(f / 28), 2) + 5.4, Run(medium, Profile(_ => 0.0), f, hb, hm).Value, 6);
         }
 
         private static OkPropagationModelParameters Ok() => new OkPropagationModelParameters
@@ -190,6 +193,10 @@ namespace MitaTia.Tap7.Tests.Models
             Assert.Equal(Math.Max(diff, scat), Loss(RoLossMode.Maximum), 9);
             Assert.Equal(Math.Abs(diff - scat) > 15 ? Math.Min(diff, scat) : Loss(RoLossMode.TapDefault), Loss(RoLossMode.TapDefault), 9);
             Assert.Equal(0.0, Run(new RoPropagationModelParameters {EffectiveCurvature = K, LossMode = RoLossMode.Diffraction}, Profile(_ => 0.0)).Value, 9);
+            // Three points whose middle peak lies far below the line of sight: pruned, no loss.
+            var shortPath = new Wgs84ConstantAzimuthPath(new Wgs84Point(-80.0, 35.0), 90.0, 2 * Step, Step);
+            ((IWgs84ConstantAzimuthPathBasic)shortPath).Path[1].Point.Elevation_m = 5.0;
+            Assert.Equal(0.0, Run(new RoPropagationModelParameters {EffectiveCurvature = K, LossMode = RoLossMode.Diffraction}, shortPath, distance_m: 2 * Step).Value, 9);
         }
 
         [Fact]
