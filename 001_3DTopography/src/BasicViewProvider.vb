@@ -43,7 +43,7 @@ Public Class BasicViewProvider
             ' The order is scale, then rotate, then shift, so the shift is neither scaled nor
             ' rotated. Yaw is fixed at 0, and pitch and roll are converted from degrees.
             worldMatrix.Multiply(Matrix.Scaling(.xScale, .yScale, .zScale))
-            worldMatrix.Multiply(Matrix.RotationYawPitchRoll(0, alteRia.degrees2Rads(.pitch), alteRia.degrees2Rads(.roll)))
+            worldMatrix.Multiply(Matrix.RotationYawPitchRoll(0, Utilities.degrees2Rads(.pitch), Utilities.degrees2Rads(.roll)))
             worldMatrix.Multiply(Matrix.Translation(.xShift, .yShift, 0))
         End With
         device.Transform.World = worldMatrix

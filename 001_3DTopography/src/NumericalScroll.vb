@@ -489,7 +489,7 @@ Public Class NumericalScroll
     ''' value; programmatic calls just restyle and refresh the buttons.
     ''' </summary>
     Private Sub m_val_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles m_val.TextChanged
-        If Not (alteRia.IsSingle(Me.m_val.Text)) Then
+        If Not (Utilities.IsSingle(Me.m_val.Text)) Then
             'Invalid format
             Me.m_val.BackColor = Color.Red
             Me.m_val.ForeColor = Color.White

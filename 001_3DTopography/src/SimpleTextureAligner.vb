@@ -322,25 +322,25 @@ Partial Public Class SimpleTextureAligner
         'valid state to be enabled.
 
         'First check is to see if we have a number.
-        If Not (alteRia.IsSingle(m_txtTopY.Text)) Then
+        If Not (Utilities.IsSingle(m_txtTopY.Text)) Then
             ' The top box's error is cleared only by the ordering check below, once both Y values
             ' parse.
             m_Errors.SetError(m_txtTopY, "Please enter a numeric value.")
             inputOK = False
         End If
-        If Not (alteRia.IsSingle(m_txtBottomY.Text)) Then
+        If Not (Utilities.IsSingle(m_txtBottomY.Text)) Then
             m_Errors.SetError(m_txtBottomY, "Please enter a numeric value.")
             inputOK = False
         Else
             m_Errors.SetError(m_txtBottomY, "")
         End If
-        If Not (alteRia.IsSingle(m_txtLeftX.Text)) Then
+        If Not (Utilities.IsSingle(m_txtLeftX.Text)) Then
             m_Errors.SetError(m_txtLeftX, "Please enter a numeric value.")
             xOK = False
         Else
             m_Errors.SetError(m_txtLeftX, "")
         End If
-        If Not (alteRia.IsSingle(m_txtRightX.Text)) Then
+        If Not (Utilities.IsSingle(m_txtRightX.Text)) Then
             m_Errors.SetError(m_txtRightX, "Please enter a numeric value.")
             xOK = False
         End If

@@ -136,7 +136,7 @@ Partial Public MustInherit Class LineStyleBase
   Public Function getTemplateString() As LineStyle.TemplateString Implements LineStyle.getTemplateString
     ' Template data is "thickness,r.g.b", e.g. thickness 3 and pure red give "3,255.0.0". The
     ' colour uses "." so it cannot clash with the "," between fields.
-    Dim colorstring As String = alteRia.getColorString(Me.m_cmdColor.BackColor, "."c)
+    Dim colorstring As String = Utilities.getColorString(Me.m_cmdColor.BackColor, "."c)
     Return New LineStyle.TemplateString(Me.subclassType, _
         CStr(Me.m_txtThickness.Value) & "," & colorstring)
   End Function
@@ -149,7 +149,7 @@ Partial Public MustInherit Class LineStyleBase
       ' Thickness is set before colour, so a thickness that fails to convert or is outside 1 to
       ' 10 also stops the colour from being applied.
       Me.m_txtThickness.Value = CInt(data(0))
-      Me.m_cmdColor.BackColor = alteRia.getColor(data(1), "."c, Color.Black)
+      Me.m_cmdColor.BackColor = Utilities.getColor(data(1), "."c, Color.Black)
     Catch
     End Try
   End Sub

@@ -4,7 +4,7 @@
 ''' <remarks>
 ''' This class is designed to be used with arbitrary files, for filesave/filereturn capabilities.
 ''' </remarks>
-<Serializable()> Public NotInheritable Class SolleVel
+<Serializable()> Public NotInheritable Class FileSnapshot
 
   ''' <summary>
   ''' The buffer grows in chunks of this size instead of once per byte.
@@ -73,7 +73,7 @@
 
   Class FileSnapshotStream : Implements ByteStream
 
-    Sub New(ByVal snapshot As SolleVel)
+    Sub New(ByVal snapshot As FileSnapshot)
       If snapshot Is Nothing Then Throw New ArgumentNullException()
       Me.m_parent = snapshot
     End Sub
@@ -102,7 +102,7 @@
       Me.m_position = 0
     End Sub
 
-    Private m_parent As SolleVel
+    Private m_parent As FileSnapshot
     Private m_position As Integer
 
   End Class
@@ -119,7 +119,7 @@
   End Sub
 
   Public Sub New(ByVal stream As System.IO.Stream, Optional ByVal filename As String = "")
-    Me.New(New SolleVel.StreamWrapper(stream), filename)
+    Me.New(New FileSnapshot.StreamWrapper(stream), filename)
   End Sub
 
   Public Sub New(ByVal filename As String)

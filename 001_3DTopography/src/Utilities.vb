@@ -5,7 +5,7 @@ Option Compare Binary
 Imports System.Windows.Forms
 Imports System.Drawing
 
-Friend Module alteRia
+Friend Module Utilities
 
     Public Interface FilenameFormatter
         Function getFilename(ByVal root As String, ByVal counter As Int32) As String

@@ -10,7 +10,7 @@ Imports System.Runtime.Serialization.Formatters
 ''' Holds a whole file's bytes in memory so restoreTo can write them back later. Being Serializable,
 ''' the bytes and the name go with it when serialized.
 ''' </summary>
-<Serializable()> Public NotInheritable Class SolleVel
+<Serializable()> Public NotInheritable Class FileSnapshot
 
     Private Const RESIZE_BY As Int32 = 1000
 
@@ -58,7 +58,7 @@ Imports System.Runtime.Serialization.Formatters
     Public Class FileSnapshotStream
         Implements ByteStream
 
-        Public Sub New(ByVal snapshot As SolleVel)
+        Public Sub New(ByVal snapshot As FileSnapshot)
             If snapshot Is Nothing Then Throw New ArgumentNullException
             m_parent = snapshot
         End Sub
@@ -84,7 +84,7 @@ Imports System.Runtime.Serialization.Formatters
             m_position = 0
         End Sub
 
-        Private m_parent As SolleVel
+        Private m_parent As FileSnapshot
         Private m_position As Int32
     End Class
 

@@ -1,8 +1,8 @@
 ''' <summary>
-''' A library of functions, put together mostly to handle various solleVel and LineStyles business.
+''' A library of functions, put together mostly to handle various file snapshot and LineStyles business.
 ''' </summary>
 ''' <remarks></remarks>
-Friend Module alteRia
+Friend Module Utilities
 
 #Region " IsByte; IsSingle "
 
@@ -133,7 +133,7 @@ Friend Module alteRia
   ''' <summary>
   ''' This interface formats and returns a string which will be used by this 
   ''' module's getNewFilename function when it attempts to find the next
-  ''' available filename. See <see cref="alteRia.getNewFilename">here </see>
+  ''' available filename. See <see cref="Utilities.getNewFilename">here </see>
   ''' for more information.
   ''' </summary>
   ''' <remarks></remarks>
@@ -153,8 +153,8 @@ Friend Module alteRia
     Function getFilename(ByVal root As String, ByVal counter As Integer) As String
 
     ''' <summary>
-    ''' This is the default <see cref="alteRia.FilenameFormatter"/>,
-    ''' and is used by this module's <see cref="alteRia.getNewFilename"/>
+    ''' This is the default <see cref="Utilities.FilenameFormatter"/>,
+    ''' and is used by this module's <see cref="Utilities.getNewFilename"/>
     ''' function.
     ''' </summary>
     ''' <remarks></remarks>
