@@ -776,7 +776,7 @@ namespace MitaTia.Tap7.Tap6Compatibility
             pm.LocationPercentage   = double.Parse(propModelSection["locs_prcnt"], CultureInfo.InvariantCulture);
             // Kept as a percent for LocationPercentage and also divided by 100 for
             // LocationFraction, e.g. 50 gives 0.5.
-            pm.LocationFraction     = pm.LocationPercentage/100.0;  // bug 101254: location value was a percent;have to normalize
+            pm.LocationFraction     = pm.LocationPercentage/100.0;  // the location value is a percent: normalize it
             pm.SeaLevelElevation_m  = getLengthSetting_m("lndse_el", "lndse_elun", propModelSection);
             this.PropagationModelParameters = pm;   
         }
