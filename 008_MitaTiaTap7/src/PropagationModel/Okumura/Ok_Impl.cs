@@ -13,8 +13,8 @@ namespace MitaTia.Tap7.PropagationModel.Okumura
         }
 
         /// <summary>
-        /// Returns field strength in dBuV, clamped at zero; each enabled correction is added in dB
-        /// to the basic median field.
+        /// Returns the loss beyond free space in dB, clamped at zero: the free-space field less the
+        /// basic median field with each enabled correction added in dB.
         /// </summary>
         public double Ok_Fld_Tap6(IOkPropagationModelParameters modelParameters, Infrastructure.Transmitter.ITransmitter tx, Infrastructure.Antenna.IAntennaInstallation txAi, double rxAntennaHeightAgl_m, Geo.IWgs84ConstantAzimuthPathBasic path, int numPathPointsToUse, double studyPointDistance_m, IFreespaceResult freespace)
         {
@@ -117,7 +117,7 @@ namespace MitaTia.Tap7.PropagationModel.Okumura
                 locationPercentageAdjust = OkPercentOfLocationsFigure39.Interpolate_dB(tx.TxFrequency_MHz, modelParameters.AreaType, modelParameters.LocationPercentage);
             }
 
-            var pathLoss = f7_dB + 
+            var field_dBu = f7_dB + 
                       rxAntennaAdj + 
                       areaAdjust + 
                       streetAdjust + 
@@ -127,11 +127,10 @@ namespace MitaTia.Tap7.PropagationModel.Okumura
                       isolatedRidgeAdjust +
                       locationPercentageAdjust;
 
-            // Negative results from large losses are clamped to 0 dBuV rather than returned below
-            // zero.
-            var rssi_dBuV = System.Math.Max(0.0, (freespace.FreespaceField_dBu - pathLoss));
+            // A field above the free-space field gives 0 dB rather than a negative loss.
+            var lossBeyondFreespace_dB = System.Math.Max(0.0, (freespace.FreespaceField_dBu - field_dBu));
 
-            return rssi_dBuV;
+            return lossBeyondFreespace_dB;
         }
     }
 }
