@@ -58,15 +58,11 @@ namespace MitaTia.Tap7.Common.Units
             string s;
             if (angleFormat == AngleFormat.DegMinSec)
             {
-                var dms = Angle.DdToDms(lat.Value);
-                s = String.Format(formatProvider, DmsFormat, dms.Item1, dms.Item2, dms.Item3);
-                if (lat.Value < 0.0 && dms.Item1 == 0) { s = "-" + s; }
+                s = Angle.FormatDegToDms(lat.Value, formatProvider);
             }
             else if (angleFormat == AngleFormat.DegMin)
             {
-                var dm = Angle.DdToDm(lat.Value);
-                s = String.Format(formatProvider, DmFormat, dm.Item1, dm.Item2);
-                if (lat.Value < 0.0 && dm.Item1 == 0) { s = "-" + s; }
+                s = Angle.FormatDegToDm(lat.Value, formatProvider);
             }
             else
             {

@@ -57,15 +57,11 @@ namespace MitaTia.Tap7.Common.Units
             string s;
             if (angleFormat == AngleFormat.DegMinSec)
             {
-                var dms = Angle.DdToDms(lon.Value);
-                s = String.Format(formatProvider, DmsFormat, dms.Item1, dms.Item2, dms.Item3);
-                if (lon.Value < 0.0 && dms.Item1 == 0) { s = "-" + s; }
+                s = Angle.FormatDegToDms(lon.Value, formatProvider);
             }
             else if (angleFormat == AngleFormat.DegMin)
             {
-                var dm = Angle.DdToDm(lon.Value);
-                s = String.Format(formatProvider, DmFormat, dm.Item1, dm.Item2);
-                if (lon.Value < 0.0 && dm.Item1 == 0) { s = "-" + s; }
+                s = Angle.FormatDegToDm(lon.Value, formatProvider);
             }
             else
             {
