@@ -39,8 +39,9 @@ public class PatternBasedAntenna : SimplestInpcBase, MitaTia.Tap7.Infrastructure
          // is true.
          if ( !conversionResult.Item2 )
          {
-            LogManager.GetCurrentClassLogger().Error( "Error converting antenna pattern major lobe gain to dBd. Gain = {0} {1}, error '{2}'", majorLobeGain, majorLobeGainUnits, conversionResult.Item3 );
-            throw new ArgumentException( string.Format( "Error converting antenna pattern major lobe gain to dBd. Gain = {0} {1}, error '{2}'", majorLobeGain, majorLobeGainUnits, conversionResult.Item3 ), "majorLobeGainUnits" );
+            var message = string.Format( "Error converting antenna pattern major lobe gain to dBd. Gain = {0} {1}, error '{2}'", majorLobeGain, majorLobeGainUnits, conversionResult.Item3 );
+            LogManager.GetCurrentClassLogger().Error( message );
+            throw new ArgumentException( message, "majorLobeGainUnits" );
          }
 
          // patterns
