@@ -317,6 +317,7 @@ Public Class BoundaryFileControl
             makePreview()
             changed()
         End If
+        styler.Dispose()
     End Sub
 
     Public Sub draw(ByVal region As Rectangle, ByVal g As Graphics, ByVal l As Legend) Implements LegendEntry.draw
@@ -327,7 +328,7 @@ Public Class BoundaryFileControl
         Dim midY As Single = region.Y + ds.sampleSize.Height / 2.0F
 
         m_style.drawLine(g, New PointF(region.X, midY), New PointF(region.X + ds.sampleSize.Width, midY))
-        g.DrawString(Me.legendString, ds.smallFont, New SolidBrush(Color.Black), _
+        g.DrawString(Me.legendString, ds.smallFont, Brushes.Black, _
             region.Left + ds.sampleSize.Width + ds.padding, region.Top)
     End Sub
 
@@ -426,8 +427,11 @@ Public Class BoundaryFileControl
 
         g.Clear(Color.White)
         m_style.drawLine(g, New PointF(0, halfHeight), New PointF(bitter.Width, halfHeight))
+        g.Dispose()
 
+        Dim oldImage As Image = m_picColor.Image
         m_picColor.Image = bitter
+        If Not oldImage Is Nothing Then oldImage.Dispose()
     End Sub
 
     ' Function: public sub draw(Graphics, GeoTexture)
