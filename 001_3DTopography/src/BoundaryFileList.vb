@@ -243,6 +243,7 @@ Public Class BoundaryFileList
         Next
 
         m_files.Clear()
+        orderFiles()
         m_needsRefresh = True
         RaiseEvent changed(Me, Nothing)
     End Sub
@@ -304,6 +305,7 @@ Public Class BoundaryFileList
                 End If
             Next
         End If
+        dialog.Dispose()
     End Sub
 
     ' Return whether we want to be "re-rendered" if recalculation is being done.
