@@ -51,6 +51,7 @@ Public Class CaptureStep
         '' Release both device contexts.
         g.ReleaseHdc(hGraphicsThis)
         graphics1.ReleaseHdc(hGraphicsChild)
+        graphics1.Dispose()
     End Sub
 
 End Class
