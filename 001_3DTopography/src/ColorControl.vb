@@ -326,11 +326,15 @@ Public Class ColorControl
                                                         .sampleSize.Height)
 
             'draw the color rectangle
-            g.FillRectangle(New SolidBrush(Me.m_color), colorRect)
-            g.DrawRectangle(New Pen(.sampleBorderColor), colorRect)
+            Using fillBrush As New SolidBrush(Me.m_color)
+                g.FillRectangle(fillBrush, colorRect)
+            End Using
+            Using borderPen As New Pen(.sampleBorderColor)
+                g.DrawRectangle(borderPen, colorRect)
+            End Using
 
             'draw the associated string right after the colored rectangle
-            g.DrawString(Me.legendString, .smallFont, New SolidBrush(Color.Black), region.Left + .sampleSize.Width + .padding, region.Top)
+            g.DrawString(Me.legendString, .smallFont, Brushes.Black, region.Left + .sampleSize.Width + .padding, region.Top)
         End With
 
     End Sub
