@@ -124,6 +124,8 @@ Public Class GetAerialPhotoOnline
 		reg &= vbCrLf &Format (pt1.Lat, FifteenDigits)
 		reg &= " to " &Format (pt2.Lat, FifteenDigits)
 		
+		Dim record As System.Drawing.Bitmap = Nothing
+		Dim gr As System.Drawing.Graphics = Nothing
 		Try
 			location = Format (Now, df) &"Creating AreaBoundingBox"
 			Dim arBB = tService.GetAreaFromRect (pt1, pt2, DirectCast (m_cboTheme.SelectedItem, ThemeType).value, DirectCast (m_cboResolution.SelectedItem, ScaleType).value)
@@ -165,11 +167,11 @@ Public Class GetAerialPhotoOnline
 			
 			'  Image Created
 			location = Format (Now, df) &"Creating Image"
-			Dim record = New System.Drawing.Bitmap (maxX,maxY)
+			record = New System.Drawing.Bitmap (maxX,maxY)
 			location = Format (Now, df) &"Image Created"
 			
 			location = Format (Now, df) &"Create Graphic"
-			Dim gr = System.Drawing.Graphics.FromImage (record)
+			gr = System.Drawing.Graphics.FromImage (record)
 			
 			location = Format (Now, df) &"Setting Graphic Quality"
 			gr.CompositingQuality = System.Drawing.Drawing2D.CompositingQuality.HighQuality
@@ -256,6 +258,8 @@ Public Class GetAerialPhotoOnline
 					Dim dypos As Integer = record.Height -CInt((ypos -m_region.bottom) * rath)
 					location &= vbCrLf &"Drawing Image: " &Format (drw, FifteenDigits)&Format (drh, FifteenDigits)&Format (dxpos, FifteenDigits)&Format (dypos, FifteenDigits)
 					gr.DrawImage (thisImage, dxpos, dypos, drw, drh)
+					thisImage.Dispose ()
+					stream.Dispose ()
 					
 					' The guard keeps Value within Maximum, since a ProgressBar throws if
 					' Value is set above it.
@@ -266,6 +270,7 @@ Public Class GetAerialPhotoOnline
 				Next
 				xpos += rw
 			Next
+			gr.Dispose ()
 			location = Format (Now, df) &"Finished Image"
 			m_picImage.Image = record
 			m_picImage.Size = record.Size
@@ -282,12 +287,15 @@ Public Class GetAerialPhotoOnline
 			msg &= vbCrLf &location
 			msg &= vbCrLf &val
 			log.WrtTechSup (msg, logFile, False, "GetAerialPhotoOnline", "")
+			If gr IsNot Nothing Then gr.Dispose ()
+			If record IsNot Nothing Then record.Dispose ()
 		End Try
 		' This runs after both success and failure, so the wait cursor and progress display
 		' are always cleared.
 		Cursor = System.Windows.Forms.Cursors.Default
 		m_lblSearching.Visible = False
 		m_pbProgress.Visible = False
+		m_cmdSearch.Visible = True
 	End Sub
 	
 	Private Sub accept (sender As Object, e As EventArgs) Handles m_cmdOK.Click

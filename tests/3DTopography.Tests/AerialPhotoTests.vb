@@ -74,6 +74,7 @@ Public Class AerialPhotoTests
             Assert.Single(answers.said)
             Assert.StartsWith("The image could not be downloaded", answers.said(0))
             Assert.False(answers.accepted)
+            Assert.True(answers.searchShown) ' the user can retry
             Assert.Equal("(None)", Find(window, "m_textureFileLbl").Text)
             ' The support log beside the program holds the details, with the server asked.
             Dim log As String = Path.Combine(Path.GetDirectoryName(GetType(_3DTopography.MainWindow2).Assembly.Location), "SW3DDSupportLog.TXT")
@@ -92,6 +93,8 @@ Public Class AerialPhotoTests
         Implements IDisposable
         Public ReadOnly said As New List(Of String)
         Public accepted As Boolean
+        ''' <summary>Whether Retrieve was there again when the failed download was cancelled.</summary>
+        Public searchShown As Boolean
         Private ReadOnly m_saveAs As String
         Private m_searched, m_saved As Boolean
         Private WithEvents m_timer As New Timer With {.Interval = 50, .Enabled = True}
@@ -119,6 +122,7 @@ Public Class AerialPhotoTests
                         accepted = True
                         Click(Find(f, "m_cmdOK"))
                     Else
+                        searchShown = Find(f, "m_cmdSearch").Visible
                         Click(Find(f, "m_cmdCancel"))
                     End If
                 ElseIf f.GetType().Name = "DialogForm" And Not m_saved Then
