@@ -96,7 +96,7 @@ Public Class LinesOverlay
     End Function
 
     Protected Overrides Function getPrimitiveType(ByVal segment As SizedBuffer, ByVal drawMode As ExtendedVertexBuffer.DrawModes) As Microsoft.DirectX.Direct3D.PrimitiveType
-        Return Microsoft.DirectX.Direct3D.PrimitiveType.LineStrip
+        Return Microsoft.DirectX.Direct3D.PrimitiveType.LineList
     End Function
 
     Protected Overrides Sub prepareDevice(ByVal device As Microsoft.DirectX.Direct3D.Device, ByVal drawMode As ExtendedVertexBuffer.DrawModes)
