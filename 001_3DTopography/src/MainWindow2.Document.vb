@@ -575,6 +575,7 @@ Partial Public Class MainWindow2
                 Me.m_rebuildLegend = True
                 Me.triggerRedraw()
             Catch ex As Exception
+                Me.m_cancelAutoRedraw = False
                 MsgBox("An error ocurred while attempting to read the template file.  The file may be corrupt.", _
                        MsgBoxStyle.Exclamation)
             Finally
