@@ -109,6 +109,7 @@ Partial Public Class MainWindow2
             Dim printWindow As New Print(capturer.bitmap)
             printWindow.ShowDialog(Me)
         Catch
+            MsgBox("An error prevented the image from being printed.", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly)
         End Try
     End Sub
 
