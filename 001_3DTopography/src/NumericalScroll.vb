@@ -414,8 +414,9 @@ Public Class NumericalScroll
             Return Me.m_value
         End Get
         Set(ByVal Value As Single)
-            If (Me.m_value < Me.m_min Or Me.m_value > Me.m_max) Then Throw New ArgumentOutOfRangeException
+            If (Value < Me.m_min Or Value > Me.m_max) Then Throw New ArgumentOutOfRangeException
             Dim valChangingArgs As New ValueChangingEventArgs(ValueChangingEventArgs.Reasons.PropertySet, Value)
+            RaiseEvent valueChanging(Me, valChangingArgs)
             If (valChangingArgs.cancelChange And valChangingArgs.cancelError) Then
                 Throw New ChangeCanceledException
             ElseIf Not (valChangingArgs.cancelChange) Then
@@ -505,6 +506,7 @@ Public Class NumericalScroll
             'Go ahead
             If Not (Me.m_ignoreEvents) Then
                 Dim e2 As New ValueChangingEventArgs(ValueChangingEventArgs.Reasons.User, CType(Me.m_val.Text, Single))
+                RaiseEvent valueChanging(Me, e2)
                 If (e2.cancelChange) Then
                     Me.m_val.BackColor = Color.Red
 
@@ -603,7 +605,7 @@ Public Class NumericalScroll
     Private Sub m_timer_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles m_timer.Tick
         Dim newValue As Single = Me.m_value + Me.m_curChange
         If (newValue > Me.m_max) Then
-            If (Me.m_cyclical) Then
+            If (Me.m_cyclical And Me.m_max > Me.m_min) Then
                 Do Until (newValue <= Me.m_max)
                     newValue = Me.m_min + (newValue - Me.m_max)
                 Loop
@@ -611,7 +613,7 @@ Public Class NumericalScroll
                 newValue = Me.m_max
             End If
         ElseIf (newValue < Me.m_min) Then
-            If (Me.m_cyclical) Then
+            If (Me.m_cyclical And Me.m_max > Me.m_min) Then
                 Do Until (newValue >= Me.m_min)
                     newValue = Me.m_max - (Me.m_min - newValue)
                 Loop
