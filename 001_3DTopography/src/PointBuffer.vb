@@ -11,7 +11,7 @@ Public Class PointBuffer : Inherits SegmentedVertexBuffer : Implements Dimension
     ''' PointVertex fields follow this order: position, normal, diffuse colour, then texture
     ''' coordinates.
     ''' </summary>
-    Public Const Format As VertexFormats = VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Diffuse Or VertexFormats.Texture3
+    Public Const Format As VertexFormats = VertexFormats.Position Or VertexFormats.Normal Or VertexFormats.Diffuse Or VertexFormats.Texture1
     Protected Structure PointVertex
         Public x, y, z, nx, ny, nz As Single
         Public color As Integer

@@ -52,7 +52,7 @@ Namespace Direct3D
         Position = &H2
         Normal = &H10
         Diffuse = &H40
-        Texture3 = &H300
+        Texture1 = &H100
     End Enum
 
     Public Enum PrimitiveType
