@@ -128,15 +128,20 @@ Public Class GRDPointStream : Implements OrthogonalPointStream
     Private m_curCol As Integer, m_curRow As Integer
     Public Sub New(ByVal filename As String)
         m_stream = New IO.BinaryReader(New IO.FileStream(filename, IO.FileMode.Open, IO.FileAccess.Read))
-        If getNext() <> "DSAA" Then Throw New ArgumentException
-        m_cols = getNext()
-        m_rows = getNext()
-        m_minX = getNext()
-        m_maxX = getNext()
-        m_minY = getNext()
-        m_maxY = getNext()
-        m_minZ = getNext()
-        m_maxZ = getNext()
+        Try
+            If getNext() <> "DSAA" Then Throw New ArgumentException
+            m_cols = getNext()
+            m_rows = getNext()
+            m_minX = getNext()
+            m_maxX = getNext()
+            m_minY = getNext()
+            m_maxY = getNext()
+            m_minZ = getNext()
+            m_maxZ = getNext()
+        Catch
+            m_stream.Close()
+            Throw
+        End Try
         ' The header's x and y ranges are those of the first and last nodes: 0 to 100 over 11
         ' columns gives x at 0, 10, up to 100.
         m_colWidth = (m_maxX - m_minX) / (m_cols - 1)
