@@ -14,6 +14,8 @@ Public Class RandomLineStream
     Private m_minLinePoints As Integer
     Private m_maxLinePoints As Integer
 
+    Private m_random As New Random()
+
     Public Sub New(ByVal region As TwoDGeom.Rectangle, ByVal numLines As Integer, ByVal minLinePoints As Integer, ByVal maxLinePoints As Integer)
         ' Every line needs at least the two points it is constructed with.
         If minLinePoints < 2 Or maxLinePoints < minLinePoints Then Throw New System.ArgumentOutOfRangeException
@@ -69,6 +71,6 @@ Public Class RandomLineStream
     Protected Overridable Function getRandomNumPoints() As Integer
         ' The upper bound of Random.Next is exclusive. With 2 and 5 a line gets 2 to 4 points, and
         ' equal bounds always give the minimum.
-        Return (New Random()).Next(m_minLinePoints, m_maxLinePoints)
+        Return m_random.Next(m_minLinePoints, m_maxLinePoints)
     End Function
 End Class
