@@ -195,9 +195,8 @@ Public Class Renderer
             If m_graphicsSteps.Count <> 0 Then
                 'need to switch to 2D mode
                 m_device.EndScene()
-                ' The 3D scene is ended and presented first, then a new scene is begun for the
-                ' 2D pass. The Finally block ends and presents it.
-                m_device.Present()
+                ' The 3D scene is ended first, then a new scene is begun for the 2D pass on the
+                ' same back buffer. The Finally block ends and presents it.
                 m_device.BeginScene()
 
                 ' ReleaseGraphics must run before the EndScene and Present in the Finally
@@ -207,12 +206,14 @@ Public Class Renderer
 
                 '' Render Graphic Steps
                 Dim [step] As GraphicsStep
-                For Each [step] In m_graphicsSteps
-                    ' Steps receive the PictureBox size, not the back-buffer size.
-                    [step].render(g, m_target.Size)
-                Next
-
-                surf.ReleaseGraphics()
+                Try
+                    For Each [step] In m_graphicsSteps
+                        ' Steps receive the PictureBox size, not the back-buffer size.
+                        [step].render(g, m_target.Size)
+                    Next
+                Finally
+                    surf.ReleaseGraphics()
+                End Try
             End If
 
             '' Finish Success
