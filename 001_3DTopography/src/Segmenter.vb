@@ -72,7 +72,7 @@ Public Class SimpleSegmenter
                     If j >= .numRows Then j = .numRows - 1
 
                     '' Create Subbox (can be smaller at endcases)
-                    Dim tBox As New TwoDGeom.Rectangle(bbox.x, Math.Max(pointField(i), pointField(j)), bbox.width, Math.Abs(pointField(j) - pointField(i)))
+                    Dim tBox As New TwoDGeom.Rectangle(bbox.x, Math.Min(pointField(i), pointField(j)), bbox.width, Math.Abs(pointField(j) - pointField(i)))
 
                     If tBox.intersectsWith(segment.boundingBox) Then
                         '' If subbox contains (intersects) the segment, then we want to handle it
