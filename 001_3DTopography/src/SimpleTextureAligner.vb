@@ -113,8 +113,6 @@ Partial Public Class SimpleTextureAligner
         Dim [sTop] As String
         Dim sBottom As String
         Dim sRight As String
-        ' Starting from the default region means that when a CSng below throws, the values not yet
-        ' parsed keep their defaults.
         Dim left As Single = m_region.left
         Dim top As Single = m_region.top
         Dim right As Single = m_region.right
@@ -129,12 +127,14 @@ Partial Public Class SimpleTextureAligner
         'we attempt to reconfigure the box.
         Try
             ' A missing key reads as "", which CSng rejects; the Try then stops at the first bad
-            ' value, and the values parsed before it are kept.
+            ' value, and the user is prompted.
             left = CSng(sLeft)
             top = CSng([sTop])
             right = CSng(sRight)
             bottom = CSng(sBottom)
         Catch
+            configure(owner)
+            Return
         End Try
 
         ' The same rule checkInput enforces: right above left, and top above bottom, so y grows
