@@ -25,6 +25,7 @@ Imports System.Runtime.Serialization.Formatters
         Public Sub New(ByVal stream As IO.Stream)
             If stream Is Nothing Then Throw New ArgumentNullException
             m_stream = stream
+            advance()
         End Sub
 
         Public Function getNext() As Byte Implements ByteStream.getNext
