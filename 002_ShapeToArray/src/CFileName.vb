@@ -44,13 +44,14 @@ Friend Class CFileName
                     Err.Raise(C_FileName_ERRORS.invalidFileSpec, "C_FileName::SetFileSpec", "The FileSpec is invalid")
                 End If
             Next jj
-            ' Positions of the last backslash and the last dot; a path lacking either is refused.
+            ' Positions of the last backslash and the last dot; a path lacking either, or whose last
+            ' dot lies in a folder name, is refused.
             DirSepAt = -1 : ExtSepAt = -1
             For jj = 1 To StrLength
                 If CStr(Mid(Value, jj, 1)) = "\" Then DirSepAt = jj
                 If CStr(Mid(Value, jj, 1)) = "." Then ExtSepAt = jj
             Next jj
-            If DirSepAt = -1 Or ExtSepAt = -1 Then
+            If DirSepAt = -1 Or ExtSepAt = -1 Or ExtSepAt < DirSepAt Then
                 Err.Raise(C_FileName_ERRORS.invalidFileSpec, "C_FileName::SetFileSpec", "The FileSpec is invalid")
             End If
             ' Scanning starts at position 3 because a colon is allowed only right after the drive
