@@ -108,7 +108,7 @@ PropError:
 		typePolyLineZ = 13
 		typePolygonZ = 15
 		typeMultiPointZ = 18
-		typePointM = 23
+		typePointM = 21
 		typePolyLineM = 23
 		typePolygonM = 25
 		typeMultiPointM = 28
@@ -183,7 +183,7 @@ PropError:
 			ShxMainFileHeader.u4 = Swap_32(ShxMainFileHeader.u4)
 			ShxMainFileHeader.u5 = Swap_32(ShxMainFileHeader.u5)
 			If ShxMainFileHeader.FileCode <> 9994 Then
-				FileClose(ShxFileHandle)
+				FileClose(ShxFileHandle, ShpFileHandle)
 				Err.Raise(-2147220985, "C_ShapeFile::SetFileSpec", "The shx file has an invalid shape code in the main header.")
 			End If
 			
@@ -203,7 +203,7 @@ PropError:
 			ShpMainFileHeader.u4 = Swap_32(ShpMainFileHeader.u4)
 			ShpMainFileHeader.u5 = Swap_32(ShpMainFileHeader.u5)
 			If ShpMainFileHeader.FileCode <> 9994 Then
-				FileClose(ShpFileHandle)
+				FileClose(ShpFileHandle, ShxFileHandle)
 				Err.Raise(-2147220985, "C_ShapeFile::SetFileSpec", "The shp file has an invalid shape code in the main header.")
 			End If
 			' The index file length is in 16-bit words. The 100-byte header takes 50 words and
@@ -305,9 +305,9 @@ PropError:
 				' This read continues right after the 8-byte record header, so the shape type is
 				' taken without a position.
 				FileGet(ShpFileHandle, type)
-				' A null record is refused here along with any type that differs from the header
-				' type.
-				If type <> shapeType Or type = SHAPEFILETYPE.typeNullShape Then
+				' A null record is accepted here, and any other type that differs from the header
+				' type is refused.
+				If type <> shapeType And type <> SHAPEFILETYPE.typeNullShape Then
 					Err.Raise(-2147220978, "CShapeFile::ReadPoint", "A shape type does not match main header type.")
 				End If
 				If type = SHAPEFILETYPE.typeNullShape Then
@@ -315,6 +315,7 @@ PropError:
 					aPoint = New CPoint
 					aPoint.SetNull = True
 					ReadPoint = aPoint
+					Exit Function
 				End If
 				
 				FileGet(ShpFileHandle, x)
@@ -351,7 +352,7 @@ ProcError:
 			Call GetRecordHeader(ShxRecordHeader.offset * 2 + 1)
 			If ShpRecordHeader.RecordNumber = index Then
 				FileGet(ShpFileHandle, type)
-				If type <> shapeType Or type = SHAPEFILETYPE.typeNullShape Then
+				If type <> shapeType And type <> SHAPEFILETYPE.typeNullShape Then
 					Err.Raise(-2147220978, "CShapeFile::ReadPolygon", "A shape type does not match main header type.")
 				End If
 				If type = SHAPEFILETYPE.typeNullShape Then
@@ -359,6 +360,7 @@ ProcError:
 					aPolyline = New CPolyLine
 					aPolyline.SetNull = True
 					ReadPolyLine = aPolyline
+					Exit Function
 				End If
 				
 				'UPGRADE_NOTE: Object aPolyline may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
@@ -449,7 +451,7 @@ ProcError:
 			Call GetRecordHeader(ShxRecordHeader.offset * 2 + 1)
 			If ShpRecordHeader.RecordNumber = index Then
 				FileGet(ShpFileHandle, type)
-				If type <> shapeType Or type = SHAPEFILETYPE.typeNullShape Then
+				If type <> shapeType And type <> SHAPEFILETYPE.typeNullShape Then
 					Err.Raise(-2147220978, "CShapeFile::ReadPolygon", "A shape type does not match main header type.")
 				End If
 				If type = SHAPEFILETYPE.typeNullShape Then
@@ -457,6 +459,7 @@ ProcError:
 					aPolygon = New CPolygon
 					aPolygon.SetNull = True
 					ReadPolygon = aPolygon
+					Exit Function
 				End If
 				
 				'UPGRADE_NOTE: Object aPolygon may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
@@ -537,7 +540,7 @@ ProcError:
 			Call GetRecordHeader(ShxRecordHeader.offset * 2 + 1)
 			If ShpRecordHeader.RecordNumber = index Then
 				FileGet(ShpFileHandle, type)
-				If type <> shapeType Or type = SHAPEFILETYPE.typeNullShape Then
+				If type <> shapeType And type <> SHAPEFILETYPE.typeNullShape Then
 					Err.Raise(-2147220978, "C_ShapeFile::ReadPolys", "A shape type does not match main header type.")
 				End If
 				If type = SHAPEFILETYPE.typeNullShape Then
@@ -545,6 +548,7 @@ ProcError:
 					aScarce = New CMultiPoint
 					aScarce.SetNull = True
 					ReadMultiPoint = aScarce
+					Exit Function
 				End If
 				
 				'UPGRADE_NOTE: Object aScarce may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
@@ -731,6 +735,7 @@ PropError:
 		ShxMainFileHeader.u3 = 0
 		ShxMainFileHeader.u4 = 0
 		ShxMainFileHeader.u5 = 0
+		ShxMainFileHeader.FileLength = Swap_32(50)
 		
 		ShxMainFileHeader.BndBoxXmax = Extent.Right_Renamed
 		ShxMainFileHeader.BndBoxXmin = Extent.Left_Renamed
@@ -749,6 +754,7 @@ PropError:
 		ShpMainFileHeader.u3 = 0
 		ShpMainFileHeader.u4 = 0
 		ShpMainFileHeader.u5 = 0
+		ShpMainFileHeader.FileLength = Swap_32(50)
 		
 		ShpMainFileHeader.BndBoxXmax = Extent.Right_Renamed
 		ShpMainFileHeader.BndBoxXmin = Extent.Left_Renamed
@@ -764,6 +770,7 @@ PropError:
 		' position.
 		FilePut(ShpFileHandle, ShpMainFileHeader)
 		FilePut(ShxFileHandle, ShxMainFileHeader)
+		ShxMainFileHeader.FileLength = LOF(ShxFileHandle) / 2
 		
 		Exit Sub
 PropError: 
@@ -797,6 +804,9 @@ PropError:
 		FilePut(ShpFileHandle, Swap_32(RecordCount + 1), LOF(ShpFileHandle) + 1)
 		FilePut(ShpFileHandle, Swap_32(2))
 		FilePut(ShpFileHandle, 0)
+		FilePut(ShpFileHandle, Swap_32(LOF(ShpFileHandle) / 2), 25)
+		FilePut(ShxFileHandle, Swap_32(LOF(ShxFileHandle) / 2), 25)
+		ShxMainFileHeader.FileLength = LOF(ShxFileHandle) / 2
 		RecordCount = RecordCount + 1
 		Exit Sub
 PropError: 
@@ -822,6 +832,7 @@ PropError:
 		' the new file size after each append. For example, a 128-byte index file holds 64 words.
 		FilePut(ShpFileHandle, Swap_32(LOF(ShpFileHandle) / 2), 25)
 		FilePut(ShxFileHandle, Swap_32(LOF(ShxFileHandle) / 2), 25)
+		ShxMainFileHeader.FileLength = LOF(ShxFileHandle) / 2
 		' The count must rise before PutExtent runs, because PutExtent treats RecordCount = 1 as
 		' the first shape and takes its box whole.
 		RecordCount = RecordCount + 1
@@ -889,6 +900,7 @@ PropError:
 		Next iPart
 		FilePut(ShpFileHandle, Swap_32(LOF(ShpFileHandle) / 2), 25)
 		FilePut(ShxFileHandle, Swap_32(LOF(ShxFileHandle) / 2), 25)
+		ShxMainFileHeader.FileLength = LOF(ShxFileHandle) / 2
 		RecordCount = RecordCount + 1
 		
 		Call PutExtent(aShape)
@@ -956,6 +968,7 @@ PropError:
 		Next i
 		FilePut(ShpFileHandle, Swap_32(LOF(ShpFileHandle) / 2), 25)
 		FilePut(ShxFileHandle, Swap_32(LOF(ShxFileHandle) / 2), 25)
+		ShxMainFileHeader.FileLength = LOF(ShxFileHandle) / 2
 		RecordCount = RecordCount + 1
 		
 		Call PutExtent(aShape)
@@ -997,6 +1010,7 @@ PropError:
 		Next aPoint
 		FilePut(ShpFileHandle, Swap_32(LOF(ShpFileHandle) / 2), 25)
 		FilePut(ShxFileHandle, Swap_32(LOF(ShxFileHandle) / 2), 25)
+		ShxMainFileHeader.FileLength = LOF(ShxFileHandle) / 2
 		RecordCount = RecordCount + 1
 		Call PutExtent(aShape)
 		Exit Sub

@@ -260,6 +260,12 @@ Public Class SHPtoArrayNET
 
         End Select
 
+        ' A null shape gives no object, so reading goes on with the next shape.
+        If BNDObject Is Nothing Then
+            OpenOnce = False
+            GetNextObject = GetNextObject(sFileName)
+            Exit Function
+        End If
         GetNextObject = BNDObject
 
         Exit Function

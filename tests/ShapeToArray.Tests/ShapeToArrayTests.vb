@@ -8,7 +8,7 @@ Public Class ShapeToArrayTests
 
     Private ReadOnly m_dir As String = Path.Combine(Path.GetTempPath(), "shp" & Guid.NewGuid().ToString("N"))
 
-    ' Each record is a list of parts, each part x0, y0, x1, y1, ...
+    ' Each record is a list of parts, each part x0, y0, x1, y1, ...; a record without parts is a null shape.
     Private Shared ReadOnly Points As Double()()() = {New Double()() {New Double() {1, 2}}, New Double()() {New Double() {3, 4}}, New Double()() {New Double() {-5, 6}}}
     Private Shared ReadOnly Lines As Double()()() = {New Double()() {New Double() {0, 0, 1, 1}}, New Double()() {New Double() {2, 2, 3, 3, 4, 2}, New Double() {5, 5, 6, 6}}}
     Private Shared ReadOnly Polygons As Double()()() = {New Double()() {New Double() {0, 0, 0, 4, 4, 4, 4, 0, 0, 0}, New Double() {1, 1, 2, 1, 2, 2, 1, 1}}}
@@ -37,10 +37,10 @@ Public Class ShapeToArrayTests
             Dim parts As Double()() = records(i)
             Dim all As Double() = parts.SelectMany(Function(p) p).ToArray()
             Dim nPts As Integer = all.Length \ 2
-            Dim content As Integer = If(type = 1, 20, If(type = 8, 40 + 16 * nPts, 44 + 4 * parts.Length + 16 * nPts))
+            Dim content As Integer = If(nPts = 0, 4, If(type = 1, 20, If(type = 8, 40 + 16 * nPts, 44 + 4 * parts.Length + 16 * nPts)))
             xw.Write(BE(CInt(shp.Length \ 2))) : xw.Write(BE(content \ 2))
-            sw.Write(BE(i + 1)) : sw.Write(BE(content \ 2)) : sw.Write(type)
-            If type <> 1 Then
+            sw.Write(BE(i + 1)) : sw.Write(BE(content \ 2)) : sw.Write(If(nPts = 0, 0, type))
+            If type <> 1 And nPts > 0 Then
                 Dim xs = all.Where(Function(v, k) k Mod 2 = 0), ys = all.Where(Function(v, k) k Mod 2 = 1)
                 sw.Write(xs.Min()) : sw.Write(ys.Min()) : sw.Write(xs.Max()) : sw.Write(ys.Max())
                 If type <> 8 Then sw.Write(parts.Length)
@@ -89,7 +89,8 @@ Public Class ShapeToArrayTests
             Tuple.Create(WriteShapes("points", 1, Points), "bndPoint 1,2|bndPoint 3,4|bndPoint -5,6"),
             Tuple.Create(WriteShapes("lines", 3, Lines), "bndLine 0,0 1,1|bndLine 2,2 3,3 4,2|bndLine 5,5 6,6"),
             Tuple.Create(WriteShapes("polygons", 5, Polygons), "bndPolygon 0,0 0,4 4,4 4,0 0,0|bndPolygon 1,1 2,1 2,2 1,1"),
-            Tuple.Create(WriteShapes("multipoints", 8, MultiPoints), "bndPoint 7,8|bndPoint 9,10")}
+            Tuple.Create(WriteShapes("multipoints", 8, MultiPoints), "bndPoint 7,8|bndPoint 9,10"),
+            Tuple.Create(WriteShapes("nulls", 3, {Lines(0), New Double()() {}, Lines(1)}), "bndLine 0,0 1,1|bndLine 2,2 3,3 4,2|bndLine 5,5 6,6")}
         For Each c In cases
             Dim objects() As BoundaryObject.BoundaryObject = New SHPtoArrayNET().GetArrays(c.Item1)
             Assert.Equal(c.Item2, String.Join("|", objects.Select(AddressOf Describe)))
