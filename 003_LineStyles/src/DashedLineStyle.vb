@@ -12,7 +12,9 @@ Public Class DashedLineStyle
                                             ByVal p2 As PointF)
         ' Thickness is divided by the X scale of the transform: thickness 3 at scale 1.5 draws a
         ' 2-unit pen, keeping the on-screen width steady.
-        Dim p As New Pen(color, thickness / g.Transform.Elements(0))
+        Dim m As Drawing2D.Matrix = g.Transform
+        Dim p As New Pen(color, thickness / m.Elements(0))
+        m.Dispose()
         p.DashStyle = Drawing2D.DashStyle.Dash
         ' -1 means this instance has not drawn yet. Otherwise the dash pattern resumes from the
         ' last offset.
@@ -22,6 +24,7 @@ Public Class DashedLineStyle
 
         ' Kept so the next call on this instance starts at the same dash offset.
         m_lastOffset = p.DashOffset
+        p.Dispose()
     End Sub
     Protected Overrides ReadOnly Property styleName() As String
         Get
@@ -30,13 +33,16 @@ Public Class DashedLineStyle
     End Property
 
     Public Overloads Overrides Sub drawLines(ByVal g As Graphics, ByVal points() As PointF)
-        Dim p As New Pen(color, thickness / g.Transform.Elements(0))
+        Dim m As Drawing2D.Matrix = g.Transform
+        Dim p As New Pen(color, thickness / m.Elements(0))
+        m.Dispose()
         p.DashStyle = Drawing2D.DashStyle.Dash
         If m_lastOffset <> -1 Then p.DashOffset = m_lastOffset
 
         g.DrawLines(p, points)
 
         m_lastOffset = p.DashOffset
+        p.Dispose()
     End Sub
 
     ''' <summary>
