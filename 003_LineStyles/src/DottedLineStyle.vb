@@ -12,7 +12,9 @@ Public Class DottedLineStyle
                                             ByVal p2 As PointF)
         ' Pen width is thickness divided by the transform's X scale, so a zoom of 2 halves the pen
         ' and the line looks the same on screen.
-        Dim p As New Pen(color, thickness / g.Transform.Elements(0))
+        Dim m As Drawing2D.Matrix = g.Transform
+        Dim p As New Pen(color, thickness / m.Elements(0))
+        m.Dispose()
         p.DashStyle = Drawing2D.DashStyle.Dot
         ' The stored offset carries the dot pattern over from the previous call. The first draw,
         ' marked by -1, uses the pen's default.
@@ -22,6 +24,7 @@ Public Class DottedLineStyle
 
         ' Remembered for the next drawLine or drawLines call on this instance.
         m_lastOffset = p.DashOffset
+        p.Dispose()
     End Sub
     Protected Overrides ReadOnly Property styleName() As String
         Get
@@ -30,13 +33,16 @@ Public Class DottedLineStyle
     End Property
 
     Public Overloads Overrides Sub drawLines(ByVal g As Graphics, ByVal points() As PointF)
-        Dim p As New Pen(color, thickness / g.Transform.Elements(0))
+        Dim m As Drawing2D.Matrix = g.Transform
+        Dim p As New Pen(color, thickness / m.Elements(0))
+        m.Dispose()
         p.DashStyle = Drawing2D.DashStyle.Dot
         If m_lastOffset <> -1 Then p.DashOffset = m_lastOffset
 
         g.DrawLines(p, points)
 
         m_lastOffset = p.DashOffset
+        p.Dispose()
     End Sub
 
     ''' <summary>
