@@ -12,13 +12,16 @@ Public Class NormalLineStyle
                                             ByVal p2 As PointF)
         ' Divides by the X scale of the transform so the line keeps its width under zoom:
         ' thickness 2 at scale 4 gives a 0.5 pen.
-        Dim p As New Pen(color, thickness / g.Transform.Elements(0))
+        Dim m As Drawing2D.Matrix = g.Transform
+        Dim p As New Pen(color, thickness / m.Elements(0))
+        m.Dispose()
         ' -1 means nothing has been drawn yet. Later calls continue from the stored dash offset.
         If m_lastOffset <> -1 Then p.DashOffset = m_lastOffset
 
         g.DrawLine(p, p1, p2)
 
         m_lastOffset = p.DashOffset
+        p.Dispose()
     End Sub
 
 
@@ -29,12 +32,15 @@ Public Class NormalLineStyle
     End Property
 
     Public Overloads Overrides Sub drawLines(ByVal g As Graphics, ByVal points() As PointF)
-        Dim p As New Pen(color, thickness / g.Transform.Elements(0))
+        Dim m As Drawing2D.Matrix = g.Transform
+        Dim p As New Pen(color, thickness / m.Elements(0))
+        m.Dispose()
         If m_lastOffset <> -1 Then p.DashOffset = m_lastOffset
 
         g.DrawLines(p, points)
 
         m_lastOffset = p.DashOffset
+        p.Dispose()
     End Sub
 
     ''' <summary>
