@@ -118,13 +118,21 @@ Public Class OutlinedLineStyle
         ' Pen widths are divided by the horizontal scale of the transform, so lines keep the same
         ' on-screen width at any zoom. For example, thickness 4 at scale 2 gives a 2-unit pen,
         ' which is 4 pixels.
-        Dim innerpen As New Pen(Me.m_cmdInnerColor.BackColor, CSng(Me.m_txtThickness.Value) / g.Transform.Elements(0))
+        Dim xform As System.Drawing.Drawing2D.Matrix = g.Transform
+        Dim scale As Single = xform.Elements(0)
+        xform.Dispose()
+        Dim innerpen As New Pen(Me.m_cmdInnerColor.BackColor, CSng(Me.m_txtThickness.Value) / scale)
         ' The outline pen is wider by the border on both sides. For example, thickness 3 and
         ' border 2 give a 7-wide pen, leaving 2 of border showing on each side.
-        Dim outerpen As New Pen(Me.m_cmdBorderColor.BackColor, CSng(Me.m_txtThickness.Value + 2 * Me.m_txtBorder.Value) / g.Transform.Elements(0))
-        ' The outline must be drawn first so the core pen paints over its middle.
-        g.DrawLines(outerpen, points)
-        g.DrawLines(innerpen, points)
+        Dim outerpen As New Pen(Me.m_cmdBorderColor.BackColor, CSng(Me.m_txtThickness.Value + 2 * Me.m_txtBorder.Value) / scale)
+        Try
+            ' The outline must be drawn first so the core pen paints over its middle.
+            g.DrawLines(outerpen, points)
+            g.DrawLines(innerpen, points)
+        Finally
+            outerpen.Dispose()
+            innerpen.Dispose()
+        End Try
     End Sub
     Public Overloads Overrides Function ToString() As String Implements LineStyle.ToString
         Return "Outlined"
