@@ -3,8 +3,8 @@ Partial Class PickLineStyle
 
     Protected Overloads Overrides Sub Dispose(ByVal disposing As Boolean)
         If disposing Then
-            ' The shown style is shared (a registered prototype, or the caller's), so it is taken out before the controls are disposed.
-            clearConfig()
+            ' The shown style is the caller's (currentStyle), so it is taken out before the controls are disposed.
+            m_pnlConfigure.Controls.Clear()
             If Not (components Is Nothing) Then
                 components.Dispose()
             End If

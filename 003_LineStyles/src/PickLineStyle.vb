@@ -97,8 +97,8 @@ Public Class PickLineStyle
         ' Setup the style selection box
         m_cboStyle.Items.Clear()
         m_cboStyle.Items.AddRange(ms_styles.ToArray)
-        ' The registered prototype instance itself, not a copy, becomes the first current style.
-        currentStyle = styles(0)
+        ' A fresh instance made from the first registered prototype becomes the first current style.
+        currentStyle = styles(0).procreate
 
     End Sub
 
@@ -162,7 +162,9 @@ Public Class PickLineStyle
 
     ' Erases the settings from the current configurator control
     Private Sub clearConfig()
-        m_pnlConfigure.Controls.Clear()
+        While m_pnlConfigure.Controls.Count > 0
+            m_pnlConfigure.Controls(0).Dispose()
+        End While
     End Sub
 
     ' Readies the style's configurator control

@@ -42,7 +42,7 @@ Public Class PickLineStyleTests
         End Using
     End Sub
 
-    ' Disposing a dialog must not dispose the style it shows: the shared styles(0) prototype, or the caller's own.
+    ' Disposing a dialog must not dispose the style it shows (the caller's own), nor the shared styles(0) prototype, which it does not show.
     <Fact>
     Public Sub DisposingTheDialogLeavesItsStylesUsable()
         Call New PickLineStyle().Dispose()
@@ -53,7 +53,7 @@ Public Class PickLineStyleTests
         End Using
         Assert.False(mine.IsDisposed)
         Using again As New PickLineStyle
-            Assert.Same(PickLineStyle.styles(0), again.currentStyle)
+            Assert.NotSame(PickLineStyle.styles(0), again.currentStyle)
         End Using
     End Sub
 
