@@ -34,6 +34,7 @@
     Public Sub New(ByVal stream As System.IO.Stream)
       If stream Is Nothing Then Throw New ArgumentNullException()
       m_stream = stream
+      advance()
     End Sub
 
     ''' <summary>
