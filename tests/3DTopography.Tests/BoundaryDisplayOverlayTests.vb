@@ -366,6 +366,9 @@ Public Class BoundaryDisplayOverlayTests
     ''' <summary>Types file into Mono's file dialog and clicks Open; False for any other window.</summary>
     Private Shared Function chooseFile(ByVal dialog As Form, ByVal file As String) As Boolean
         If dialog.GetType().Name <> "DialogForm" Then Return False
+        ' Mono's dialog makes image thumbnails on a thread that waits for this one; clicking Open in the
+        ' tick that first sees the dialog was seen to deadlock with it, so the answer comes a tick later.
+        If dialog.Tag Is Nothing Then dialog.Tag = True : Return True
         dialog.Controls.OfType(Of ComboBox)().Single(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = file
         dialog.Controls.OfType(Of Button)().Single(Function(b) b.Text = "Open").PerformClick()
         Return True
