@@ -529,7 +529,7 @@ ProcError:
 	Private Function ReadMultiPoint(ByVal index As Integer) As CMultiPoint
 		
 		On Error GoTo ProcError
-		Dim aScarce As CMultiPoint
+		Dim aMultiPoint As CMultiPoint
 		Dim aPoint As CPoint
 		Dim i As Integer
 		Dim numPoints As Integer
@@ -544,23 +544,23 @@ ProcError:
 					Err.Raise(-2147220978, "C_ShapeFile::ReadPolys", "A shape type does not match main header type.")
 				End If
 				If type = SHAPEFILETYPE.typeNullShape Then
-					'UPGRADE_NOTE: Object aScarce may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
-					aScarce = New CMultiPoint
-					aScarce.SetNull = True
-					ReadMultiPoint = aScarce
+					'UPGRADE_NOTE: Object aMultiPoint may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
+					aMultiPoint = New CMultiPoint
+					aMultiPoint.SetNull = True
+					ReadMultiPoint = aMultiPoint
 					Exit Function
 				End If
 				
-				'UPGRADE_NOTE: Object aScarce may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
-				aScarce = New CMultiPoint
+				'UPGRADE_NOTE: Object aMultiPoint may not be destroyed until it is garbage collected. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="6E35BFF6-CD74-4B09-9689-3E1A43DF8969"'
+				aMultiPoint = New CMultiPoint
 				FileGet(ShpFileHandle, x)
-				aScarce.Left_Renamed = x
+				aMultiPoint.Left_Renamed = x
 				FileGet(ShpFileHandle, x)
-				aScarce.bottom = x
+				aMultiPoint.bottom = x
 				FileGet(ShpFileHandle, x)
-				aScarce.Right_Renamed = x
+				aMultiPoint.Right_Renamed = x
 				FileGet(ShpFileHandle, x)
-				aScarce.top = x
+				aMultiPoint.top = x
 				
 				FileGet(ShpFileHandle, numPoints)
 				' 40 bytes cover the type, the box and the point count, and each point adds 16.
@@ -576,10 +576,10 @@ ProcError:
 					FileGet(ShpFileHandle, y)
 					aPoint.x = x
 					aPoint.y = y
-					aScarce.Add(aPoint)
+					aMultiPoint.Add(aPoint)
 				Next i
 				
-				ReadMultiPoint = aScarce
+				ReadMultiPoint = aMultiPoint
 			Else
 				Err.Raise(-2147220987, "CShape_IO::ReadMultiPoint", "Index Record does not match main file Record")
 			End If
