@@ -419,18 +419,18 @@ Public Class BoundaryFileControl
     '           we shrink or grow this boiler plate code in the future.
     Private Sub makePreview()
         ' Make the bitmap to draw upon, with the same dimensions as the image box.
-        Dim bitter As New Bitmap(m_picColor.Width, m_picColor.Height - 3)
-        Dim g As Graphics = Graphics.FromImage(bitter)
+        Dim previewBitmap As New Bitmap(m_picColor.Width, m_picColor.Height - 3)
+        Dim g As Graphics = Graphics.FromImage(previewBitmap)
 
         ' For example, a 42 by 21 preview gives a 42 by 18 bitmap with the line drawn at y 9.
-        Dim halfHeight As Single = bitter.Height / 2.0F
+        Dim halfHeight As Single = previewBitmap.Height / 2.0F
 
         g.Clear(Color.White)
-        m_style.drawLine(g, New PointF(0, halfHeight), New PointF(bitter.Width, halfHeight))
+        m_style.drawLine(g, New PointF(0, halfHeight), New PointF(previewBitmap.Width, halfHeight))
         g.Dispose()
 
         Dim oldImage As Image = m_picColor.Image
-        m_picColor.Image = bitter
+        m_picColor.Image = previewBitmap
         If Not oldImage Is Nothing Then oldImage.Dispose()
     End Sub
 
