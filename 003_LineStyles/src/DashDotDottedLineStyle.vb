@@ -12,9 +12,7 @@ Public Class DashDotDottedLineStyle
                                             ByVal p2 As PointF)
         ' Dividing by element 0 of the transform, the X scale, keeps the width constant on screen:
         ' thickness 4 at scale 2 gives a 2-unit pen.
-        Dim m As Drawing2D.Matrix = g.Transform
-        Dim p As New Pen(color, thickness / m.Elements(0))
-        m.Dispose()
+        Dim p As New Pen(color, thickness / transformScale(g))
         p.DashStyle = Drawing2D.DashStyle.DashDotDot
         ' -1 is the unset marker. Once a line has been drawn, the dash-dot-dot pattern picks up
         ' from the last offset.
@@ -33,9 +31,7 @@ Public Class DashDotDottedLineStyle
     End Property
 
     Public Overloads Overrides Sub drawLines(ByVal g As Graphics, ByVal points() As PointF)
-        Dim m As Drawing2D.Matrix = g.Transform
-        Dim p As New Pen(color, thickness / m.Elements(0))
-        m.Dispose()
+        Dim p As New Pen(color, thickness / transformScale(g))
         p.DashStyle = Drawing2D.DashStyle.DashDotDot
         If m_lastOffset <> -1 Then p.DashOffset = m_lastOffset
 

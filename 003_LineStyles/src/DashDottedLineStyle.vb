@@ -12,9 +12,7 @@ Public Class DashDottedLineStyle
                                             ByVal p2 As PointF)
         ' The pen is scaled by the inverse of the X scale factor, so thickness 1 at scale 2 gives
         ' a 0.5 pen and the line width stays steady when zooming.
-        Dim m As Drawing2D.Matrix = g.Transform
-        Dim p As New Pen(color, thickness / m.Elements(0))
-        m.Dispose()
+        Dim p As New Pen(color, thickness / transformScale(g))
         p.DashStyle = Drawing2D.DashStyle.DashDot
         ' -1 marks the first draw. After that, the dash-dot pattern continues from the stored
         ' offset.
@@ -33,9 +31,7 @@ Public Class DashDottedLineStyle
     End Property
 
     Public Overloads Overrides Sub drawLines(ByVal g As Graphics, ByVal points() As PointF)
-        Dim m As Drawing2D.Matrix = g.Transform
-        Dim p As New Pen(color, thickness / m.Elements(0))
-        m.Dispose()
+        Dim p As New Pen(color, thickness / transformScale(g))
         p.DashStyle = Drawing2D.DashStyle.DashDot
         If m_lastOffset <> -1 Then p.DashOffset = m_lastOffset
 

@@ -12,9 +12,7 @@ Public Class DashedLineStyle
                                             ByVal p2 As PointF)
         ' Thickness is divided by the X scale of the transform: thickness 3 at scale 1.5 draws a
         ' 2-unit pen, keeping the on-screen width steady.
-        Dim m As Drawing2D.Matrix = g.Transform
-        Dim p As New Pen(color, thickness / m.Elements(0))
-        m.Dispose()
+        Dim p As New Pen(color, thickness / transformScale(g))
         p.DashStyle = Drawing2D.DashStyle.Dash
         ' -1 means this instance has not drawn yet. Otherwise the dash pattern resumes from the
         ' last offset.
@@ -33,9 +31,7 @@ Public Class DashedLineStyle
     End Property
 
     Public Overloads Overrides Sub drawLines(ByVal g As Graphics, ByVal points() As PointF)
-        Dim m As Drawing2D.Matrix = g.Transform
-        Dim p As New Pen(color, thickness / m.Elements(0))
-        m.Dispose()
+        Dim p As New Pen(color, thickness / transformScale(g))
         p.DashStyle = Drawing2D.DashStyle.Dash
         If m_lastOffset <> -1 Then p.DashOffset = m_lastOffset
 

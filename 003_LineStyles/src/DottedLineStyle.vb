@@ -12,9 +12,7 @@ Public Class DottedLineStyle
                                             ByVal p2 As PointF)
         ' Pen width is thickness divided by the transform's X scale, so a zoom of 2 halves the pen
         ' and the line looks the same on screen.
-        Dim m As Drawing2D.Matrix = g.Transform
-        Dim p As New Pen(color, thickness / m.Elements(0))
-        m.Dispose()
+        Dim p As New Pen(color, thickness / transformScale(g))
         p.DashStyle = Drawing2D.DashStyle.Dot
         ' The stored offset carries the dot pattern over from the previous call. The first draw,
         ' marked by -1, uses the pen's default.
@@ -33,9 +31,7 @@ Public Class DottedLineStyle
     End Property
 
     Public Overloads Overrides Sub drawLines(ByVal g As Graphics, ByVal points() As PointF)
-        Dim m As Drawing2D.Matrix = g.Transform
-        Dim p As New Pen(color, thickness / m.Elements(0))
-        m.Dispose()
+        Dim p As New Pen(color, thickness / transformScale(g))
         p.DashStyle = Drawing2D.DashStyle.Dot
         If m_lastOffset <> -1 Then p.DashOffset = m_lastOffset
 

@@ -25,6 +25,16 @@ Partial Public MustInherit Class LineStyleBase
       Implements LineStyle.drawLines
 
   ''' <summary>
+  ''' The X scale of g's transform. Pen widths are divided by it so a line keeps its on-screen
+  ''' width under zoom; the Matrix copy that g.Transform returns is disposed here.
+  ''' </summary>
+  Friend Shared Function transformScale(ByVal g As System.Drawing.Graphics) As Single
+    Dim m As Matrix = g.Transform
+    transformScale = m.Elements(0)
+    m.Dispose()
+  End Function
+
+  ''' <summary>
   ''' This accessor should only return some permanent value.
   ''' </summary>
   ''' <value></value>

@@ -12,9 +12,7 @@ Public Class NormalLineStyle
                                             ByVal p2 As PointF)
         ' Divides by the X scale of the transform so the line keeps its width under zoom:
         ' thickness 2 at scale 4 gives a 0.5 pen.
-        Dim m As Drawing2D.Matrix = g.Transform
-        Dim p As New Pen(color, thickness / m.Elements(0))
-        m.Dispose()
+        Dim p As New Pen(color, thickness / transformScale(g))
         ' -1 means nothing has been drawn yet. Later calls continue from the stored dash offset.
         If m_lastOffset <> -1 Then p.DashOffset = m_lastOffset
 
@@ -32,9 +30,7 @@ Public Class NormalLineStyle
     End Property
 
     Public Overloads Overrides Sub drawLines(ByVal g As Graphics, ByVal points() As PointF)
-        Dim m As Drawing2D.Matrix = g.Transform
-        Dim p As New Pen(color, thickness / m.Elements(0))
-        m.Dispose()
+        Dim p As New Pen(color, thickness / transformScale(g))
         If m_lastOffset <> -1 Then p.DashOffset = m_lastOffset
 
         g.DrawLines(p, points)

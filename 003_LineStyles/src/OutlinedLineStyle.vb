@@ -118,9 +118,7 @@ Public Class OutlinedLineStyle
         ' Pen widths are divided by the horizontal scale of the transform, so lines keep the same
         ' on-screen width at any zoom. For example, thickness 4 at scale 2 gives a 2-unit pen,
         ' which is 4 pixels.
-        Dim xform As System.Drawing.Drawing2D.Matrix = g.Transform
-        Dim scale As Single = xform.Elements(0)
-        xform.Dispose()
+        Dim scale As Single = LineStyleBase.transformScale(g)
         Dim innerpen As New Pen(Me.m_cmdInnerColor.BackColor, CSng(Me.m_txtThickness.Value) / scale)
         ' The outline pen is wider by the border on both sides. For example, thickness 3 and
         ' border 2 give a 7-wide pen, leaving 2 of border showing on each side.
