@@ -1044,7 +1044,7 @@ Partial Public Class MainWindow2
         ''' </summary>
         Public Function nameMatch(ByVal name As String) As Boolean Implements SelfNamedWindowSetting.nameMatch
             Dim nm As String = name.Trim.ToLower
-            If nm.StartsWith("color ") And IsNumeric(nm.Substring("color ".Length)) Then
+            If nm.StartsWith("color ") AndAlso IsNumeric(nm.Substring("color ".Length)) Then
                 Return True
             Else
                 Return False
@@ -1125,7 +1125,7 @@ Partial Public Class MainWindow2
         ''' </summary>
         Public Function nameMatch(ByVal name As String) As Boolean Implements SelfNamedWindowSetting.nameMatch
             Dim nm As String = name.Trim.ToLower
-            If nm.StartsWith("file ") And IsNumeric(nm.Substring("file ".Length)) Then
+            If nm.StartsWith("file ") AndAlso IsNumeric(nm.Substring("file ".Length)) Then
                 Return True
             Else
                 Return False

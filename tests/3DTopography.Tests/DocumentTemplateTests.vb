@@ -249,12 +249,13 @@ Public Class DocumentTemplateTests
     <Fact>
     Public Sub ATemplateNamingAMissingGridOrABrokenBoundaryLineSaysSoAndKeepsTheGrid()
         Dim dir As String = NewFolder(), grid As String = WriteGrid(dir), file As String = Path.Combine(dir, "broken.sw3dt")
-        IO.File.WriteAllText(file, "[Grid File]" & vbLf & "Set=" & Path.Combine(dir, "gone.grd") & vbLf & "[Boundary Files]" & vbLf & "File 0=gone.bna" & vbLf)
+        IO.File.WriteAllText(file, "[Grid File]" & vbLf & "Set=" & Path.Combine(dir, "gone.grd") & vbLf & "[Boundary Files]" & vbLf & "File 0=gone.bna" & vbLf & "[Coloring Scheme]" & vbLf & "Tint=1" & vbLf)
         Using boxes As New MessageBoxes, w As MainWindow = MainWindow.Open()
             w.Run("loadPoints", New _3DTopography.GRDPointStream(grid), grid)
             w.Run("loadTemplate", file, Nothing)
             Assert.Equal(New String() {"The grid file """ & Path.Combine(dir, "gone.grd") & """ specified by the template could not be located.", _
-                                       "There was a syntax error in the template file's boundary files section"}, boxes.said)
+                                       "There was a syntax error in the template file's boundary files section", _
+                                       "Would you like to clear the existing color list before applying the template settings?"}, boxes.said)
             Assert.Equal(grid & " (1.00 to 9.00)", w!m_pointFileNameLbl.Text)
             Assert.Equal(0, w!m_boundaryList.numFiles)
         End Using
