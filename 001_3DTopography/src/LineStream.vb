@@ -8,7 +8,8 @@ Public Interface LineStream
     <Serializable()> Class Line
         Implements IEnumerable
 
-        Public Event changed(ByVal sender As Object, ByVal args As System.EventArgs)
+        ' Open enumerators listen here; they are not part of the line, so they are not serialized.
+        <NonSerialized()> Public Event changed(ByVal sender As Object, ByVal args As System.EventArgs)
 
         Private m_points As New ArrayList()
 
@@ -52,7 +53,7 @@ Public Interface LineStream
             End Get
         End Property
         Public Class Enumerator
-            Implements IEnumerator
+            Implements IEnumerator, IDisposable
 
             Private WithEvents m_line As Line
 
@@ -103,6 +104,13 @@ Public Interface LineStream
                 If m_invalidated Then Throw New Global.System.InvalidOperationException
                 m_curSegmentP1 = -1
                 m_pastEnd = False
+            End Sub
+
+            ''' <summary>
+            ''' For Each calls this at its end, so the line no longer holds the enumerator.
+            ''' </summary>
+            Public Sub Dispose() Implements IDisposable.Dispose
+                m_line = Nothing
             End Sub
 
             Private Sub lineChanged(ByVal sender As Object, ByVal args As System.EventArgs) Handles m_line.changed

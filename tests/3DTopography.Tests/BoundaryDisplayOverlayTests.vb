@@ -58,6 +58,25 @@ Public Class BoundaryDisplayOverlayTests
     End Sub
 
     <Fact>
+    Public Sub ABoundaryLineKeepsNoFinishedEnumeratorAndSerializesWithOneOpen()
+        Dim line As New _3DTopography.LineStream.Line(New PointF(10, 10), New PointF(90, 10))
+        line.addPoint(New PointF(90, 90))
+        For Each segment As Object In line
+        Next
+        Assert.Null(GetType(_3DTopography.LineStream.Line).GetField("changedEvent", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(line))
+        Dim open As IEnumerator = line.GetEnumerator()
+        Dim copy As _3DTopography.LineStream.Line = CType(roundTrip(line), _3DTopography.LineStream.Line)
+        Assert.Equal(line.points, copy.points)
+    End Sub
+
+    Private Shared Function roundTrip(ByVal value As Object) As Object
+        Dim formatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter, stream As New MemoryStream
+        formatter.Serialize(stream, value)
+        stream.Position = 0
+        Return formatter.Deserialize(stream)
+    End Function
+
+    <Fact>
     Public Sub TheAddButtonRefusesAFileTwiceAndOneWithoutDataACancelledStyleStaysAndADeletionClosesTheGap()
         Dim roads As String = writeFile("roads.bna", """Road"","""",-2" & vbLf & "10,10" & vbLf & "90,10" & vbLf)
         Dim rivers As String = writeFile("rivers.bna", """River"","""",-2" & vbLf & "10,90" & vbLf & "90,90" & vbLf)
