@@ -24,10 +24,7 @@ Public Class SHPtoArrayNET
     Private m_curDesc As String
     Private m_curNumParts As Long
     Private m_array() As BoundaryObject.BoundaryObject
-    ''' <summary>
-    ''' A Short, so growing past 32767 objects raises an overflow error.
-    ''' </summary>
-    Private m_numObjects As Short
+    Private m_numObjects As Integer
     Dim pc1 As mbiProgressFormsNET._MBIPFProgressControl
 
     Private SFile1 As CShapeFile
@@ -90,7 +87,8 @@ Public Class SHPtoArrayNET
         On Error GoTo handleErrors
 
         ' Only the first call opens the file and shows the progress dialog. This is also the only
-        ' place loopCount is reset.
+        ' place loopCount and the part state are reset, so a read left inside a shape by a cancel
+        ' or an error starts again at the first shape.
         If (SFile1 Is Nothing) Then
 
             File1.SetFileSpec = sFileName
@@ -99,6 +97,8 @@ Public Class SHPtoArrayNET
 
             loopTotal = SFile1.Count
             loopCount = 0
+            OpenOnce = False
+            partTotal = 0
 
             pc1 = New mbiProgressFormsNET.MBIPFProgressControl
             pc1.dialogTitle = "Read ShapeFile "
@@ -350,11 +350,12 @@ handleErrors:
 
                 Debug.Assert(False)
 
+                ' A multipoint loads all its points; idxPart must still name one of them.
                 pts = SFile1.Item(idxShape + 1)
                 NewShape(" ", pts.Count, shapeType.shpPoint, pts.Count)
                 pt = pts.Item(idxPart)
 
-                For counter = 1 To idxPart
+                For counter = 1 To pts.Count
                     SP2 = SP1.MakeCoordPair(pts.Item(counter).X, pts.Item(counter).Y)
                     AddPair(pts.Item(counter).X, pts.Item(counter).Y, counter - 1)
                 Next counter

@@ -128,6 +128,10 @@ Public Class ShapeToArrayTests
         Assert.True(reader.MoveToObject(0))
         Assert.Equal({1, 1, 1.0, 2.0}, {reader.numPairs, reader.numParts, reader.xVal(0), reader.yVal(0)})
         Assert.Equal(SHPtoArrayNET.shapeType.shpPoint, reader.SHPType)
+
+        reader.OpenSHPFile(WriteShapes("multipoints", 8, MultiPoints))
+        Assert.True(reader.MoveToObject(0))
+        Assert.Equal({2, 2, 9.0, 10.0}, {reader.numPairs, reader.numParts, reader.xVal(1), reader.yVal(1)})
     End Sub
 
     <Fact>
@@ -169,12 +173,14 @@ Public Class ShapeToArrayTests
 
     <Fact>
     Public Sub CancelEndsReading()
-        Dim file As String = WriteShapes("lines", 3, Lines)
+        ' One line of three parts; the cancel comes inside it, and the next read starts again.
+        Dim file As String = WriteShapes("lines", 3, {New Double()() {Lines(0)(0), Lines(1)(0), Lines(1)(1)}})
         Dim reader As New SHPtoArrayNET
         Assert.NotNull(reader.GetNextObject(file))
         Dim dialog As Form = Application.OpenForms.Cast(Of Form)().Single(Function(f) f.Visible)
         dialog.Controls.OfType(Of Button)().Single().PerformClick()
         Assert.Null(reader.GetNextObject(file))
         Assert.False(DialogShown())
+        Assert.Equal(3, reader.GetArrays(file).Length)
     End Sub
 End Class
