@@ -52,6 +52,8 @@ namespace MitaTia.Tap7.Common.Tests
             Assert.Equal("10 6 0", Angle.FormatDeg(10.1, AngleFormat.DegMinSec, Inv));    // not 10 5 60
             Assert.Equal("-0 30 0", Latitude.Format(-0.5, AngleFormat.DegMinSec, Inv));
             Assert.Equal("-0 30", Longitude.Format(-0.5, AngleFormat.DegMin, Inv));
+            Assert.Equal(-0.26, Latitude.ParseAny("-0 15 36").Value, 9);
+            Assert.Equal(-0.51, Longitude.Parse("-0 30.6").Item2, 9);
             Assert.Equal(330.0, Angle.WrapRange360Deg(-30.0));
         }
 

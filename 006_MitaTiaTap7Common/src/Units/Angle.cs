@@ -71,13 +71,13 @@ namespace MitaTia.Tap7.Common.Units
 
         /// <summary>Convert angle from degree/minute/second representation to decimal degree.</summary>
         /// <param name="deg">Degree, can be negative.</param>
-        /// <param name="min">Minute, just the positive part.</param>
-        /// <param name="sec">Second, just the positive part.</param>
+        /// <param name="min">Minute, just the positive part, or carrying the sign when the degree is 0.</param>
+        /// <param name="sec">Second, just the positive part, or carrying the sign when the degree is 0.</param>
         /// <returns>Angle in Dms converted to decimal Dd.</returns>
         public static double DmsToDouble(int deg, int min, double sec)
         {
-            // The sign is taken from degrees only, so an angle between 0 and -1 degree cannot be
-            // expressed because -0 equals 0.
+            // The sign is taken from degrees; an angle between 0 and -1 degree comes with 0 degrees
+            // and its sign on the minutes and seconds, as ParseDms gives "-0 30 15".
             int sign = deg < 0 ? -1 : 1;
             // Example: 36 45 30 gives 36 + (30/60 + 45)/60 = 36.758333.
             double result = System.Math.Abs(deg) + ((((sec / 60.0) + min) / 60.0));
@@ -86,7 +86,7 @@ namespace MitaTia.Tap7.Common.Units
 
         /// <summary>Convert angle from degree/minute representation to decimal degree.</summary>
         /// <param name="deg">Degree, can be negative.</param>
-        /// <param name="min">Minute, just the positive part.</param>
+        /// <param name="min">Minute, just the positive part, or carrying the sign when the degree is 0.</param>
         /// <returns>Angle in Dm converted to decimal Dd.</returns>
         public static double DmToDouble(int deg, double min)
         {
@@ -264,6 +264,9 @@ namespace MitaTia.Tap7.Common.Units
                 isOk = Double.TryParse(strs[2], out sec) && System.Math.Abs(sec) < 60;
             }
 
+            // "-0" loses its sign as an int, so the minutes and seconds carry it.
+            if (isOk && deg == 0 && strs[0].StartsWith("-")) { min = -min; sec = -sec; }
+
             return new Tuple<bool, int, int, double, char>(isOk, deg, min, sec, c);
         }
 
@@ -320,6 +323,8 @@ namespace MitaTia.Tap7.Common.Units
             {
                 isOk = Double.TryParse(strs[1], out min) && System.Math.Abs(min) < 60;
             }
+
+            if (isOk && deg == 0 && strs[0].StartsWith("-")) { min = -min; }
 
             return new Tuple<bool, int, double, char>(isOk, deg, min, c);
         }
