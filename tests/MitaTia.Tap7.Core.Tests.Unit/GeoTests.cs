@@ -21,6 +21,8 @@ namespace MitaTia.Tap7.Core.Tests.Unit
             // one degree of latitude at the equator is 110574 m on WGS84
             Assert.Equal(1.0, new Wgs84Point(0, 0).TranslateTo(0, 110574.0).Latitude_deg, 3);
             Assert.InRange(start.FlatEarthDistanceTo(end), dist * 0.999, dist * 1.001);
+            // 0.002 degree of longitude across the 180 degree meridian, at the equator
+            Assert.InRange(new Wgs84Point(179.999, 0).FlatEarthDistanceTo(new Wgs84Point(-179.999, 0)), 222.0, 223.0);
             Assert.Throws<ArgumentOutOfRangeException>(() => new Wgs84Point(0, 91));
         }
 

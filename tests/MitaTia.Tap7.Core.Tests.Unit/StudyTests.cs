@@ -115,6 +115,7 @@ namespace MitaTia.Tap7.Core.Tests.Unit
             // fields fall with distance: the last point reaching the contour field is the one at 500 m
             Assert.All(result.Results, r => Assert.Equal(500.0, ((ContourStudyResult)r.PostProcessorResults).Point.Distance_m));
             Assert.Equal(Tuple.Create(4, 4), progress.Reports.Last());
+            Assert.Equal(0.0, new PolarVector().Distance_m);
 
             var stopped = new ProgressLog { StopAfter = 2 };
             Assert.Single(RadialStudyEngine.Execute(new RadialStudyJobParameters(radials, 250.0), job, stopped).Results);

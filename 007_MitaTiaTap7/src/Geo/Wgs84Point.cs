@@ -353,6 +353,9 @@ namespace MitaTia.Tap7.Geo
 
 			double deltalat = this.Latitude_deg - destPt.Latitude_deg;
 			double deltalong = this.Longitude_deg - destPt.Longitude_deg;
+			// Across the 180 degree meridian the short way round is taken.
+			if( Math.Abs( deltalong ) > 180.0 )
+				deltalong -= Math.Sign( deltalong ) * 360.0;
 
 			// A sum of squares can't be negative; this check only catches NaN by accident, because
 			// NaN compares false and goes on to Sqrt.

@@ -9,10 +9,9 @@ namespace MitaTia.Tap7.Study
     public class PolarVector : IPolarVector
     {
         /// <summary>
-        /// Constructor
+        /// Constructor: a zero vector, which the checks below would refuse.
         /// </summary>
         public PolarVector()
-            : this(0, 0)
         {
         }
 
@@ -26,8 +25,7 @@ namespace MitaTia.Tap7.Study
             // The azimuth must lie within DegRange.
             if (!DegRange.InRange(azDeg))
                 throw new ArgumentOutOfRangeException("azDeg");
-            // The distance must be above 0, so the parameterless constructor, which passes 0,
-            // always throws.
+            // The distance must be above 0.
             if (distm <= 0)
                 throw new ArgumentOutOfRangeException("distm");
             Azimuth_deg = azDeg;
